@@ -1,0 +1,78 @@
+using System;
+using System.Reflection;
+using System.Resources;
+using System.Runtime.InteropServices;
+using Microsoft.WindowsCE.Forms;
+
+namespace SPExcel
+{
+	public class Tools
+	{
+        [DllImport("coredll")]
+        private static extern IntPtr GetFocus();
+
+        private Tools() {	}
+
+        /// <summary>
+        /// Returns the resource string for the current language, or an empty string if lookup
+        /// throws.
+        /// </summary>
+        public static string GetText(string item)
+		{
+			string valeur="";
+
+			// Length is read before the null test, so a null language throws here.
+			if (Config.CurrentLanguage.Length==0 || Config.CurrentLanguage==null)
+			{
+				Config.CurrentLanguage="fr";
+			}
+			
+			// On retourne le chaine correspondante à la langue courante
+			Assembly assembly = Assembly.GetCallingAssembly();
+			// Resources are looked up as "SPExcel.fr" or "SPExcel.en" in the calling assembly.
+			ResourceManager rm = new ResourceManager("SPExcel." + Config.CurrentLanguage, assembly);
+			try
+			{
+				valeur=rm.GetString(item);
+			}
+			catch{}
+
+			return (valeur);
+
+		}
+
+        /// <summary>
+        /// Posts message 222 to the focused control, passing the mode in lParam; posted, so it
+        /// applies after the current handler returns.
+        /// </summary>
+        public static void SetInputMode(InputModes InputMode)
+        {
+            IntPtr wParam = new IntPtr(0);
+            IntPtr lParam = new IntPtr((int)InputMode);
+
+            Message m = new Message();
+            IntPtr hWnd = GetFocus();
+            m = Message.Create(hWnd, 222, wParam, lParam);
+
+            MessageWindow.PostMessage(ref m);
+        }
+
+        public enum InputModes : int
+        {
+            IM_SPELL = 0,
+            IM_AMBIG = 1,
+            IM_NUMBERS = 2
+        }
+
+        public enum DisplayMenu
+        {
+            Main,
+            EditCell
+        }
+        public enum DataTypes : int
+        {
+            Formulas,
+            Values
+        }
+	}
+}
