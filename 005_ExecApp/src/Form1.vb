@@ -63,6 +63,7 @@ Public Class Form1
 		End If
 		
 		' Exits whether or not the launch succeeded.
+		Me.Menu = Nothing
 		Application.Exit
 	End Sub
 	
@@ -72,7 +73,7 @@ Public Class Form1
 		strT = System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName 
 		' Keeps the trailing backslash so a file name can be appended. With no backslash the index
 		' is -1 + 1 = 0, giving an empty string.
-		strF = strT.Substring(0,strT.LastIndexOf("\")+1)
+		strF = strT.Substring(0,strT.LastIndexOf(IO.Path.DirectorySeparatorChar)+1)
 		AppDir = strF
 	End Function
 	

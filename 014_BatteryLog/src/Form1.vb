@@ -34,6 +34,7 @@ Public Class Form1
         BuildString()
         strtext = strtext + bp
         WriteFile()
+        Me.Menu = Nothing
         Application.Exit()
     End Sub
 
@@ -42,7 +43,7 @@ Public Class Form1
         Return System.Reflection.Assembly.GetExecutingAssembly() _
                                   .GetModules()(0).FullyQualifiedName.Substring(0, _
                                   System.Reflection.Assembly.GetExecutingAssembly() _
-                                  .GetModules()(0).FullyQualifiedName.LastIndexOf("\") + 1)
+                                  .GetModules()(0).FullyQualifiedName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
     End Function
 
     Private Sub BuildFileName()
