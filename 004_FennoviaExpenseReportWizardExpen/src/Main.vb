@@ -1169,7 +1169,7 @@ Public Class Main
         thisAssembly = System.Reflection.Assembly.GetExecutingAssembly()
         ' Keeps the path of the executable's folder with its trailing backslash. For example,
         ' "\Program Files\ERW\app.exe" gives "\Program Files\ERW\".
-        fname = "\" & thisAssembly.GetName.CodeBase.Substring(1, thisAssembly.GetName.CodeBase.LastIndexOf("\"))
+        fname = Path.GetDirectoryName(New Uri(thisAssembly.GetName.CodeBase).LocalPath) & Path.DirectorySeparatorChar
         uri = "index.htm"
         FileInfo = New FileInfo(fname & uri)
 

@@ -243,7 +243,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
 
         ' // Get the logical path to the config file
         configFilePath = System.IO.Path.GetDirectoryName(GetConfigFileLocation()) & "\" & _
-                   [Assembly].GetExecutingAssembly().GetName().Name & ".exe.config"
+                   [Assembly].GetExecutingAssembly().GetName().Name & ".config"
 
         Return configFilePath
     End Function
@@ -282,7 +282,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
 
         ' // Here's the current folder of the app startup
         Dim configFilePath As String
-        configFilePath = "\" + assem.GetName().CodeBase.Substring(1, assem.GetName().CodeBase.LastIndexOf("\"))
+        configFilePath = New Uri(assem.GetName().CodeBase).LocalPath
 
         Return configFilePath
     End Function
@@ -513,6 +513,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
         Return KeyValue
     End Function
 
+    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)> _
     Public Class ProcessInfo
         Public hProcess As IntPtr
         Public hThread As IntPtr
@@ -581,7 +582,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
     End Function
 
     Public Function GetAppPath() As String
-        Return System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase.ToString)
+        Return System.IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
     End Function
 
     ' This call checks to see if we are connected to the internet

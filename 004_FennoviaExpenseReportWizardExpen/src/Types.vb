@@ -1243,3 +1243,146 @@ Public Class CurrencyTypesInfo
     End Property
 
 End Class
+
+''' <summary>
+''' Holds the employee's company with its address, all stored as given.
+''' </summary>
+Public Class CompanyInfo
+    Private _companyID As Integer
+    Private _companyName As String
+    Private _street As String
+    Private _unit As String
+    Private _city As String
+    Private _region As String
+    Private _postalCode As String
+    Private _country As String
+    Private _telephone As String
+
+    Public Property CompanyID() As Integer
+        Get
+            Return _companyID
+        End Get
+        Set(ByVal Value As Integer)
+            _companyID = Value
+        End Set
+    End Property
+
+    Public Property CompanyName() As String
+        Get
+            Return _companyName
+        End Get
+        Set(ByVal Value As String)
+            _companyName = Value
+        End Set
+    End Property
+
+    Public Property Street() As String
+        Get
+            Return _street
+        End Get
+        Set(ByVal Value As String)
+            _street = Value
+        End Set
+    End Property
+
+    Public Property Unit() As String
+        Get
+            Return _unit
+        End Get
+        Set(ByVal Value As String)
+            _unit = Value
+        End Set
+    End Property
+
+    Public Property City() As String
+        Get
+            Return _city
+        End Get
+        Set(ByVal Value As String)
+            _city = Value
+        End Set
+    End Property
+
+    Public Property Region() As String
+        Get
+            Return _region
+        End Get
+        Set(ByVal Value As String)
+            _region = Value
+        End Set
+    End Property
+
+    Public Property PostalCode() As String
+        Get
+            Return _postalCode
+        End Get
+        Set(ByVal Value As String)
+            _postalCode = Value
+        End Set
+    End Property
+
+    Public Property Country() As String
+        Get
+            Return _country
+        End Get
+        Set(ByVal Value As String)
+            _country = Value
+        End Set
+    End Property
+
+    Public Property Telephone() As String
+        Get
+            Return _telephone
+        End Get
+        Set(ByVal Value As String)
+            _telephone = Value
+        End Set
+    End Property
+End Class
+
+''' <summary>
+''' Holds one payment method. These are properties, not fields, because the payment combo binds
+''' to Name and PaymentMethodID.
+''' </summary>
+Public Class ExpenseItemPaymentMethodsInfo
+    Private _paymentMethodID As Integer
+    Private _name As String
+    Private _orderID As Integer
+    Private _description As String
+
+    Public Property PaymentMethodID() As Integer
+        Get
+            Return _paymentMethodID
+        End Get
+        Set(ByVal Value As Integer)
+            _paymentMethodID = Value
+        End Set
+    End Property
+
+    Public Property Name() As String
+        Get
+            Return _name
+        End Get
+        Set(ByVal Value As String)
+            _name = Value
+        End Set
+    End Property
+
+    Public Property OrderID() As Integer
+        Get
+            Return _orderID
+        End Get
+        Set(ByVal Value As Integer)
+            _orderID = Value
+        End Set
+    End Property
+
+    Public Property Description() As String
+        Get
+            Return _description
+        End Get
+        Set(ByVal Value As String)
+            _description = Value
+        End Set
+    End Property
+End Class
