@@ -67,6 +67,8 @@ namespace SmartDeviceTest
 				xr.XmlResolver = null;
 				bool flag = false;
 				int ii = 0;
+				// Each channel starts again from the first programme.
+				nIndToSel = 0;
 				TimeSpan curTimeSpan=new TimeSpan(0);
 				curTimeSpan=DateTime.Now.TimeOfDay;
 				// The first two letters of the weekday name prefix the channel in the title.

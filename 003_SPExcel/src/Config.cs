@@ -107,7 +107,7 @@ namespace SPExcel
             try
             {
                 // Create an instance of StreamReader to read from a file.
-                string path = Assembly.GetExecutingAssembly().GetName().CodeBase;
+                string path = Assembly.GetExecutingAssembly().Location;
                 // The settings file sits beside the program and shares its name, so "SPExcel.exe"
                 // is read as "SPExcel.ini".
                 path = path.Replace(".exe", ".ini");
@@ -233,7 +233,7 @@ namespace SPExcel
             try
             {
                 // Create an instance of StreamWriter to write to a file.
-                string path = Assembly.GetExecutingAssembly().GetName().CodeBase;
+                string path = Assembly.GetExecutingAssembly().Location;
                 path = path.Replace(".exe", ".ini");
 
                 System.IO.StreamWriter sw = new System.IO.StreamWriter(path, false);

@@ -178,9 +178,9 @@ namespace SPExcel
 					TreeNode new_node = new TreeNode();
 					
 					// Keeps the text after the last backslash: "\Windows\Fonts" gives "Fonts".
-					new_node.Text= s.Substring(s.LastIndexOf(@"\") + 1, s.Length - s.LastIndexOf(@"\") - 1);
+					new_node.Text= Path.GetFileName(s.Replace(@"\", "/"));
 
-					DirectoryInfo di = new DirectoryInfo(s);
+					DirectoryInfo di = new DirectoryInfo((path.EndsWith(@"\") ? path : path + @"\") + new_node.Text);
 					// Windows CE marks storage-card folders as Temporary, so they get the card
 					// icon.
 					if((di.Attributes & FileAttributes.Temporary) == FileAttributes.Temporary)

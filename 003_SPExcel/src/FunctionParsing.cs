@@ -222,9 +222,9 @@ namespace SPExcel
 							}
 						}
 					}
-					// When every cell is empty no '+' exists, so LastIndexOf gives -1 and
-					// Substring throws.
-					replaceStr = replaceStr.Substring(0, replaceStr.LastIndexOf("+"));
+					// When every cell is empty no '+' exists, so the sum is 0. The parentheses keep the sum
+					// whole inside a longer formula, as AVG does.
+					replaceStr = "(" + (replaceStr.Length == 0 ? "0" : replaceStr.Substring(0, replaceStr.LastIndexOf("+"))) + ")";
 					// Replace swaps every identical occurrence at once, so a repeated SUM text is
 					// expanded on its first match.
 					resultat = resultat.Replace(s, replaceStr);

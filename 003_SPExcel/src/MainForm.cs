@@ -375,6 +375,13 @@ namespace SPExcel
 			this.MyTimer.Tick +=new EventHandler(MyTimer_Tick);
 			
 			this.Resize +=new EventHandler(MainForm_Resize);
+			// The desktop raises no Resize at start, and grid moves do not all pass through KeyDown.
+			MainForm_Resize(this, EventArgs.Empty);
+			this.MyDg.CurrentCellChanged += delegate { SelectionChanged(); };
+			this.MyDg.ReadOnly = true;
+			// Keys typed on a cell reach its edit box, not MyDg.KeyDown, on the desktop.
+			this.KeyPreview = true;
+			this.KeyDown += delegate(object o, KeyEventArgs e) { if(MyDg.ContainsFocus) MyDg_KeyDown(MyDg, e); };
 		}
 
 		/// <summary>
@@ -546,7 +553,7 @@ namespace SPExcel
 						// Any exception here, including an empty cell (Substring on "") or a table
 						// with no rows, ends the whole pass and falls to the catch. Cells already
 						// computed keep their new values; the rest keep what they had.
-						if(s.Substring(0,1) == "=")
+						if(s.StartsWith("="))
 						{
 							// Only the Values grid is written, so the formula text stays in the
 							// Formulas table for editing and saving.
@@ -768,8 +775,8 @@ namespace SPExcel
 		private void menuClose_Click(object sender, System.EventArgs e)
 		{
 			SaveFileDialog();
-			myFile.Path = null;
-			EditPanel.Visible=false;
+			myFile.Path = "";
+			DisplayCsv();
 		}
 
 		private void menuSave_Click(object sender, System.EventArgs e)
