@@ -88,10 +88,11 @@ namespace CustomInstaller
 				if (filePath != null)
 					//is full path of active sync appmanager.
 				{
-					// Both paths are quoted so spaces survive as one argument each. A null arg
+					// The argument is quoted so spaces survive as one argument (the program path is
+					// passed bare: Mono finds no file by a quoted name). A null arg
 					// gives an empty argument string, so the app manager starts with no settings
 					// file.
-					System.Diagnostics.Process.Start(string.Format("\"{0}\"", filePath), arg==null?"":string.Format("\"{0}\"", arg));
+					System.Diagnostics.Process.Start(filePath, arg==null?"":string.Format("\"{0}\"", arg));
 					//install path is sent to the appmanager to do install and uninstall.
 				}
 				else

@@ -79,9 +79,9 @@ Public Class fSystem
         script = Registry.GetString(Registry.RootKey.CurrentUser, "ControlPanel\Sounds\RingTone0", "Script")
         Try
             ' InStr returns a position, so any match is True. A script containing "w3" means the
-            ' delay is present, so the box is unchecked. A missing script gives 0 and shows the
-            ' box as checked.
-            If InStr(script, "w3") Then
+            ' delay is present, so the box is unchecked. A missing script has no delay to remove
+            ' and shows unchecked too.
+            If InStr(script, "w3") Or script = "" Then
                 CheckBox5.Checked = False
             Else
                 CheckBox5.Checked = True
@@ -171,6 +171,8 @@ Public Class fSystem
             Registry.SetInt(Registry.RootKey.LocalMachine, "System\GWE\Menu", "AniType", 1)
             If Registry.GetInt(Registry.RootKey.LocalMachine, "System\GWE\Menu", "AniType") <> 1 Then
                 General.ExtraeAndExec("tschkbox3t.cab")
+            Else
+                General.RegChd = True
             End If
         Else
             Registry.SetInt(Registry.RootKey.LocalMachine, "System\GWE\Menu", "AniType", 0)
@@ -242,6 +244,7 @@ Public Class fSystem
         Else
             Registry.DeleteValue(Registry.RootKey.CurrentUser, "ControlPanel\Sounds\MenuPopup", "Script")
         End If
+        General.RegChd = True
     End Sub
 
     Private Sub MenuItem3_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
