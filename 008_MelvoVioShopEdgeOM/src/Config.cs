@@ -246,7 +246,7 @@ namespace MelvoVio.ShopEdge.OM
         {
             try
             {
-                StreamReader version = new StreamReader(applicationPath + "\\version.txt");
+                StreamReader version = new StreamReader(applicationPath + "\\Version.txt");
                 string versionNumber = version.ReadToEnd();
                 version.Close();
                 return versionNumber;

@@ -109,6 +109,7 @@ namespace MelvoVio.ShopEdge.UI
 		/// Receives the process and thread values that CreateProcess fills in, in the order the
 		/// native call writes them. Keep this field order when editing the class.
 		/// </summary>
+		[StructLayout(LayoutKind.Sequential)]
 		private class ProcessInfo
 		{
 			private int process;

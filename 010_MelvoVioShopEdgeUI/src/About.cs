@@ -190,7 +190,7 @@ namespace MelvoVio.ShopEdge.UI
             // Reads the version pair for the folder holding the executing assembly. CodeBase is
             // passed through Path.GetDirectoryName as is, so the value handed to Config is a
             // directory path, not the assembly file.
-            string config = Config.GetCurrentVersion(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase));
+            string config = Config.GetCurrentVersion(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location));
             // The version string must hold at least two comma-separated parts; with fewer,
             // versions[1] throws and the labels keep their designer text.
             string[] versions = config.Split(new char[] { ','});

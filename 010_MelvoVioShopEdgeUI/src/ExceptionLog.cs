@@ -17,7 +17,7 @@ namespace MelvoVio.ShopEdge.UI
 			{
                 // Only the exception message is appended, one per line, with no time or stack
                 // trace.
-                string configFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + @"\ErrorLog.txt";
+                string configFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + @"\ErrorLog.txt";
                 string timestamp = ((Exception)e).Message+"\n";
                 if (!File.Exists(configFile))
                     File.Create(configFile).Close();

@@ -167,7 +167,7 @@ namespace MelvoVio.ShopEdge.UI
         /// </summary>
         public static void SavePreferencesToFile()
         {
-            string appPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+            string appPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 
             XmlDocument doc = null;
             XmlElement docElement = null;

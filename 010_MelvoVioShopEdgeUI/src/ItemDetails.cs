@@ -5,7 +5,7 @@ using System.Net;
 using System.Threading;
 using Microsoft.WindowsCE.Forms;
 using MelvoVio.ShopEdge.OM;
-using WindowManager; 
+using static MelvoVio.ShopEdge.UI.WindowManager;
 
 namespace MelvoVio.ShopEdge.UI
 {
@@ -642,7 +642,7 @@ namespace MelvoVio.ShopEdge.UI
 						labelInfoFieldValueFirst.Text = (infoField.KeyValue != null) ? infoField.KeyValue : "NA";
 					}
 					
-					infoField = resultItem.InfoFieldList[1];
+					infoField = resultItem.InfoFieldList.Count > 1 ? resultItem.InfoFieldList[1] : null;
 					if(infoField != null)
 					{
 						labelInfoFieldNameSecond.Text = infoField.DisplayName;

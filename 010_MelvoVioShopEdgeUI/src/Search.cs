@@ -972,7 +972,7 @@ namespace MelvoVio.ShopEdge.UI
 
 		private void Configure()
 		{
-			string code = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+			string code = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 			Initializer initializer = new Initializer(code, "Config.xml", "Version.txt");
 			initializer.ApplyLocaleSettings();
 			this.comboBoxProductTypeList.SelectedIndex = 0;
@@ -994,7 +994,7 @@ namespace MelvoVio.ShopEdge.UI
 				itemPosition++;
 			}
 
-			this.comboBoxProductTypeList.SelectedIndex = itemPosition;
+			this.comboBoxProductTypeList.SelectedIndex = itemPosition < UIProducts.ProductList.Count ? itemPosition : 0;
 
 			// The saved sort order is applied only when it names a sort field of the saved product
 			// type. Otherwise the product's current sort order stays.

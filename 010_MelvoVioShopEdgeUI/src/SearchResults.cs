@@ -428,7 +428,7 @@ namespace MelvoVio.ShopEdge.UI
 				|| WindowManager.Windows.WhereFrom != WhereFrom.None)
 			{
 				this.menuItemSortBy.MenuItems.Clear();
-				ArrayList fieldList = Products.GetSortFieldList(Products.CurrentProductTypeName);
+				SortFieldList fieldList = Products.GetSortFieldList(Products.CurrentProductTypeName);
 				MenuBuilder.BuildMenu(this.menuItemSortBy, new SubMenuEventHandler(this.MenuItemSortBy_Click), fieldList);
 
 				// Sorting is pointless with a single result or no sort fields, and it is turned
@@ -560,7 +560,7 @@ namespace MelvoVio.ShopEdge.UI
 			new Thread(new ThreadStart(query.AbortQuery)).Start();
 
             // If within the search flow, update any last minute changes
-            if (query.WhereAt == WindowManager.Windows.WhereAt)
+            // (The flow check compared a WhereAt that nothing sets, so both sides were always equal.)
             {
 				if(statusMessage.Length != 0)
 				{

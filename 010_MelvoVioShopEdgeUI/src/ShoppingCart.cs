@@ -88,9 +88,9 @@ namespace MelvoVio.ShopEdge.UI
 		
 		public  bool PreFilterMessage(ref Microsoft.WindowsCE.Forms.Message m) 
 		{
-			switch((ShopEdge.OM.WindowMessage)(m.Msg))    
+			switch((WindowMessage)(m.Msg))    
 			{
-				case OM.WindowMessage.WM_CLOSE:
+				case WindowMessage.WM_CLOSE:
 					int count=0;
 					// On close, waits for the transfer thread, about 10 ms per check and for
 					// roughly a second at most, then lets the close go on anyway. Returning false
@@ -102,7 +102,7 @@ namespace MelvoVio.ShopEdge.UI
 							break;						
 					}										
 					break;
-				case OM.WindowMessage.WM_HIBERNATE:
+				case WindowMessage.WM_HIBERNATE:
 					break;
 			}
 			return false;            

@@ -18,7 +18,7 @@ namespace MelvoVio.ShopEdge.UI
 		/// </summary>
 		private string configSettingsFile = "Config.xml";
 		private string versionSettingsFile = "Version.txt";
-		private string applicationPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+		private string applicationPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 
         private int newAppVersion;
 		private int newConfigVersion;		

@@ -74,7 +74,7 @@ namespace MelvoVio.ShopEdge.UI
 
 		#region IMessageFilter interface method
 		
-		public bool PreFilterMessage(ref Message m)
+		public bool PreFilterMessage(ref Microsoft.WindowsCE.Forms.Message m)
 		{
 			switch ((WindowMessage)m.Msg)
 			{
@@ -213,6 +213,8 @@ namespace MelvoVio.ShopEdge.UI
 			this.Text = "ShopEdge";
 			this.KeyDown += new System.Windows.Forms.KeyEventHandler(this.Welcome_KeyDown);
 			this.GotFocus += new EventHandler(this.Welcome_GotFocus);
+			// On the desktop GotFocus seldom reaches the form: bring Search up once Welcome is on screen.
+			this.Shown += delegate { BeginInvoke(new EventHandler(this.Welcome_GotFocus)); };
 			this.Load += new EventHandler(this.Welcome_Load);
 		}
 		#endregion
@@ -226,7 +228,7 @@ namespace MelvoVio.ShopEdge.UI
 
 				// load the preferences and initialize the base URL
 				string folderPath = System.IO.Path.GetDirectoryName(Assembly.
-					GetExecutingAssembly().GetName().CodeBase);
+					GetExecutingAssembly().Location);
 				Initializer initializer = new Initializer(folderPath, "Config.xml", 
 					"Version.txt");
 				initializer.LoadPreferencesFromFile();
@@ -351,7 +353,7 @@ namespace MelvoVio.ShopEdge.UI
 				configThreadStatus = "running";
 			}
 			string folderPath = System.IO.Path.GetDirectoryName(Assembly.
-				GetExecutingAssembly().GetName().CodeBase);
+				GetExecutingAssembly().Location);
 			Initializer initializer = new Initializer(folderPath, "Config.xml", 
 				"Version.txt");
 			Query.SetServiceUrl();

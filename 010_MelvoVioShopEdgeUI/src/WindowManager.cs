@@ -56,7 +56,7 @@ namespace MelvoVio.ShopEdge.UI
 		/// Only WM_CLOSE has an effect, closing every tracked form; returning false lets other
 		/// handlers still see the message.
 		/// </summary>
-		public bool PreFilterMessage(ref Message m)
+		public bool PreFilterMessage(ref Microsoft.WindowsCE.Forms.Message m)
 		{
 			switch ((WindowMessage)m.Msg)
 			{
@@ -140,7 +140,7 @@ namespace MelvoVio.ShopEdge.UI
 				{
 					try 
 					{ 
-						((Form)windowTable[windowToShow]).Show(); 
+						((Form)windowTable[windowToShow]).Show(); ((Form)windowTable[windowToShow]).BringToFront(); ((Form)windowTable[windowToShow]).Activate(); 
 					}
 					catch (Exception) { }
 				}

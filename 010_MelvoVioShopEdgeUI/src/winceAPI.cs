@@ -26,6 +26,14 @@ namespace MelvoVio.ShopEdge.UI
 		Text = 3
 	}
 
+	// The window messages the program's filters handle (device values).
+	public enum WindowMessage
+	{
+		WM_CLOSE = 0x0010,
+		WM_HOTKEY = 0x0312,
+		WM_HIBERNATE = 0x03FF,
+	}
+
 	// Hotkey ids are 0-based.
 	public enum HotKey
 	{

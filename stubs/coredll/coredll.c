@@ -81,7 +81,18 @@ int CreateProcess(const char *image, const char *cmdline, void *pa, void *ta, in
     (void)pa; (void)ta; (void)inherit; (void)flags; (void)env; (void)dir; (void)si;
     if (!image || !ends_with_exe(image)) { last_error = 2; return 0; }
     local_path(image, exe, sizeof exe);
-    if (access(exe, R_OK) != 0) { last_error = 2; return 0; }
+    if (access(exe, R_OK) != 0) {
+        /* A device program (a browser, a player) can't be started here: the request is recorded in
+         * the file COREDLL_PROCESS_LOG names, so a try can read what was asked for. */
+        const char *logname = getenv("COREDLL_PROCESS_LOG");
+        FILE *log = logname && *logname ? fopen(logname, "a") : NULL;
+        if (log) {
+            fprintf(log, "%s %s\n", image, cmdline && (uintptr_t)cmdline > 4096 ? cmdline : "");
+            fclose(log);
+        }
+        last_error = 2;
+        return 0;
+    }
     if (already_running(exe)) return 1;
     if (pipe(fds) != 0) { last_error = 8; return 0; }
     child = fork();

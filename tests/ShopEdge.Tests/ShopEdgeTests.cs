@@ -1,0 +1,194 @@
+// ShopEdge's jobs through its object model and provider, joined as the UI joins them, on the stand-in's catalogue.
+using System;
+using System.IO;
+using System.Threading;
+using System.Xml;
+using MelvoVio.ShopEdge.OM;
+using MelvoVio.ShopEdge.UI;
+using Xunit;
+
+namespace ShopEdge.Tests
+{
+	public class ShopEdgeTests
+	{
+		static readonly string dir = Path.GetDirectoryName(typeof(Welcome).Assembly.Location);
+
+		public ShopEdgeTests()
+		{
+			// As Welcome.LoadSetupDetails: locale, service URL, then Config.xml (seeded from the program's resource).
+			Config.CurrentLocale = "us";
+			Query.SetServiceUrl();
+			new Initializer(dir, "Config.xml", "Version.txt").Setup();
+			Products.Reset();
+			new MelvoVio.ShopEdge.OM.ShoppingCart().ClearCart();
+		}
+
+		static SearchResult Run(Query query)
+		{
+			SearchResult result = null;
+			ManualResetEvent done = new ManualResetEvent(false);
+			query.DataAvailable += delegate(SearchResult r) { result = r; done.Set(); };
+			query.ExecuteQuery();
+			Assert.True(done.WaitOne(10000), "no answer");
+			return result;
+		}
+
+		static Query Search(string type, params string[] fields)
+		{
+			Products.SaveState(type, fields);
+			return Products.GetQuery(type);
+		}
+
+		[Fact]
+		public void SearchCategoryByKeywordPagesTenToAPage()
+		{
+			Query query = Search("Books", "garden", "", "");
+			SearchResult first = Run(query);
+			Assert.Equal(11, first.TotalResults);
+			Assert.Equal(2, first.TotalPages);
+			Assert.Equal(10, first.ResultItems.Count);
+			query.CurrentPage = 2;
+			Assert.Equal("Gardening with Children", Run(query).ResultItems[0].Title);
+		}
+
+		[Fact]
+		public void SearchWithNoMatchGivesNoResult()
+		{
+			Assert.Null(Run(Search("Music", "rain", "Elsa Ray")));
+		}
+
+		[Fact]
+		public void IsbnLookupGivesTheItemWithDetails()
+		{
+			SearchResult result = Run(Search("Books", "", "", "0000000101"));
+			ResultItem item = result.ResultItems[0];
+			Assert.Equal(1, result.ResultItems.Count);
+			Assert.Equal("$24.95", item.ListPrice);
+			Assert.Equal("$18.71", item.Price);
+			Assert.Equal("Usually ships in 1 to 2 weeks", item.Availability);
+			Assert.Equal("Ann Marsh", item.InfoFieldList[0].KeyValue);
+			Assert.Equal("Greenleaf Press", item.InfoFieldList[1].KeyValue);
+			Assert.Equal(4.0m, item.AverageRating);
+			Assert.Equal(2, item.Review.TotalPages);
+			Assert.Equal("Clear advice for every month. The planting tables alone are worth the price.", item.Review.CustomerReviews[0].Comment);
+		}
+
+		[Fact]
+		public void WishListByEmailListsItsItems()
+		{
+			SearchResult result = Run(Search("WishList", "Jane_Doe@example.com"));
+			Assert.Equal(3, result.TotalResults);
+			Assert.Equal("Night Garden", result.ResultItems[2].Title);
+			Assert.Null(Run(Search("WishList", "nobody@example.com")));
+		}
+
+		[Fact]
+		public void SortByPriceOrdersTheResults()
+		{
+			Products.SetSortOrder("Books", "Price: High to Low");
+			Query query = Search("Books", "", "Tom Reed", "");
+			ResultItemList items = Run(query).ResultItems;
+			Assert.Equal(new[] { "The Patient Gardener", "The Winter Garden", "Pond Life" }, new[] { items[0].Title, items[1].Title, items[2].Title });
+		}
+
+		[Fact]
+		public void SimilarProductsAreTheOthersOfTheCategory()
+		{
+			Search("Music", "", "");
+			SearchResult result = Run(Products.GetSimilarQuery("B000000201"));
+			Assert.Equal(3, result.TotalResults);
+			Assert.DoesNotContain("Morning Light", new[] { result.ResultItems[0].Title, result.ResultItems[1].Title, result.ResultItems[2].Title });
+		}
+
+		[Fact]
+		public void ReviewsComeFiveToAPage()
+		{
+			Query query = new Query();
+			Review review = null;
+			ManualResetEvent done = new ManualResetEvent(false);
+			query.ReviewDataAvailable += delegate(Review r) { review = r; done.Set(); };
+			query.CurrentPage = 2;
+			query.ExecuteReviewQuery("0000000101");
+			Assert.True(done.WaitOne(10000));
+			Assert.Equal(7, review.TotalCustomerReviews);
+			Assert.Equal(2, review.CustomerReviews.Count);
+			Assert.Equal("Not for balconies", review.CustomerReviews[1].Summary);
+		}
+
+		[Fact]
+		public void CartIsTransferredToTheShop()
+		{
+			MelvoVio.ShopEdge.OM.ShoppingCart cart = new MelvoVio.ShopEdge.OM.ShoppingCart();
+			foreach (ResultItem item in Run(Search("Books", "", "Ann Marsh", "")).ResultItems)
+				cart.AddItem(item);
+			cart.AddItem(Run(Search("Books", "", "", "0000000104")).ResultItems[0]);
+			Assert.Equal(3, Config.ShoppingCartItemCount);
+			cart.CreateCart();
+			cart.TransferCart();
+			Assert.Null(cart.ErrorMessage);
+			Assert.StartsWith("U", cart.CartItems[0].CartItemID);
+			Assert.Contains("&hmac=", cart.PocketPurchaseURL);
+			Assert.DoesNotContain("+", cart.PocketPurchaseURL);
+			Assert.StartsWith("https://www.amazon.com/gp/cart/aws-merge.html?cart-id=", cart.PurchaseURL);
+		}
+
+		[Fact]
+		public void CartTransferWithAnUnknownItemIsRefused()
+		{
+			MelvoVio.ShopEdge.OM.ShoppingCart cart = new MelvoVio.ShopEdge.OM.ShoppingCart();
+			cart.AddItem(Run(Search("Books", "", "", "0000000104")).ResultItems[0]);
+			cart.CreateCart();
+			cart.CartItems[0].CartItemID = "U0";
+			cart.TransferCart();
+			Assert.StartsWith("Amazon system is not available", cart.ErrorMessage);
+		}
+
+		[Fact]
+		public void CartTotalSkipsUnpricedItemsAndKeepsTwoDecimals()
+		{
+			MelvoVio.ShopEdge.OM.ShoppingCart cart = new MelvoVio.ShopEdge.OM.ShoppingCart();
+			foreach (string price in new[] { "$10.25", "NA", "$2.25" })
+			{
+				ResultItem item = new ResultItem();
+				item.AmazonProductId = price;
+				item.Price = price;
+				cart.AddItem(item);
+			}
+			Assert.Equal("$12.50", cart.GetCartTotalPrice());
+		}
+
+		[Fact]
+		public void ConfigKeepsTheLocalesTypesAndDefaults()
+		{
+			Assert.Equal(1, Config.PageMenuSize);
+			Assert.Equal("salesrank", Products.GetSortFieldList("Books").CurrentSort);
+			Config.CurrentLocale = "ca";
+			new Initializer(dir, "Config.xml", "Version.txt").ApplyLocaleSettings();
+			Assert.Equal(2, Products.ProductList.Count);
+			Assert.Equal(3, Products.GetSortFieldList("Music").Count);
+		}
+
+		[Fact]
+		public void ExitSavesPreferencesAndTheNextStartRestoresThem()
+		{
+			File.Copy(Path.Combine(dir, "Preferences.xml"), Path.Combine(dir, "Preferences.xml.bak"), true);
+			try
+			{
+				Config.CurrentLocale = "uk";
+				Preferences.ProductTypeValue = "Music";
+				Preferences.SecondSearchFieldValue = "Elsa Ray";
+				Initializer.SavePreferencesToFile();
+				Preferences.LocaleValue = Preferences.ProductTypeValue = Preferences.SecondSearchFieldValue = null;
+				new Initializer(dir, "Config.xml", "Version.txt").LoadPreferencesFromFile();
+				Assert.Equal("uk", Preferences.LocaleValue);
+				Assert.Equal("Music", Preferences.ProductTypeValue);
+				Assert.Equal("Elsa Ray", Preferences.SecondSearchFieldValue);
+			}
+			finally
+			{
+				File.Copy(Path.Combine(dir, "Preferences.xml.bak"), Path.Combine(dir, "Preferences.xml"), true);
+				File.Delete(Path.Combine(dir, "Preferences.xml.bak"));
+			}
+		}
+	}
+}
