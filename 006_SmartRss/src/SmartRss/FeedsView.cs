@@ -57,7 +57,7 @@ namespace SmartRss
 			this.AddItems(items);
 		}
 
-		protected override void MeasureItem(object sender, MeasureItemEventArgs e)
+		protected override void MeasureItem(object sender, MilaRa.Windows.Forms.MeasureItemEventArgs e)
 		{
 			int i  = e.Index;
 			// Width 0 marks an item not yet measured, so sizes are computed once and then cached.
@@ -83,14 +83,14 @@ namespace SmartRss
 			}
 		}
 
-		protected override void DrawItem(object sender, DrawItemEventArgs e)
+		protected override void DrawItem(object sender, MilaRa.Windows.Forms.DrawItemEventArgs e)
 		{
 			Rectangle r = e.Bounds;
 			Font f = Items[e.Index].Font;
 			int w = Items[e.Index].Width;
 			int h = Items[e.Index].Height;
 			Color c;
-			if(e.State == DrawItemState.Selected)
+			if(e.State == MilaRa.Windows.Forms.DrawItemState.Selected)
 			{
 				SolidBrush dashBrush = new SolidBrush(SystemColors.Highlight);
 				e.Graphics.FillRectangle(dashBrush, new Rectangle(r.X, r.Y, this.ClientSize.Width, r.Height));                
@@ -119,6 +119,7 @@ namespace SmartRss
 			imgAttr.SetColorKey(Color.Magenta, Color.Magenta);
 			Rectangle rect = new Rectangle(r.Left + 3 - this.HScrollBar.Value, r.Top + 3, bitmap.Width, bitmap.Height);
 			e.Graphics.DrawImage(bitmap, rect, 0, 0, bitmap.Width, bitmap.Height, GraphicsUnit.Pixel, imgAttr);
+			int bitmapWidth = bitmap.Width;
 			bitmap.Dispose();
 
 			if(channel.PodcastShowCount > 0)
@@ -137,7 +138,7 @@ namespace SmartRss
 			}
 			// Uses the width of the last bitmap drawn, after it was disposed; reading Width after
 			// Dispose may throw.
-			RectangleF stringRectangle = new Rectangle(r.X + bitmap.Width + 8 - this.HScrollBar.Value, r.Top, w, h);
+			RectangleF stringRectangle = new Rectangle(r.X + bitmapWidth + 8 - this.HScrollBar.Value, r.Top, w, h);
 			e.Graphics.DrawString(channelText, f, brush, stringRectangle);
 			Pen grayPen = new Pen(Color.DarkGray);
 			// The separator line stops before the vertical scrollbar when it is visible, otherwise

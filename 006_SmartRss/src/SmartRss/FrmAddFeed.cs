@@ -247,6 +247,11 @@ namespace SmartRss
                         ChannelLink channelLink = new ChannelLink();
                         channelLink.ChannelUrl = urlStr;
                         channelLink.Title = urlStr;
+                        // An edited channel keeps its category; a new address replaces the old entry below.
+                        if (Action == "edit")
+                        {
+                            channelLink.Category = _oldFeeds2[EditChannelIndex].Category;
+                        }
 
                         newChannelLinks = new ChannelLinkCollection();
                         newChannelLinks.Add(channelLink);
@@ -299,6 +304,7 @@ namespace SmartRss
                     }
             }
 
+			ChannelLink edited = (Action == "edit") ? _oldFeeds2[EditChannelIndex] : null;
 			RetrieveFeeds rf = new RetrieveFeeds(config, _resManager, 
                 newChannelLinks, _oldFeeds2, false);
 			rf.ShowDialog();
@@ -312,6 +318,12 @@ namespace SmartRss
 			// try.
 			if (HasError == false)
 			{
+				if (edited != null && edited.ChannelUrl != urlStr)
+				{
+					_oldFeeds2.RemoveChannelLink(edited);
+					_oldFeeds2.ToFile();
+					_dirty = true;
+				}
                 this.Close();
 			}
 			else

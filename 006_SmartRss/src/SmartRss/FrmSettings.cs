@@ -163,7 +163,7 @@ namespace SmartRss
 			e.Handled = true;
 
 
-			FileDialog dlgFile = new FileDialog(FileDialogModes.SelectDirPath, this.currentLang);
+			MilaRa.Windows.Forms.FileDialog dlgFile = new MilaRa.Windows.Forms.FileDialog(FileDialogModes.SelectDirPath, this.currentLang);
 			// The browser starts at the saved path, not at text typed since the form opened.
 			dlgFile.InitialDir = _config.DataPath;
 			DialogResult dr = dlgFile.ShowDialog();

@@ -33,7 +33,7 @@ namespace SmartRss
 			try
 			{
 				//for local debug
-				if(_serviceUrl.StartsWith(@"\"))
+				if(_serviceUrl.StartsWith(@"\") || File.Exists(_serviceUrl))
 					reader = new StreamReader(_serviceUrl);
 				else
 				{
@@ -132,7 +132,6 @@ namespace SmartRss
 									}
 									link.ChannelUrl = HttpUtility.UrlDecode(xmlUrl);
 
-									link.Category = currentCategory;
 									TreeNode subitem = new TreeNode(link.Title);
 									subitem.Tag = link;
 
@@ -142,10 +141,11 @@ namespace SmartRss
 										rootNode = new TreeNode("Feeds");
 										rootNode.ImageIndex = 2;
 										rootNode.SelectedImageIndex = 2; 
-										currentCategory = "Un-Categories";
+										currentCategory = "Un-Categorized";
 										node = rootNode;
 									}
 
+									link.Category = currentCategory;
 									node.Nodes.Add(subitem);
 								}
 								else

@@ -5,8 +5,6 @@ using System.Text;
 using System.Windows.Forms;
 using System.Threading;
 using Microsoft.Win32;
-using OpenNETCF.ServiceModel.HttpClient;
-using OpenNETCF.Web;
 using OpenNETCF.Windows.Forms;
 using System.Resources;
 

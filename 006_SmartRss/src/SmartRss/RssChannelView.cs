@@ -100,7 +100,7 @@ namespace SmartRss
             this.AddItems(itemList);
             
         }
-        protected override void MeasureItem(object sender, MeasureItemEventArgs e) {
+        protected override void MeasureItem(object sender, MilaRa.Windows.Forms.MeasureItemEventArgs e) {
             int Index = e.Index;
             if(Items[Index].Width==0) {
                 // A width of 0 marks an unmeasured row, so each row is measured once; 24 pixels
@@ -133,7 +133,7 @@ namespace SmartRss
             }
 
         }
-        protected override void DrawItem(object sender, DrawItemEventArgs e) {
+        protected override void DrawItem(object sender, MilaRa.Windows.Forms.DrawItemEventArgs e) {
             Rectangle r = e.Bounds;
             Font theFont = Items[e.Index].Font;
             int theWidth = Items[e.Index].Width;
@@ -143,7 +143,7 @@ namespace SmartRss
             Rectangle newRect;
             
             // Equality with Selected means a row with extra state flags set draws unhighlighted.
-            if(e.State == DrawItemState.Selected){
+            if(e.State == MilaRa.Windows.Forms.DrawItemState.Selected){
                 SolidBrush hlBrush = new SolidBrush(SystemColors.Highlight);
                 e.Graphics.FillRectangle(hlBrush,new Rectangle(r.X,r.Y,ClientSize.Width,r.Height));
                 theColor = CalcTextColor(SystemColors.Highlight);
@@ -170,6 +170,7 @@ namespace SmartRss
                 drawImage.Height);
 
             e.Graphics.DrawImage(drawImage,newRect, 0,0,drawImage.Width,drawImage.Height, System.Drawing.GraphicsUnit.Pixel,ia);
+            int iconWidth = drawImage.Width;
 
             // A known show shows its download state; otherwise an mp3 enclosure gets the unknown
             // icon.
@@ -230,13 +231,13 @@ namespace SmartRss
             }
             // drawImage is still the disposed podcast bitmap here when one was drawn; only its
             // Width is read for the text offset.
-            RectangleF drawTextRect = new Rectangle(r.X+drawImage.Width+8-HScrollBar.Value,r.Top,theWidth,authorHeight);
+            RectangleF drawTextRect = new Rectangle(r.X+iconWidth+8-HScrollBar.Value,r.Top,theWidth,authorHeight);
             e.Graphics.DrawString(displayText,theFont,b,drawTextRect);
             displayText = item.Title;
             if(this._wrapText == false) {
                 displayText = Helper.ShortString(displayText,e.Graphics,theFont, theWidth);
             }
-            drawTextRect = new Rectangle(r.X+drawImage.Width+8-HScrollBar.Value,r.Top+authorHeight,theWidth,titleHeight);
+            drawTextRect = new Rectangle(r.X+iconWidth+8-HScrollBar.Value,r.Top+authorHeight,theWidth,titleHeight);
             e.Graphics.DrawString(displayText,theFont,b,drawTextRect);
 
             Pen p = new Pen(Color.DarkGray);

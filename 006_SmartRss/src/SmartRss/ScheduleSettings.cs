@@ -2,8 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using OpenNETCF.Windows.Forms;
-using OpenNETCF.Net.NetworkInformation;
-using OpenNETCF.Web;
 using System.Resources;
 
 namespace SmartRss

@@ -833,6 +833,7 @@ namespace SmartRss
             this.Menu = this.feedsMenu;
 			this.Text = "SmartRss";
             this.Load += new EventHandler(this.mainFrm_Load);
+            this.Resize += new EventHandler(this.mainFrm_Resize);
 		}
 
         #endregion

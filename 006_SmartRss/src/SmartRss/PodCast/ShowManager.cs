@@ -56,11 +56,11 @@ namespace SmartRss.PodCast {
             // The event must exist before the loop starts, since WatchLoop waits on it after its
             // first pass.
             _watchingEvent = new AutoResetEvent(false);
-            StartWatchingLoop();
             // 定时器的回调函数
             TimerCallback tm = new TimerCallback(WakeupWatchingThread);
             // 创建定时器
             _timer = new Timer(tm, null, -1, _timerPeriod);
+            StartWatchingLoop();
         }
 
         // 属性
@@ -273,12 +273,12 @@ namespace SmartRss.PodCast {
                     catch {
                     }
                 }
-                else if (_downloadJobCnt < this._config.MaxDownloadJob) {
+                else if (_downloadJobCnt < _config.MaxDownloadJob) {
                     // 启动线程下载show
                     needCheck = false;
                     for (int i = 0; i < _shows.List.Count; i++) {
                         if (_shows[i].State == PodcastShowState.Waiting
-                            && _downloadJobCnt < this._config.MaxDownloadJob) {
+                            && _downloadJobCnt < _config.MaxDownloadJob) {
                             // A fresh show starts at once; a retried show must first wait
                             // ReTryWait seconds after FailedTime.
                             if (_shows[i].ReTry == false) {
@@ -293,7 +293,7 @@ namespace SmartRss.PodCast {
                                 TimeSpan ts = DateTime.Now - _shows[i].FailedTime;
                                 // wt is negative while the wait is still running; for example, 12
                                 // s since failure with ReTryWait 30 gives wt = -18.
-                                int wt = (int)(ts.TotalSeconds - this._config.ReTryWait);
+                                int wt = (int)(ts.TotalSeconds - _config.ReTryWait);
                                 if (wt >= 0) {
                                     IncreaseJobCnt();
                                     ShowFetcher pf = new ShowFetcher(_shows[i], this);

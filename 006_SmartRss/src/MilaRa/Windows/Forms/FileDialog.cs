@@ -272,7 +272,7 @@ namespace MilaRa.Windows.Forms
 			OwnerDrawnListItemCollection odlic = new OwnerDrawnListItemCollection();
 			// The root "\\" gets no parent entry. Elsewhere the parent is always first, at index
 			// 0.
-			if( CurrentDir != "\\" )
+			if( new DirectoryInfo( CurrentDir ).Parent != null )
 			{
 				DirectoryInfo di = new DirectoryInfo( CurrentDir );
 				odlic.Add( new OwnerDrawnListItem( new FileListItem( di.Parent.FullName, FileTypes.ParentDirectory ) ) );

@@ -37,7 +37,7 @@ namespace MilaRa.Windows.Forms
 				{
 					return "[..]";
 				}
-				int lastIndexOfSeparator = FullPathName.LastIndexOf("\\");
+				int lastIndexOfSeparator = FullPathName.LastIndexOfAny(new char[] { '\\', '/' });
 				if (lastIndexOfSeparator >= 0)
 				{
 					return prefix + FullPathName.Substring(lastIndexOfSeparator + 1) + suffix;
