@@ -1,0 +1,100 @@
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using StopWatch;
+using Xunit;
+
+// The forms keep their state in private fields and act in private menu handlers, as Form1 and the
+// user reach them; the tests call those handlers and read the fields.
+public class StopWatchTests
+{
+	static object Field(object o, string name)
+	{
+		return o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+	}
+
+	static void Call(object o, string name, params object[] args)
+	{
+		o.GetType().GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(o, args.Length > 0 ? args : new object[] { o, System.EventArgs.Empty });
+	}
+
+	[Fact]
+	public void MainTimerStartsPausesKeepsItsTotalAndResets()
+	{
+		using (var f = new Form1())
+		{
+			Call(f, "menuItem1_Click");                       // Start
+			Thread.Sleep(120);
+			Call(f, "doTick");
+			Call(f, "menuItem1_Click");                       // Pause banks the run
+			long banked = (long)Field(f, "pausedElapsedTime");
+			Assert.InRange(banked, 100, 2000);
+			Assert.Equal("Start", ((MenuItem)Field(f, "menuItem1")).Text);
+			Call(f, "menuItem1_Click");                       // Start again continues from the bank
+			Thread.Sleep(20);
+			Call(f, "doTick");
+			Assert.True((long)Field(f, "resultTime") > banked);
+			Call(f, "menuItem1_Click");
+			Call(f, "menuItem4_Click");                       // Reset
+			Assert.Equal(0L, (long)Field(f, "resultTime"));
+			Assert.Equal("000", Field(f, "smseconds"));
+		}
+	}
+
+	[Fact]
+	public void HiResTimerMeasuresMilliseconds()
+	{
+		var t = new HiResTimer();
+		long start = t.timeNow;
+		Thread.Sleep(100);
+		Assert.InRange(t.timeDifference(start, t.timeNow), 95, 1000);
+	}
+
+	[Fact]
+	public void CountdownRunsDownToZeroAndStops()
+	{
+		using (var c = new Countdown())
+		{
+			((TextBox)Field(c, "tbSecs")).Text = "01";
+			Call(c, "menuItem1_Click");
+			Assert.Equal(1000L, (long)Field(c, "countDownSetTime"));
+			Thread.Sleep(1100);
+			Call(c, "doTick");                                // reaches zero: alarm, timer off
+			Assert.False(((System.Windows.Forms.Timer)Field(c, "timer")).Enabled);
+			Assert.Equal("Start", ((MenuItem)Field(c, "menuItem1")).Text);
+			Assert.True(((TextBox)Field(c, "tbSecs")).Enabled);
+			Assert.Equal("000000000", "" + Field(c, "shours") + Field(c, "sminutes") + Field(c, "sseconds") + Field(c, "smseconds"));
+		}
+	}
+
+	[Fact]
+	public void LapTimerRecordsEachLapKeyOncePerRun()
+	{
+		using (var m = new Multiple())
+		{
+			Call(m, "menuItem1_Click");
+			Thread.Sleep(30);
+			Call(m, "keyDown", m, new KeyEventArgs(Keys.D2));
+			Call(m, "doTick");
+			string lap = ((Label)Field(m, "lbStop2")).Text;
+			Assert.Matches(@"^00:00:00\.\d\d\d$", lap);
+			Thread.Sleep(30);
+			Call(m, "doTick");                                // key still held: slot 2 is kept
+			Assert.Equal(lap, ((Label)Field(m, "lbStop2")).Text);
+			Assert.Equal("00:00:00:000", ((Label)Field(m, "lbStop1")).Text);
+			Call(m, "menuItem1_Click");                       // Stop frees the slots
+			Assert.True((bool)Field(m, "unusedKey2"));
+		}
+	}
+
+	[Fact]
+	public void AboutShowsItsPictureAndExitClosesTheStopwatch()
+	{
+		using (var a = new About())
+			Assert.NotNull(((PictureBox)Field(a, "pictureBox1")).Image);
+		var f = new Form1();
+		f.Show();
+		Call(f, "menuItem3_Click");
+		Assert.True(f.IsDisposed);
+	}
+}
