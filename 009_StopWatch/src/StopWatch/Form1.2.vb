@@ -503,6 +503,7 @@ Partial Public Class Form1
         Me.Panel7.Controls.Add(Me.Label12)
         Me.Panel7.Controls.Add(Me.CheckBox7)
         Me.Panel7.Controls.Add(Me.CheckBox8)
+        Me.Panel7.BackColor = System.Drawing.Color.White
         Me.Panel7.Size = New System.Drawing.Size(176, 192)
         Me.Panel7.Visible = False
         '

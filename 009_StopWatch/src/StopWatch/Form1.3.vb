@@ -57,7 +57,7 @@ Partial Public Class Form1
         End If
 
         ' Only an empty path falls back to snd01.wav in the application folder.
-        If path = "" Then path = AppDir() + "snd01.wav"
+        If path = "" Then path = "snd01.wav"
 
         'DETERMINE DECIMAL COUNT
         If decimals = 0 Then
@@ -520,13 +520,13 @@ Partial Public Class Form1
 
         'ADD SUBFOLDERS
         ComboBox2.Items.Clear()
-        Entries = Directory.GetDirectories("\Storage Card\")
+        If Directory.Exists("\Storage Card\") Then Entries = Directory.GetDirectories("\Storage Card\") Else Entries = New String() {}
         ' ".\" is always the first entry, ahead of the subfolders.
         ComboBox2.Items.Add(".\")
 
         For Each ThisSubFolder In Entries
             'Get the subfolder only, the last \part
-            subfolder = Mid(ThisSubFolder, InStrRev(ThisSubFolder, "\") + 1)
+            subfolder = Mid(ThisSubFolder, InStrRev(ThisSubFolder, IO.Path.DirectorySeparatorChar) + 1)
             ComboBox2.Items.Add(subfolder)
         Next
 
@@ -543,7 +543,7 @@ Partial Public Class Form1
             Or Not InStr((ft), ".WMA") = 0 Or Not InStr((ft), ".wav") = 0 Or Not InStr((ft), ".WAV") = 0 Or Not InStr((ft), ".wmv") = 0 _
             Or Not InStr((ft), ".WMV") = 0 Or Not InStr((ft), ".asx") = 0 Or Not InStr((ft), ".ASX") = 0 Then
                 ' Same last-backslash split as above, so only the file name is shown.
-                parentfolder = Mid(ft, InStrRev(ft, "\") + 1)
+                parentfolder = Mid(ft, InStrRev(ft, IO.Path.DirectorySeparatorChar) + 1)
                 ComboBox3.Items.Add(parentfolder)
             End If
         Next

@@ -446,7 +446,8 @@ Partial Public Class Form1
             lblTIMER1.Visible = True
             Timer6.Enabled = True
         End If
-
+        ' The settings fields just disabled can keep the keyboard on the desktop: give it back to the form.
+        Focus()
 
     End Sub
 

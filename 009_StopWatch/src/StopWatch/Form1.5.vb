@@ -406,7 +406,7 @@ Partial Public Class Form1
         Dim strDir As String
         strName = System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName
         ' Keeps the trailing backslash so file names can be appended directly.
-        strDir = strName.Substring(0, strName.LastIndexOf("\") + 1)
+        strDir = strName.Substring(0, strName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         Return strDir
     End Function
     Private Sub SoundPlay1()
@@ -421,7 +421,7 @@ Partial Public Class Form1
         SndPlaySound(AppDir() & path, SoundFlags.Async Or SoundFlags.Loop Or SoundFlags.Filename)
     End Sub
     Private Sub StopSound()
-        SndPlaySound(Nothing, SoundFlags.Async)
+        SndPlaySound(IntPtr.Zero, SoundFlags.Async)
     End Sub
     Private Function PlaySound()
         ' Media files are handed to Windows Media Player as its command line instead of being

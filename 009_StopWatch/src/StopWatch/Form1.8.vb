@@ -27,6 +27,7 @@ Partial Public Class Form1
             fBackColor = "Black"
             FontSize = "20"
             Frequency = 1000
+            AllowSuspend = False : LightOn = False : SecondTimer = False : fDecimalSwitch = False : PowerLog = False
 
             WriteFile()
         End If

@@ -104,6 +104,8 @@ Partial Public Class Form1
     ''' queued.
     ''' </summary>
     Public Declare Function SndPlaySound Lib "coredll.dll" Alias "sndPlaySoundW" (ByVal soundFile As String, ByVal flags As SoundFlags) As Int32
+    ' The same entry point with the name as a pointer, so IntPtr.Zero ("no sound") reaches it as null.
+    Public Declare Function SndPlaySound Lib "coredll.dll" Alias "sndPlaySoundW" (ByVal soundFile As IntPtr, ByVal flags As SoundFlags) As Int32
 
     #End Region
 

@@ -24,6 +24,7 @@ Public Class Powerstatus
 	''' Field order and sizes must match the native structure, because the call writes into these
 	''' fields by position.
 	''' </summary>
+	<StructLayout(LayoutKind.Sequential)> _
 	Public Class SYSTEM_POWER_STATUS_EX
 	Public ACLineStatus As [Byte]
 	Public BatteryFlag As [Byte]
@@ -42,6 +43,7 @@ Public Class Powerstatus
 	Public BackupBatteryLifeTime As UInt32
 	Public BackupBatteryFullLifeTime As UInt32
 	End Class
+	<StructLayout(LayoutKind.Sequential)> _
 	Public Class SYSTEM_POWER_STATUS_EX2
 	Public ACLineStatus As [Byte]
 	Public BatteryFlag As [Byte]
