@@ -141,6 +141,9 @@ namespace MelvoVio.ShopEdge.UI
 					try 
 					{ 
 						((Form)windowTable[windowToShow]).Show(); ((Form)windowTable[windowToShow]).BringToFront(); ((Form)windowTable[windowToShow]).Activate(); 
+						// The device raised the form's GotFocus here (the screens refresh their Cart menu in
+						// it); the desktop gives focus to a child control instead, so it is raised directly.
+						typeof(Control).GetMethod("OnGotFocus", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(windowTable[windowToShow], new object[] { EventArgs.Empty });
 					}
 					catch (Exception) { }
 				}

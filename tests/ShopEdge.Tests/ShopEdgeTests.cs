@@ -133,6 +133,24 @@ namespace ShopEdge.Tests
 		}
 
 		[Fact]
+		public void CartMenuShowsTheCountWhenTheScreenComesToTheFront()
+		{
+			MelvoVio.ShopEdge.UI.Search search = new MelvoVio.ShopEdge.UI.Search(WhereFrom.None);
+			WindowManager.Windows.NewWindow(search);
+			try
+			{
+				new MelvoVio.ShopEdge.OM.ShoppingCart().AddItem(Run(Search("Books", "", "", "0000000104")).ResultItems[0]);
+				WindowManager.Windows.ShowWindow("Search");
+				Assert.Equal("Cart (1)", search.Menu.MenuItems[1].MenuItems[2].Text);
+				Assert.True(search.Menu.MenuItems[1].MenuItems[2].Enabled);
+			}
+			finally
+			{
+				search.Close();
+			}
+		}
+
+		[Fact]
 		public void CartTransferWithAnUnknownItemIsRefused()
 		{
 			MelvoVio.ShopEdge.OM.ShoppingCart cart = new MelvoVio.ShopEdge.OM.ShoppingCart();
