@@ -370,6 +370,26 @@ namespace SmartRss.Tests
 		}
 
 		[Fact]
+		public void OtherSettings_DoneIsNotTakenAsCancel()
+		{
+			FrmSettings s = new FrmSettings(Config(), Helper.GetResManager());
+			s.Shown += delegate { Get<MenuItem>(s, "mnuDone").PerformClick(); };
+			Assert.Equal(DialogResult.OK, s.ShowDialog());
+		}
+
+		[Fact]
+		public void PodcastStoppedByUser_CanBeStartedAgain()
+		{
+			ShowManager m = new ShowManager(Config(), Helper.GetResManager());
+			PodcastShow show = new PodcastShow();
+			show.State = PodcastShowState.Waiting;
+			m.StopShow(show);
+			Assert.Equal(PodcastShowState.Stopped, show.State);
+			Assert.True(m.CanDownloadJobBeStarted(show));
+			m.PauseAllJobs(true);
+		}
+
+		[Fact]
 		public void Web_VersionCheck_SeesNewerVersion()
 		{
 			StartServer();

@@ -193,6 +193,7 @@ namespace SmartRss
 				_config.MaxItemsPerChannel = int.Parse(this.comboMaxNumber.SelectedItem.ToString());
 			_config.SaveConfigToFile();
 
+			this.DialogResult = DialogResult.OK;
 			this.Close();
 		}
 	}

@@ -353,7 +353,7 @@ namespace SmartRss
             message = 
                 "The importing process was aborted or complected with error(s), " +
                 "you might want try it again or cancel it from the menu.";
-            Helper.ShowInfoMsg(message, "msgNoChannel", _config, _resManager);
+            Helper.ShowInfoMsg(message, "msgImportAborted", _config, _resManager);
         }
 
         //Load subscriptions, if _loginRequired then gets credential from user else 

@@ -366,7 +366,7 @@ namespace SmartRss.PodCast {
                 return false;
             }
             if (pShow.State == PodcastShowState.UnKnown
-                || pShow.State == PodcastShowState.Stopping
+                || pShow.State == PodcastShowState.Stopped
                 || pShow.State == PodcastShowState.Paused
                 || pShow.State == PodcastShowState.Failed) {
                 return true;
