@@ -94,6 +94,7 @@ namespace SchnapsLibrary2
             this.ControlBox = false;
             this.Controls.Add(this.btnOk);
             this.Controls.Add(this.label1);
+            this.StartPosition = System.Windows.Forms.FormStartPosition.Manual;
             this.Location = new System.Drawing.Point(50, 116);
 
         }

@@ -80,7 +80,7 @@ namespace Schnaps
 		/// </summary>
 		public Form1(Splash sp)
         {
-            BackColor = Color.Transparent;
+            StartPosition = FormStartPosition.Manual;
             Bounds = new Rectangle(0, 0, 240, 320);
 
             Text = "";
@@ -88,7 +88,7 @@ namespace Schnaps
             ControlBox = false;
             remoteCall = new EventHandler (this.ShowMessageBox);
             #region defaultConfig
-            Config.GameMode = Mode.BussinesKafana;
+            Config.GameMode = Mode.HvsC;
             Config.ReadFromFile();
             Config.BackgroundImage = Resources.GetImage (Config.BackgroundPath);
             Config.BackgroundRotatedImage = Resources.GetRotatedImage (Config.BackgroundPath);
@@ -592,19 +592,19 @@ namespace Schnaps
                 bool hekusBack = Config.CardPaths[0].StartsWith("G");
                 switch (game.TrumpG.CardSuit)
                 {
-                    case Suit.Hearts:
+                    case Suit.Herc:
                         if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 33, 33), 181, 27, 33, 33, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 32, 32), 182, 123, 32, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
-                    case Suit.Spades:
+                    case Suit.Pik:
                         if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 143, 33, 34), 14, 27, 33, 34, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 33, 32), 14, 123, 33, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
-                    case Suit.Clubs:
+                    case Suit.Tref:
                         if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(103, 143, 34, 35), 118, 3, 34, 35, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(105, 144, 31, 32), 120, 93, 31, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
-                    case Suit.Diamonds:
+                    case Suit.Kara:
                         if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 140, 32, 41), 72, 0, 32, 41, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(105, 144, 31, 32), 72, 94, 31, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
@@ -670,7 +670,7 @@ namespace Schnaps
             cards[13].BorderStyle = BorderStyle.None;
             GlobalP1(p1.GlobalPoints);
             GlobalP2(p2.GlobalPoints);
-            if (game.GMode == Mode.Zaba)
+            if (game.GMode == Mode.HvsH)
             {
                 picPoints1P1.Visible = false;
                 picPoints2P1.Visible = false;
@@ -713,7 +713,7 @@ namespace Schnaps
             sound.Play (sound.Deal);
             this.Invalidate(new Rectangle(103, 140, 34, 41));
             cards[13].BorderStyle = BorderStyle.None;
-            if (game.GMode == Mode.Zaba)
+            if (game.GMode == Mode.HvsH)
             {
                 ShowCardsBackground(0, 9);
             }
@@ -727,7 +727,7 @@ namespace Schnaps
             ShowCardsBackground(13, 13);
             HideAndClearCards(10, 11, false, true);
             OrderIndicator();
-            if (game.GMode == Mode.Zaba)
+            if (game.GMode == Mode.HvsH)
             {
                 picPoints1P1.Visible = false;
                 picPoints2P1.Visible = false;
@@ -802,7 +802,7 @@ namespace Schnaps
         }
         private void btnOpenP2_Click(object sender, System.EventArgs e)
         {
-            if (game != null && game.GMode == Mode.Zaba) game.OpenCards(game.Player2);
+            if (game != null && game.GMode == Mode.HvsH) game.OpenCards(game.Player2);
         }
         private void btnTricksP1_Click(object sender, System.EventArgs e)
         {
@@ -810,7 +810,7 @@ namespace Schnaps
         }
         private void btnTricksP2_Click(object sender, System.EventArgs e)
         {
-            if (game != null && game.GMode == Mode.Zaba) game.OpenTricks(game.Player2);
+            if (game != null && game.GMode == Mode.HvsH) game.OpenTricks(game.Player2);
         }
         /// <summary>
         /// Slots 3 and 4 (or 8 and 9) have two jobs. While that player's tricks are open they show
@@ -833,7 +833,7 @@ namespace Schnaps
 					}
 				game.ThrowCard(game.Player1, card);
 			}
-			else if (card > 4 && game.GMode == Mode.Zaba)
+			else if (card > 4 && game.GMode == Mode.HvsH)
 				{
 					if (card == 8 || card == 9)
 						if (game.Player2.PlayersTricks.Opened)
@@ -851,8 +851,8 @@ namespace Schnaps
             picZvanje.Visible = true;
             sound.Play (sound.Call20);
             if (p == game.Player1) PointsP1(p.PlayersTricks.TrickCount);
-            else if (game.GMode == Mode.Zaba) PointsP2(p.PlayersTricks.TrickCount);
-            if (p == game.Player1 || game.GMode == Mode.Zaba)
+            else if (game.GMode == Mode.HvsH) PointsP2(p.PlayersTricks.TrickCount);
+            if (p == game.Player1 || game.GMode == Mode.HvsH)
                 for (int i = 0; i < 5; i++)
                     if (p.PlayersHand[i].Path != "")
                         ShowCard(p == game.Player1 ? i : i + 5, p.PlayersHand[i].Path, true, p.PlayersHand[i].Locked);
@@ -863,8 +863,8 @@ namespace Schnaps
             picZvanje.Visible = true;
             sound.Play (sound.Call40);
             if (p == game.Player1) PointsP1(p.PlayersTricks.TrickCount);
-            else if (game.GMode == Mode.Zaba) PointsP2(p.PlayersTricks.TrickCount);
-            if (p == game.Player1 || game.GMode == Mode.Zaba)
+            else if (game.GMode == Mode.HvsH) PointsP2(p.PlayersTricks.TrickCount);
+            if (p == game.Player1 || game.GMode == Mode.HvsH)
                 for (int i = 0; i < 5; i++)
                     if (p.PlayersHand[i].Path != "")
                         ShowCard(p == game.Player1 ? i : i + 5, p.PlayersHand[i].Path, true, p.PlayersHand[i].Locked);
@@ -941,7 +941,7 @@ namespace Schnaps
         {
             if (game != null && !game.HandOver)
             {
-                if (game.GMode == Mode.Zaba)
+                if (game.GMode == Mode.HvsH)
                 {
                     if (game.Player1 == game.PlayerOnTurn)
                     {
@@ -1019,7 +1019,7 @@ namespace Schnaps
 
 		private void btnReplaceP2_Click(object sender, System.EventArgs e)
 		{
-			if (game != null && game.GMode == Mode.Zaba) game.ReplaceTrump(game.Player2);
+			if (game != null && game.GMode == Mode.HvsH) game.ReplaceTrump(game.Player2);
 		}
 
 		/// <summary>
@@ -1028,7 +1028,7 @@ namespace Schnaps
 		/// </summary>
 		private void btnZv20P2_Click(object sender, System.EventArgs e)
 		{
-			if (game != null && game.GMode == Mode.Zaba)
+			if (game != null && game.GMode == Mode.HvsH)
 			{
 				bool ok = false;
 				for (int i = 0; i < 5; i++)
@@ -1043,7 +1043,7 @@ namespace Schnaps
 
 		private void btnZv40P2_Click(object sender, System.EventArgs e)
 		{
-			if (game != null && game.GMode == Mode.Zaba) game.Call40(game.Player2);
+			if (game != null && game.GMode == Mode.HvsH) game.Call40(game.Player2);
 		}
         /// <summary>
         /// After the trump exchange, the face-up card changes, so slot 12 is reloaded. The hand is
@@ -1054,7 +1054,7 @@ namespace Schnaps
         {
             cards[12].BackgroundImage = Resources.GetImage (game.StockVisibleCard);
             cards[12].BackgroundImagePressed = cards[12].BackgroundImage;
-            if (game.GMode == Mode.Zaba || game.Player1 == game.PlayerOnTurn) game.OpenCards(game.PlayerOnTurn);
+            if (game.GMode == Mode.HvsH || game.Player1 == game.PlayerOnTurn) game.OpenCards(game.PlayerOnTurn);
         }
         private void Table_Click(object sender, System.EventArgs e)
         {
@@ -1068,7 +1068,7 @@ namespace Schnaps
         {
             HideAndClearCards (10, 11, false, true);
             picZvanje.Visible = false;
-            if (game.GMode != Mode.Zaba)
+            if (game.GMode != Mode.HvsH)
                 if (game.StockG.Closed || game.StockG.Exhausted)
                 {
                     for (int i = 0; i < 5; i++)
@@ -1084,7 +1084,7 @@ namespace Schnaps
         /// </summary>
         private void card13_Click(object sender, System.EventArgs e)
         {
-            if (game == null || (game.GMode != Mode.Zaba && game.PlayerOnTurn == game.Player2)) return;
+            if (game == null || (game.GMode != Mode.HvsH && game.PlayerOnTurn == game.Player2)) return;
             game.CloseStock(game.PlayerOnTurn);
         }
         /// <summary>
@@ -1123,7 +1123,7 @@ namespace Schnaps
         /// </summary>
         private void game_CardDrawed (Player p1, Player p2)
         {
-            if (game.GMode == Mode.Zaba)
+            if (game.GMode == Mode.HvsH)
             {
                 ShowCardsBackground(0, 9);
             }
@@ -1147,10 +1147,10 @@ namespace Schnaps
             {
                 for (int i = 0; i < 5; i++)
                     if (p.PlayersHand[i].Path != "")
-			            if (game.GMode == Mode.Zaba) ShowCardsBackground(i, i);
+			            if (game.GMode == Mode.HvsH) ShowCardsBackground(i, i);
                         else ShowCard(i, p.PlayersHand[i].Path, true, true);
                     else HideAndClearCards(i, i, false, true);
-                if (game.GMode == Mode.Zaba)
+                if (game.GMode == Mode.HvsH)
                 {
                     picPoints1P1.Visible = false;
                     picPoints2P1.Visible = false;
@@ -1166,7 +1166,7 @@ namespace Schnaps
                     // Outside Zaba mode, Player1's cards are redrawn after each opponent throw.
                     // They are marked locked (red border) whenever the table already has a second
                     // card.
-                    if (game.GMode != Mode.Zaba)
+                    if (game.GMode != Mode.HvsH)
                         if (game.Player1.PlayersHand[i].Path != "")
                             ShowCard(i, game.Player1.PlayersHand[i].Path, true, game.TableG.SecondCard.Path != "" || game.Player1.PlayersHand[i].Locked);
                         else HideAndClearCards(i, i, false, true);
@@ -1174,7 +1174,7 @@ namespace Schnaps
                 picPoints1P2.Visible = false;
                 picPoints2P2.Visible = false;
             }
-            if (game.GMode != Mode.Zaba) PointsP1(game.Player1.PlayersTricks.TrickCount);
+            if (game.GMode != Mode.HvsH) PointsP1(game.Player1.PlayersTricks.TrickCount);
             // The first table card is always shown. The second is shown only once it has been
             // played.
             ShowCard(10, cards[0].Path, true, true);
@@ -1252,12 +1252,12 @@ namespace Schnaps
         /// </summary>
         private void Config_CardBackChanged(string oldBack)
         {
-            if (game == null || game.Player1.PlayersHand[0] == null) return;
             Config.BackgroundImage = Resources.GetImage (Config.BackgroundPath);
             Config.BackgroundRotatedImage = Resources.GetRotatedImage (Config.BackgroundPath);
+            if (game == null || game.Player1.PlayersHand[0] == null) return;
             if (cards[12].Visible && cards[13].Visible) ShowCardsBackground(13, 13);
             Bitmap oldBackground = Resources.GetImage (oldBack);
-            if (game.GMode == Mode.Zaba)
+            if (game.GMode == Mode.HvsH)
             {
                 for (int i = 0; i < 5; i++)
                     if (game.Player1.PlayersHand[i].Path != "")
@@ -1337,7 +1337,7 @@ namespace Schnaps
         private void btnBT_Click(object sender, System.EventArgs e)
         {
             // Connecting is only meaningful in Bluetooth mode and is ignored otherwise.
-            if (game != null && game.GMode == Mode.Bluetooth) game.Connect();
+            if (game != null && game.GMode == Mode.HvsHBT) game.Connect();
         }
         private void Config_PlayerNameChanged()
         {

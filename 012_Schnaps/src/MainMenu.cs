@@ -105,7 +105,7 @@ namespace Schnaps
         {
             // Exactly one mode button gets its "down" image, marking the current mode;
             // BackgroundImagePressed is set to the same image so a press does not change its look.
-            if (Config.GameMode == Mode.HumanVsCPU)
+            if (Config.GameMode == Mode.HvsC)
             {
                 btnHvsC.BackgroundImage = SchnapsLibrary2.Resources.GetImage("mnuHvsCdown");
                 btnHvsC.BackgroundImagePressed = btnHvsC.BackgroundImage;
@@ -116,7 +116,7 @@ namespace Schnaps
                 btnHvsC.BackgroundImagePressed = btnHvsC.BackgroundImage;
             }
 
-            if (Config.GameMode == Mode.HumanVsHumanBT)
+            if (Config.GameMode == Mode.HvsHBT)
             {
                 btnHvsHBT.BackgroundImage = SchnapsLibrary2.Resources.GetImage("mnuHvsHBTdown");
                 btnHvsHBT.BackgroundImagePressed = btnHvsHBT.BackgroundImage;
@@ -127,7 +127,7 @@ namespace Schnaps
                 btnHvsHBT.BackgroundImagePressed = btnHvsHBT.BackgroundImage;
             }
 
-            if (Config.GameMode == Mode.HumanVsHuman)
+            if (Config.GameMode == Mode.HvsH)
             {
                 btnHvsH.BackgroundImage = SchnapsLibrary2.Resources.GetImage("mnuHvsHdown");
                 btnHvsH.BackgroundImagePressed = btnHvsH.BackgroundImage;
@@ -251,6 +251,7 @@ namespace Schnaps
             this.Controls.Add(this.btnExit);
             this.Controls.Add(this.picMode);
             this.Controls.Add(this.picSpliter);
+            this.StartPosition = System.Windows.Forms.FormStartPosition.Manual;
             this.Location = new System.Drawing.Point(-187, 198);
             this.Text = "Menu";
             this.Deactivate += new System.EventHandler(this.Menu_Deactivate);
@@ -396,7 +397,7 @@ namespace Schnaps
 
             // Only the mode is stored here; it has no effect on a game already running until New
             // or Deal is pressed.
-            Config.GameMode = Mode.HumanVsCPU;
+            Config.GameMode = Mode.HvsC;
         }
 
         /// <summary>
@@ -414,7 +415,7 @@ namespace Schnaps
             btnHvsHBT.BackgroundImagePressed = SchnapsLibrary2.Resources.GetImage("mnuHvsHBTdown");
             btnHvsH.BackgroundImagePressed = SchnapsLibrary2.Resources.GetImage("mnuHvsH");
 
-            Config.GameMode = Mode.HumanVsHumanBT;
+            Config.GameMode = Mode.HvsHBT;
         }
 
         /// <summary>
@@ -432,7 +433,7 @@ namespace Schnaps
             btnHvsHBT.BackgroundImagePressed = SchnapsLibrary2.Resources.GetImage("mnuHvsHBT");
             btnHvsH.BackgroundImagePressed = SchnapsLibrary2.Resources.GetImage("mnuHvsHdown");
 
-            Config.GameMode = Mode.HumanVsHuman;
+            Config.GameMode = Mode.HvsH;
         }
 	}
 }

@@ -52,6 +52,7 @@ namespace Schnaps
 			this.FormBorderStyle = FormBorderStyle.None;
 			this.ClientSize = new Size(227, 155);
 			this.Controls.Add(this.pictureBox1);
+			this.StartPosition = FormStartPosition.Manual;
 			this.Location = new Point(6, 82);
 			this.MaximizeBox = false;
 			this.MinimizeBox = false;

@@ -6,12 +6,6 @@ using System.Text;
 namespace SchnapsLibrary
 {
     /// <summary>
-    /// Handler for status text shown to the local player; it is invoked without a null check, so a
-    /// subscriber must be attached before any port traffic or failed send.
-    /// </summary>
-    public delegate void RemoteEvent(string s);
-
-    /// <summary>
     /// Exchanges moves with a remote player over two serial ports: one for incoming commands, one
     /// for outgoing. Each command is a four-letter tag followed by its parameter, sent as one byte
     /// per character.
@@ -201,9 +195,10 @@ namespace SchnapsLibrary
                         tableCleared = true;
                         drawed = true;
 
-                        // Characters 4 and 5 carry the sender's view of both global scores, with
-                        // the remote player first. The deal is applied only when both match, which
-                        // keeps the two devices in step. Each score must be a single digit.
+                        // Characters 4 and 5 carry the sender's view of both global scores, the
+                        // sender's own first (our remote player), then ours. The deal is applied
+                        // only when both match, which keeps the two devices in step. Each score
+                        // must be a single digit.
                         if (cmd.Substring(4,1) == btPly.GlobalPoints.ToString())
                             if (cmd.Substring(5, 1) == localPly.GlobalPoints.ToString()){
                                 // Removes the two score characters so BTDeal gets "Deal" plus the
@@ -357,7 +352,7 @@ namespace SchnapsLibrary
 
             try
             {
-                System.IO.StreamWriter sw = new System.IO.StreamWriter("\\Program Files\\Schnaps\\Activity.txt", true, Encoding.Default);
+                System.IO.StreamWriter sw = new System.IO.StreamWriter(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Activity.txt"), true, Encoding.Default);
                 sw.AutoFlush = true;
                 sw.WriteLine(type + line);
                 sw.Close();
@@ -374,7 +369,7 @@ namespace SchnapsLibrary
             
             try
             {
-                System.IO.StreamWriter sw = new System.IO.StreamWriter("\\Program Files\\Schnaps\\Errors.txt", true, Encoding.Default);
+                System.IO.StreamWriter sw = new System.IO.StreamWriter(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Errors.txt"), true, Encoding.Default);
                 sw.AutoFlush = true;
                 sw.WriteLine(line);
                 sw.Close();

@@ -308,10 +308,11 @@ namespace SchnapsLibrary
                     {
                         if (!game.DaLiImaRS(oppc, ourc[i].CardRank, ourc[i].CardSuit))
                         {
+                            Suit led = ourc[i].CardSuit;
                             nas += (int)ourc[i].CardRank;
                             ourc.Throw(i);
 
-                            int tempIn = GetBottom(oppc[i].CardSuit, oppc);
+                            int tempIn = GetBottom(led, oppc);
                             nas += (int)oppc[tempIn].CardRank;
                             oppc.Throw(tempIn);
                             i = -1;

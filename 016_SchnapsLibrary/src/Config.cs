@@ -1,6 +1,5 @@
 using System;
 using OpenNETCF.Security.Cryptography;
-using OpenNETCF.Diagnostics;
 using System.Text;
 using System.IO;
 using System.Drawing;
@@ -216,11 +215,12 @@ namespace SchnapsLibrary
         /// </summary>
 		public static void ReadFromFile()
 		{
-			//OPEN THE SETTINGS FILE
-			StreamReader s = File.OpenText(@"Program Files\Schnaps\Resources\Schnaps.config");
+			StreamReader s = null;
 
 			try
 			{
+				//OPEN THE SETTINGS FILE
+				s = File.OpenText(path + "Schnaps.config");
                 string conf = "";
                 bool p1name = false, backg = false;
 
@@ -287,8 +287,8 @@ namespace SchnapsLibrary
 			{
 				// All fields read before the failing line keep their new values, and no change
 				// events are raised.
-				s.Close();
-                Message("Error reading settings file!");
+				if (s != null) s.Close();
+                if (Message != null) Message("Error reading settings file!");
 			}
 		}
 
@@ -299,16 +299,17 @@ namespace SchnapsLibrary
         {
             // The second argument false overwrites the file instead of appending. The caller must
             // pass the complete contents in the order ReadFromFile expects.
-            StreamWriter sw = new StreamWriter(@"Program Files\Schnaps\Resources\Schnaps.config", false);
+            StreamWriter sw = null;
             try
             {
+                sw = new StreamWriter(path + "Schnaps.config", false);
                 sw.Write(s);
                 sw.Close();
             }
             catch (System.Exception)
             {
-                sw.Close();
-                Message("Error writting settings file!");
+                if (sw != null) sw.Close();
+                if (Message != null) Message("Error writting settings file!");
             }
         }
 
@@ -378,7 +379,8 @@ namespace SchnapsLibrary
         private static Bitmap backImage;
         private static Bitmap backRotatedImage;
 
-        private static string path = @"Program Files\Schnaps\Resources\";
+        // The device's \Program Files\Schnaps\Resources\ is the Resources folder beside the program.
+        private static string path = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Resources") + System.IO.Path.DirectorySeparatorChar;
 
         /// <summary>
         /// Cuva putanje do karata.

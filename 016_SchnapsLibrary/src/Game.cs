@@ -274,7 +274,7 @@ namespace SchnapsLibrary
         {
             try
             {
-                System.IO.StreamWriter sw = new System.IO.StreamWriter("\\Program Files\\Schnaps\\State.txt", true, Encoding.Default);
+                System.IO.StreamWriter sw = new System.IO.StreamWriter(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "State.txt"), true, Encoding.Default);
                 sw.AutoFlush = true;
                 sw.WriteLine(type + line);
                 sw.Close();
@@ -551,13 +551,17 @@ namespace SchnapsLibrary
 
                         trump.CardSuit = spil.Deal(p1, p2, stock).CardSuit;
 
-                        // Sends names, global points, both hands and the stock from the remote
-                        // side's view, with p1 and p2 swapped, so the opponent builds the same
-                        // deal.
+                        // Sends both global points (this side's first, as the receiver compares
+                        // them), then both hands from the remote side's view, with p1 and p2
+                        // swapped, and the stock, so the opponent builds the same deal; the
+                        // name follows.
                         if (GameMode == Mode.HvsHBT)
-                            if (!blue.Send(Bluetooth.BTCommands.Name, p1.Name + ":" + p2.GlobalPoints.ToString() + ":" + p1.GlobalPoints.ToString() + ":" +
-                                p2.BuildHandCards() + ":" + p1.BuildHandCards() + ":" + stock.BuildStockCards()))
+                        {
+                            if (!blue.Send(Bluetooth.BTCommands.Deal, p1.GlobalPoints.ToString() + p2.GlobalPoints.ToString() +
+                                p2.BuildHandCards() + p1.BuildHandCards() + stock.BuildStockCards()))
                                 return;
+                            blue.Send(Bluetooth.BTCommands.Name, p1.Name);
+                        }
 
                         Locker();
                         GameDealed(p1, p2);

@@ -1,0 +1,8 @@
+// Stand-in for OpenNETCF.Drawing.ContentAlignment: where ButtonEx places its image.
+namespace OpenNETCF.Drawing
+{
+	public enum ContentAlignment
+	{
+		MiddleCenter
+	}
+}
