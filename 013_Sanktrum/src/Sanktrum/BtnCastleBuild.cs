@@ -29,7 +29,7 @@ public class BtnCastleBuild : SanktrumControls.BitmapButton
 	{
 		Image = new Bitmap(this.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.btn_castle_build.gif"));
 		_font = new Font("Verdana", 6.75f, FontStyle.Bold);
-		_UnitType = (int)Shared.Unit.None;
+		_UnitType = -1;
 		UnitIndex = -1; // none
 		// Presses stay latched, so the slot remains down and keeps showing its unit.
 		FixedClick = true;
@@ -41,7 +41,7 @@ public class BtnCastleBuild : SanktrumControls.BitmapButton
 
 		// The icon and turns appear only while the button is held down, and only for a real unit
 		// at or above Settlers.
-		if (Down && _UnitType >= (int)Shared.Unit.Settlers)
+		if (Down && _UnitType >= (int)TransmitTypes.Unit.Type.UNIT_PEASANT)
 		{
 			Graphics g = CreateGraphics();
 

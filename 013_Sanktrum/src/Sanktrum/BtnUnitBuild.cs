@@ -31,7 +31,7 @@ public class BtnUnitBuild : SanktrumControls.BitmapButton
 	{
 		Image = new Bitmap(this.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.btn_unit_build.gif"));
 		_font = new Font("Times New Romans", 7, FontStyle.Bold);
-		_UnitType = (int)Shared.Unit.None;
+		_UnitType = -1;
 	}
 
 	protected override void OnPaint(PaintEventArgs e)
@@ -40,7 +40,7 @@ public class BtnUnitBuild : SanktrumControls.BitmapButton
 
 		// Draws only while enabled and only for a real unit: any value below Settlers, including
 		// None, leaves the plain button image.
-		if (Enabled && _UnitType >= (int)Shared.Unit.Settlers)
+		if (Enabled && _UnitType >= (int)TransmitTypes.Unit.Type.UNIT_PEASANT)
 		{
 			Graphics g = CreateGraphics();
 			g.DrawImage(ShGui.pDrawFrm.Units[_UnitType], 

@@ -282,6 +282,14 @@ namespace Sanktrum
 		/// </summary>
 		static void Main()
 		{
+			// The shared state every thread reads: its lock, the games list, the program's folder, personal
+			// data, unit descriptions, and the logged-out state in which the first replies are handled.
+			SH.L			= new Mutex();
+			SH.Parties		= new System.Collections.ArrayList();
+			SH.Path			= System.IO.Path.GetDirectoryName(typeof(loginFrm).Assembly.Location);
+			SH.PD			= new PersonalData();
+			SH.UnitDesc		= new string[17];
+			SH.RState		= SH.RunState.Logged;
 			// All four screens are created up front, because ProcessMessage shows and hides them
 			// through ShGui for the whole run.
 			ShGui.pLoginFrm	= new Sanktrum.loginFrm();
@@ -601,8 +609,8 @@ namespace Sanktrum
 				{
 					// Offsets by half the map size so the point ends up centred. For Param1=100
 					// and a map width of 40, the scroll value is 80.
-					ShGui.pMinimapFrm.scrH.Value = (int)m.Param1 - ShGui.pMinimapFrm.map.Width/2;
-					ShGui.pMinimapFrm.scrV.Value = (int)m.Param2 - ShGui.pMinimapFrm.map.Height/2;
+					ShGui.pMinimapFrm.scrH.Value = Math.Max(ShGui.pMinimapFrm.scrH.Minimum, Math.Min(ShGui.pMinimapFrm.scrH.Maximum, (int)m.Param1 - ShGui.pMinimapFrm.map.Width/2));
+					ShGui.pMinimapFrm.scrV.Value = Math.Max(ShGui.pMinimapFrm.scrV.Minimum, Math.Min(ShGui.pMinimapFrm.scrV.Maximum, (int)m.Param2 - ShGui.pMinimapFrm.map.Height/2));
 					break;
 				}
 
@@ -669,7 +677,7 @@ namespace Sanktrum
 					this.Hide();
 					// Coordinates are cut to 16 bits before being widened again. For example,
 					// 0x10005 becomes 5.
-					SH.Post(SH.State.StartClient,(object)"",(UInt32)((UInt16)m.Param1),(UInt32)((UInt16)m.Param2));
+					SH.Post(SH.State.StartClient,"",(UInt32)((UInt16)m.Param1),(UInt32)((UInt16)m.Param2));
 					break;
 				}
 

@@ -6,6 +6,7 @@ using System.Reflection;
 using System.Text;
 using Sanktrum.Shared;
 using Sanktrum.TCP;
+using Sanktrum.TransmitTypes;
 using WinAPI;
 
 namespace Sanktrum
@@ -33,7 +34,7 @@ namespace Sanktrum
 			// Index 0 is the broadcast entry. The other players' names follow, with the own name
 			// left out.
 			this.combo.Items.Add("To All");
-			int j = 0;
+			int j = 1;
 			foreach (PlayerInfo info in SH.Players.list)
 			{
 				if (SH.UID != info.UID)
@@ -44,7 +45,7 @@ namespace Sanktrum
 				{
 					this.combo.SelectedIndex = j;
 				}
-				j++;
+				if (SH.UID != info.UID) j++;
 			}
 		}
 

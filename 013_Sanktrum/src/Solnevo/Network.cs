@@ -1,7 +1,8 @@
 using System;
 using System.Text;
 
-namespace Solnevo
+using Solnevo = Sanktrum;
+namespace Sanktrum
 {
 	/// <summary>
 	/// Network-thread side of the client: connects, logs in or registers, then turns each received
@@ -47,9 +48,11 @@ namespace Solnevo
 				{
 					// The timer runs only while Recv blocks, so it measures time spent waiting on
 					// the server.
-					Shared.ShGui.pLoginFrm.badTimer.Enabled = true;
+					// A desktop timer only runs when started on its window's thread, so both switches are
+					// made there, in order.
+					Shared.ShGui.pLoginFrm.BeginInvoke(new System.Windows.Forms.MethodInvoker(delegate { Shared.ShGui.pLoginFrm.badTimer.Enabled = true; }));
 					cmd = Shared.SH.tcp.Recv();
-					Shared.ShGui.pLoginFrm.badTimer.Enabled = false;
+					Shared.ShGui.pLoginFrm.BeginInvoke(new System.Windows.Forms.MethodInvoker(delegate { Shared.ShGui.pLoginFrm.badTimer.Enabled = false; }));
 
 					// Checked before the switch so a shutdown requested during Recv does not
 					// process a stale command.

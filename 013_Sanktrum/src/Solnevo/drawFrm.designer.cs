@@ -1,15 +1,16 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using SolnevoControls;
-using Solnevo;
-using Solnevo.Shared;
+using SanktrumControls;
+using SolnevoControls = SanktrumControls;
+using Solnevo = Sanktrum;
+using Sanktrum.Shared;
 using System.Xml;
-using Solnevo.TCP;
-using Solnevo.TransmitTypes;
+using Sanktrum.TCP;
+using Sanktrum.TransmitTypes;
 using WinAPI;
 
-namespace Solnevo
+namespace Sanktrum
 {
 	public class drawFrm : System.Windows.Forms.Form
 	{

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.IO;
 using Sanktrum.TransmitTypes;
 using Sanktrum.TCP;
-using Sanktrum.Server;
 
 namespace Sanktrum.Shared
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using Sanktrum.TransmitTypes;
 using Sanktrum.TCP;
-using Sanktrum.Server;
 
 namespace Sanktrum.Shared
 {

@@ -3,7 +3,6 @@ using System.Collections;
 using System.Drawing;
 using Sanktrum.TransmitTypes;
 using Sanktrum.TCP;
-using Sanktrum.Server;
 
 namespace Sanktrum.Shared
 {

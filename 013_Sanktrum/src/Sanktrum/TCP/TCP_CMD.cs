@@ -11,6 +11,7 @@ namespace Sanktrum.TCP
 	#region Client
 
 		// Client connection
+		CMD_NOOP				= 0,
 		CMD_CONNECT				= 499,     
 		/// <summary>
 		/// Each value here is the numeric code exchanged with the server, so renumbering or

@@ -6,11 +6,11 @@ using System.Xml;
 using System.Collections;
 using System.Drawing;
 using System.Windows.Forms;
-using Solnevo.TCP;
-using Solnevo.TransmitTypes;
+using Sanktrum.TCP;
+using Sanktrum.TransmitTypes;
 using Microsoft.WindowsCE.Forms;
 using WinAPI;
-namespace Solnevo.Shared
+namespace Sanktrum.Shared
 {
 	public class Msg
 	{
@@ -587,6 +587,22 @@ namespace Solnevo.Shared
 						t.Add(r);
 					}
 			return t;
+		}
+		/// <summary>
+		/// Adds delta to the fog count of every cell within range of x,y, clamped to the map; a cell
+		/// with a count above zero is seen by some unit.
+		/// </summary>
+		public static void SetFog(int x, int y, int range, int delta)
+		{
+			lock(L)
+			{
+				if(Fog == null)
+					return;
+				int xe = Math.Min(x + range, Party.size_x - 1), ye = Math.Min(y + range, Party.size_y - 1);
+				for(int j = Math.Max(x - range, 0); j <= xe; j++)
+					for(int k = Math.Max(y - range, 0); k <= ye; k++)
+						Fog[j, k] = (sbyte)(Fog[j, k] + delta);
+			}
 		}
 		public static void SendMapRequest(Transmitter t)
 		{

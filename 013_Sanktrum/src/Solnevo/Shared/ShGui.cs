@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Xml;
 
-namespace Solnevo.Shared
+namespace Sanktrum.Shared
 {
 	public class ShGui
 	{
