@@ -285,7 +285,6 @@ intptr_t FindWindow(const char *cls, const char *title) { (void)cls; (void)title
 int ShowWindow(intptr_t hwnd, int cmd) { (void)hwnd; (void)cmd; return 0; }
 /* The soft input panel: there is none here. */
 int SipShowIM(unsigned flags) { (void)flags; return 1; }
-void SignalStarted(int dw) { (void)dw; }
 
 /* The backlight: a power requirement on "BKL1:" is granted and released; there is no light to hold. */
 intptr_t SetPowerRequirement(const void *device, int state, unsigned flags, const void *system, unsigned sflags)
