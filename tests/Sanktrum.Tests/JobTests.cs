@@ -86,7 +86,7 @@ namespace Sanktrum.Tests
 		[Fact]
 		public void CloseEndsTheProgram()
 		{
-			Start();
+			Offline();
 			Click(ShGui.pLoginFrm, "closeBtn_Click");
 			WaitFor(() => !Running);
 		}

@@ -229,7 +229,8 @@ namespace Sanktrum.Tests
 				Click(ShGui.pLoginFrm, "btnConnect_Click");
 			// Also waits for the network thread's own last QuitNetwork, which would end the next session.
 			WaitUi(() => SH.Flag == SH.Flags.NetworkStopped && SH.tcp.State != CTCPSession.TCP_STATE.Online && SH.RState == SH.RunState.Logged
-				&& !ShGui.pDrawFrm.Visible && !(Field(ShGui.pLoginFrm, "th") is Thread t && t.IsAlive));
+				&& !ShGui.pDrawFrm.Visible && !(Field(ShGui.pLoginFrm, "th") is Thread t && t.IsAlive)
+				&& ((System.Collections.Queue)typeof(SH).GetField("Messages", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Count == 0);
 		}
 
 		/// <summary>Types the login fields and presses Connect.</summary>
