@@ -28,6 +28,7 @@ CMD_PERSONAL_INFO2, CMD_TICK_REQUEST, CMD_NEAREST_TICK_REQUEST, CMD_TEST_COMBAT_
 CMD_GIVE_UP, CMD_POWERUP_UNIT, CMD_GET_PROFIT, CMD_ART_REQUEST, CMD_ART_PICKUP_DROP = 551, 555, 557, 560, 561
 CMD_ART_USE, CMD_ART_BURN, CMD_VERSION = 562, 563, 564
 # server -> client
+SVR_PONG = 1005
 SVR_LOGIN_YES_NEW, SVR_REGISTRATION_SUCCESSFULL, SVR_REGISTRATION_FAILED = 1007, 1009, 1010
 SVR_AUTHORIZE_FAILED, SVR_AUTHORIZE_SUCCESSFULL, SVR_GAME_DESC, SVR_LOGIN_YES_JOIN = 1011, 1012, 1013, 1015
 SVR_LOGIN_NO_UNIQUE_UIN, SVR_MAP, SVR_CASTLE, SVR_MOVE_UNIT, SVR_ARMY_SYNC = 1016, 1018, 1019, 1022, 1024
@@ -361,6 +362,16 @@ class Session(socketserver.BaseRequestHandler):
         self.send(SVR_AUTHORIZE_SUCCESSFULL)
         self.send(SVR_GAME_DESC, params(p1=2, pb2=(1 if kind == "main" else 0,)), self.game.party_record(uin) + self.game.closed_party_record())
         self.send(SVR_ARTS_DESC, params(p1=1), struct.pack("<II", ART_INFO_ID, ART_STAMP))
+        threading.Thread(target=self.keep_alive, daemon=True).start()
+
+    def keep_alive(self):
+        """The client sends what it has queued only when a packet arrives: a pong every 2 s lets it."""
+        try:
+            while True:
+                time.sleep(2)
+                self.send(SVR_PONG)
+        except OSError:
+            pass
 
     def on_560(self, pkt):
         self.send(SVR_ART_INFO, data=artefact_info())

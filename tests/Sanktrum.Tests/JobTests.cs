@@ -369,10 +369,14 @@ namespace Sanktrum.Tests
 			if (Ui(() => OwnUnits().Find(v => v.Artefacts != null)) == null)
 				FreshPlayer();
 			Unit u = Select(v => v.Artefacts != null);
-			Ui(delegate { ArtsHolder.Collect(u); ArtsHolder.SetButtons(); Map.barts[0].Down = true; ArtsHolder.ClickButton(Map.barts[0]); });
-			Assert.NotNull(Ui(() => Map.barts[0].ArtefactInfo.bitmap));
-			Assert.True(Ui(() => Map.btnArtBurn.Enabled));
-			Click(Map, "btnArtBurn_Click");
+			// Chosen and burnt in one go on the UI thread, so no sync from the network changes the cell in between.
+			Ui(delegate
+			{
+				ArtsHolder.Collect(SH.Units[u.x, u.y]); ArtsHolder.SetButtons(); Map.barts[0].Down = true; ArtsHolder.ClickButton(Map.barts[0]);
+				Assert.NotNull(Map.barts[0].ArtefactInfo.bitmap);
+				Assert.True(Map.btnArtBurn.Enabled);
+				Click(Map, "btnArtBurn_Click");
+			});
 			WaitFor(() => Srv.Log.Contains("burnt"));
 			WaitUi(() => SH.Units[u.x, u.y].Artefacts == null);
 		}

@@ -230,7 +230,9 @@ namespace Sanktrum.Tests
 			// Also waits for the network thread's own last QuitNetwork, which would end the next session.
 			WaitUi(() => SH.Flag == SH.Flags.NetworkStopped && SH.tcp.State != CTCPSession.TCP_STATE.Online && SH.RState == SH.RunState.Logged
 				&& !ShGui.pDrawFrm.Visible && !(Field(ShGui.pLoginFrm, "th") is Thread t && t.IsAlive)
-				&& ((System.Collections.Queue)typeof(SH).GetField("Messages", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Count == 0);
+				&& ((System.Collections.Queue)typeof(SH).GetField("Messages", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null)).Count == 0
+				// and for every message box to be answered and gone: a box still open is a nested loop that Close would end instead of the program's.
+				&& answered.Count == 0 && !new List<Form>(EnumForms()).Exists(f => f.GetType().Name == "MessageBoxForm"));
 		}
 
 		/// <summary>Types the login fields and presses Connect.</summary>
