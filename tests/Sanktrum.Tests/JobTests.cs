@@ -182,7 +182,7 @@ namespace Sanktrum.Tests
 			Click(Map, "btnSentry_Click");
 			Click(Map, "btnSentry_Click");
 			WaitFor(() => Srv.Log.Contains("sentry of unit " + u.id + " now 1"));
-			WaitUi(() => SH.Units[u.x, u.y].sentry);
+			WaitUi(() => SH.Units[u.x, u.y]?.sentry == true);
 		}
 
 		[Fact]
@@ -251,10 +251,10 @@ namespace Sanktrum.Tests
 			WaitFor(() => Srv.Log.Contains("build recorded in"));
 			byte level = c.level;
 			Click(b, "btnUpgrade_Click");
-			WaitUi(() => SH.Castles[c.x, c.y].level == level + 1);
+			WaitUi(() => SH.Castles?[c.x, c.y]?.level == level + 1);
 			Ui(delegate { b.textCastleName.Text = "Testburg"; });
 			Click(b, "btnRename_Click");
-			WaitUi(() => SH.Castles[c.x, c.y].name == "Testburg");
+			WaitUi(() => SH.Castles?[c.x, c.y]?.name == "Testburg");
 		}
 
 		[Fact]
@@ -357,7 +357,7 @@ namespace Sanktrum.Tests
 			Unit u = Select(v => v.Artefacts == null);
 			byte level = u.level;
 			Click(Map, "mu_ut_powerup_Click");
-			WaitUi(() => SH.Units[u.x, u.y].level == level + 1);
+			WaitUi(() => SH.Units[u.x, u.y]?.level == level + 1);
 			Click(Map, "mu_ut_disband_Click");
 			WaitUi(() => SH.Units[u.x, u.y] == null);
 		}
@@ -378,7 +378,7 @@ namespace Sanktrum.Tests
 				Click(Map, "btnArtBurn_Click");
 			});
 			WaitFor(() => Srv.Log.Contains("burnt"));
-			WaitUi(() => SH.Units[u.x, u.y].Artefacts == null);
+			WaitUi(() => SH.Units[u.x, u.y] != null && SH.Units[u.x, u.y].Artefacts == null);
 		}
 
 		[Fact]
