@@ -45,7 +45,7 @@ Public Class Registry
 
     Public Shared Sub SetString(ByVal r As RootKey, ByVal key As String, ByVal name As String, ByVal value As String)
         Dim k As Microsoft.Win32.RegistryKey = Root(r).CreateSubKey(key)
-        k.SetValue(name, value, Microsoft.Win32.RegistryValueKind.String)
+        k.SetValue(name, If(value, ""), Microsoft.Win32.RegistryValueKind.String)
         k.Close()
     End Sub
 

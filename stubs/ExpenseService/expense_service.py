@@ -28,7 +28,7 @@ def get_settings(args):
 def submit_data(args):
     name = args.get("Username")
     try:
-        items = ET.fromstring(args.get("OfflineXMLData") or "").iter("{*}ExpenseItem")
+        items = ET.fromstring(args.get("OfflineXMLData") or "").findall(".//{*}ExpenseItem")
         count = len(list(items))
     except ET.ParseError:
         return -1

@@ -68,6 +68,15 @@ Public Class Tweaks2K2Tests
     End Sub
 
     <Fact>
+    Public Sub RingtoneDelayTickWithNoScriptWritesAnEmptyScript()
+        Reg.CurrentUser.DeleteSubKey("ControlPanel\Sounds\RingTone0", False)
+        Dim f As fSystem = Open(Of fSystem)()
+        Tap(f.CheckBox5)
+        Assert.Equal("", Reg.GetValue(HKCU & "ControlPanel\Sounds\RingTone0", "Script", Nothing))
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub FastShutDownPutsBackTheTimeoutsMainSaved()
         Reg.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Splash Screen", "CarrierShutdownTimeout", 5000)
         Reg.CurrentUser.DeleteSubKey("Software\Tweaks2K2 .NET SP", False)
