@@ -378,6 +378,27 @@ namespace SmartRss.Tests
 		}
 
 		[Fact]
+		public void AddWizard_TakesKeysAgainAfterADialogItOpened()
+		{
+			FormAddWizard w = new FormAddWizard(new Feeds2(Config(), null), Config(), Helper.GetResManager());
+			w.Show();
+			MenuView list = Get<MenuView>(w, "_menuView");
+			list.SelectedIndex = 4;
+			Timer closer = new Timer();
+			closer.Interval = 50;
+			closer.Tick += delegate
+			{
+				foreach (Form open in Application.OpenForms)
+					if (open is FrmAddFeed) { Get<MenuItem>(open, "mnuMenu").PerformClick(); break; }
+			};
+			closer.Start();
+			Call(w, "_menuView_KeyDown", list, new KeyEventArgs(Keys.Return));
+			closer.Stop();
+			Assert.True(list.Focused);
+			w.Dispose();
+		}
+
+		[Fact]
 		public void PodcastStoppedByUser_CanBeStartedAgain()
 		{
 			ShowManager m = new ShowManager(Config(), Helper.GetResManager());

@@ -215,6 +215,8 @@ namespace SmartRss
 							
 						}
 						
+						// On the desktop no key reaches the list after a child dialog until it has the focus back.
+						_menuView.Focus();
 					break;
 			}
 		}
