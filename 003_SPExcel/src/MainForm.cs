@@ -836,8 +836,13 @@ namespace SPExcel
 		private void menuDelLine_Click(object sender, System.EventArgs e)
 		{
 			// The row is removed at the same index in both tables, so the two grids stay aligned.
-			ds.Tables["Formulas"].Rows[MyDg.CurrentCell.RowNumber].Delete();
-			ds.Tables["Values"].Rows[MyDg.CurrentCell.RowNumber].Delete();
+			int row = MyDg.CurrentCell.RowNumber;
+			// The desktop grid keeps its current cell on a removed last row, so it steps back first.
+			if(row > 0 && row == ds.Tables["Values"].Rows.Count-1) MyDg.CurrentRowIndex = row-1;
+			ds.Tables["Formulas"].Rows[row].Delete();
+			ds.Tables["Values"].Rows[row].Delete();
+			// Both tables are committed, so a deleted row leaves both at once, as after menuNewCol_Click.
+			ds.AcceptChanges();
 			this.myFile.Modified=true;
 		}
 
@@ -861,8 +866,11 @@ namespace SPExcel
 		{
 			// The column is removed at the same index in both tables, so the two grids stay
 			// aligned.
-			ds.Tables["Formulas"].Columns.RemoveAt(MyDg.CurrentCell.ColumnNumber);
-			ds.Tables["Values"].Columns.RemoveAt(MyDg.CurrentCell.ColumnNumber);
+			int col = MyDg.CurrentCell.ColumnNumber;
+			// As for a row, the grid steps back off a last column before it is removed.
+			if(col > 0 && col == ds.Tables["Values"].Columns.Count-1) MyDg.CurrentCell = new DataGridCell(MyDg.CurrentCell.RowNumber, col-1);
+			ds.Tables["Formulas"].Columns.RemoveAt(col);
+			ds.Tables["Values"].Columns.RemoveAt(col);
 			this.myFile.Modified=true;
 		}
 
@@ -959,6 +967,13 @@ namespace SPExcel
 					SelectionChanged();
 					break;
 			}
+		}
+
+		// The desktop grid takes Enter for itself before KeyPreview sees it, so it is passed on here.
+		protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
+		{
+			if(keyData == Keys.Enter && MyDg.ContainsFocus) { MyDg_KeyDown(MyDg, new KeyEventArgs(keyData)); return true; }
+			return base.ProcessCmdKey(ref msg, keyData);
 		}
 
 		private void EditBox_LostFocus(object sender, EventArgs e)

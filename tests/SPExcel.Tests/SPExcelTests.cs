@@ -74,6 +74,23 @@ namespace SPExcel.Tests
 			Click(fb, "mnuDone_Click");
 		}
 
+		static Control FocusedIn(Control c)
+		{
+			if(c.Focused) return c;
+			foreach(Control k in c.Controls) { Control r = FocusedIn(k); if(r != null) return r; }
+			return null;
+		}
+
+		// Hands a key message (WM_KEYDOWN 0x100, WM_CHAR 0x102) to the focused control as Application's loop
+		// does: PreProcessControlMessage, then the window procedure. SendKeys needs a window manager.
+		static void Press(Form f, int msg, int key)
+		{
+			Control c = FocusedIn(f);
+			Message m = Message.Create(c.Handle, msg, (IntPtr)key, IntPtr.Zero);
+			if(c.PreProcessControlMessage(ref m) != PreProcessControlState.MessageProcessed)
+				Call(c, "WndProc", m);
+		}
+
 		[Fact]
 		public void SplashShowsWhenNoFileIsOpen()
 		{
@@ -226,6 +243,40 @@ namespace SPExcel.Tests
 		}
 
 		[Fact]
+		public void DeletingTheLastRowAndColumnLeavesTheGridOnACellThatExists()
+		{
+			string p = Csv("dl.csv", "1;2;3\n4;5;6\n7;8;9\n");
+			using(MainForm f = Start(p))
+			{
+				DataGrid g = Get<DataGrid>(f, "MyDg");
+				g.CurrentCell = new DataGridCell(2, 2);
+				Click(f, "menuDelLine_Click");
+				Assert.Equal("[2:3]", Get<Label>(f, "CurrentCell").Text);
+				Click(f, "menuDelCol_Click");
+				g.CurrentCell = new DataGridCell(1, 0);
+				Click(f, "menuSave_Click");
+			}
+			Assert.Equal("1;2\r\n4;5\r\n", File.ReadAllText(p));
+		}
+
+		[Fact]
+		public void RowsDeletedAfterASaveAreTheOnesShown()
+		{
+			string p = Csv("ds.csv", "1;a\n2;b\n3;c\n4;d\n");
+			using(MainForm f = Start(p))
+			{
+				DataGrid g = Get<DataGrid>(f, "MyDg");
+				g.CurrentCell = new DataGridCell(1, 0);
+				Click(f, "menuSave_Click");
+				Click(f, "menuDelLine_Click");
+				Click(f, "menuDelLine_Click");
+				g.CurrentCell = new DataGridCell(0, 1);
+				Click(f, "menuSave_Click");
+			}
+			Assert.Equal("1;a\r\n4;d\r\n", File.ReadAllText(p));
+		}
+
+		[Fact]
 		public void HeadersOnTakesTheFirstLineAsColumnNames()
 		{
 			using(MainForm f = Start(Csv("h.csv", "Name;Qty\npen;2\n")))
@@ -261,6 +312,21 @@ namespace SPExcel.Tests
 				Assert.Equal("[2:2]", Get<Label>(f, "CurrentCell").Text);
 				Assert.Equal("=[1:1]", Get<TextBox>(f, "EditBox").Text);
 			}
+		}
+
+		[Fact]
+		public void EnterOnACellOpensItForEditing()
+		{
+			string p = Csv("en.csv", "1;4\n=[1:1]*10;5\n");
+			using(MainForm f = Start(p))
+			{
+				Get<DataGrid>(f, "MyDg").Focus();
+				Press(f, 0x100, (int)Keys.Enter);
+				Press(f, 0x102, '7');
+				Press(f, 0x100, (int)Keys.Enter);
+				Click(f, "menuSave_Click");
+			}
+			Assert.Equal("17;4\r\n=[1:1]*10;5\r\n", File.ReadAllText(p));
 		}
 
 		[Fact]
