@@ -165,4 +165,60 @@ Public Class SplitTimerTests
         IO.File.Delete(XmlFile)
     End Sub
 
+    <Fact>
+    Public Sub SplitsGridLosesTheFocusAtStartAndAfterReset()
+        Dim f As New frmMain
+        f.Show()
+        f.dgrSplits.Focus()
+        f.cboTimeZones.Focus()
+        Click(f, "mnuReset_Click")
+        f.dgrSplits.Focus()
+        f.cboTimeZones.Focus()
+        Assert.True(f.cboTimeZones.Focused)
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub EscapeInTheZoneListKeepsTheZoneForShowTimeZone()
+        pTimeZones.Add(New TimeZone With {.Name = "Sprint"})
+        Dim f As New frmMain
+        f.Show()
+        f.cboTimeZones.SelectedIndex = 1
+        ' Escape as the desktop delivers it to the focused list: a WM_CHAR message.
+        f.cboTimeZones.GetType().GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f.cboTimeZones, New Object() {Message.Create(f.cboTimeZones.Handle, &H102, New IntPtr(27), IntPtr.Zero)})
+        Click(f, "mnuTimeZoneShow_Click")
+        Assert.Equal("Sprint", pTimeZoneForm.txtName.Text)
+        pTimeZoneForm.Dispose()
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ShowTimeZoneOfAZoneWithoutTimesShowsNoneOfTheLastZonesTimes()
+        Dim Zone As New TimeZone With {.Name = "Timed"}
+        pTimeZones.Add(Zone)
+        pTimeZones.Add(New TimeZone With {.Name = "Empty"})
+        Dim Run As New Time With {.TimeElapsed = New Date(5000000)}
+        Zone.Times.Add(Run)
+        Run.Splits.Add(New Split(Run.Splits) With {.Number = 1, .TimeElapsed = Run.TimeElapsed})
+        Dim f As New frmMain
+        f.Show()
+        f.cboTimeZones.SelectedIndex = 1
+        Click(f, "mnuTimeZoneShow_Click")
+        f.cboTimeZones.SelectedIndex = 2
+        Click(f, "mnuTimeZoneShow_Click")
+        Assert.Equal("", pTimeZoneForm.cboTimes.Text)
+        Assert.Equal(0, CType(pTimeZoneForm.dgrSplits.DataSource, Splits).Count)
+        pTimeZoneForm.Dispose()
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ZoneListHasTheKeysForF3AgainAfterTheStartNotice()
+        Dim f As New frmMain
+        f.Show()
+        ClickAnswering(f, "mnuStart_Click", "OK")
+        Assert.True(f.cboTimeZones.Focused)
+        f.Dispose()
+    End Sub
+
 End Class

@@ -140,6 +140,7 @@ Partial Class frmMain
         '
         'cboTimeZones
         '
+        Me.cboTimeZones.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cboTimeZones.Location = New System.Drawing.Point(1, 1)
         Me.cboTimeZones.Size = New System.Drawing.Size(174, 26)
         '

@@ -20,6 +20,7 @@ Public Class frmMain
         mnuMostLikely.Text = mnuStart.Text
 
         mnuSplit.Enabled = False
+        dgrSplits.DataSource = SplitsTemp
 
         cboTimeZones.Items.Add("Select TimeZone")
         cboTimeZones.SelectedIndex = 0
@@ -112,6 +113,8 @@ Public Class frmMain
         If pLicense.IsLicensed = False Then
             MsgBox("Please note:" & vbCrLf _
                     & "Unlicensed version is not aware of anything beyond 10 seconds :-)")
+            ' The closed box leaves the keys with no window: the form hands them back to its control.
+            Focus()
         End If
 
         ' Resume or Start
@@ -130,7 +133,7 @@ Public Class frmMain
 
             pClock.StartClock()
             SplitsTemp = New SplitsBase
-            dgrSplits.DataSource = Nothing
+            dgrSplits.DataSource = SplitsTemp
         End If
 
         mnuStart.Enabled = False
@@ -199,7 +202,7 @@ Public Class frmMain
         mnuMostLikely.Text = mnuStart.Text
 
         SplitsTemp = New SplitsBase
-        dgrSplits.DataSource = Nothing
+        dgrSplits.DataSource = SplitsTemp
     End Sub
 
     Private Sub mnuSplit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuSplit.Click
@@ -272,6 +275,11 @@ Public Class frmMain
         If e.KeyCode = Keys.F3 Then
             SmartKeyPressed(e.KeyCode)
         End If
+    End Sub
+
+    Private Sub frmMain_MenuComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MenuComplete
+        ' Raised as a command is chosen: keys left on a form hidden since then come back to the control that had them.
+        Focus()
     End Sub
 
     Private Sub SmartKeyPressed(ByVal KeyCode As System.Windows.Forms.Keys)

@@ -159,6 +159,7 @@ Namespace StopWatch
 			'cboTimes
 			'
 			Me.cboTimes.DisplayMember = "DateClockedString"
+			Me.cboTimes.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
 			Me.cboTimes.Font = New System.Drawing.Font("Nina", 8.25!, System.Drawing.FontStyle.Regular)
 			Me.cboTimes.Location = New System.Drawing.Point(56, 23)
 			Me.cboTimes.Size = New System.Drawing.Size(119, 21)

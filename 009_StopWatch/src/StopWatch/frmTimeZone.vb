@@ -51,6 +51,8 @@ Namespace StopWatch
 			BindTimes()
 			If cboTimes.Items.Count > 0 Then
 				cboTimes.SelectedIndex = 0
+			Else
+				dgrSplits.DataSource = New Splits(Nothing)
 			End If
 		End Sub
 
@@ -139,7 +141,7 @@ Namespace StopWatch
 							cboTimes.SelectedIndex = intIndex - 1
 						End If
 					Else
-						dgrSplits.DataSource = Nothing
+						dgrSplits.DataSource = New Splits(Nothing)
 					End If
 				End If
 			Else
@@ -153,7 +155,7 @@ Namespace StopWatch
 				dgrSplits.DataSource = Nothing
 				dgrSplits.DataSource = TimeZone.Times(cboTimes.SelectedIndex).Splits
 			Else
-				dgrSplits.DataSource = Nothing
+				dgrSplits.DataSource = New Splits(Nothing)
 				mnuDeleteTime.Enabled = False
 			End If
 		End Sub
