@@ -43,7 +43,7 @@ static void local_path(const char *in, char *out, size_t size)
 /* The device runs one instance of a program: is a process of this machine already running it? */
 static int already_running(const char *exe)
 {
-    char want[PATH_MAX], got[PATH_MAX], file[300], args[4096];
+    char want[PATH_MAX], got[PATH_MAX], file[PATH_MAX], args[4096];
     DIR *proc;
     struct dirent *d;
     int found = 0;
@@ -62,9 +62,12 @@ static int already_running(const char *exe)
         n = fread(args, 1, sizeof args - 1, f);
         fclose(f);
         args[n] = 0;
-        for (i = 0; i < n; i += strlen(args + i) + 1)
-            if (ends_with_exe(args + i) && realpath(args + i, got) && strcmp(got, want) == 0)
+        /* A relative argument is that process's own: resolved against its working folder. */
+        for (i = 0; i < n; i += strlen(args + i) + 1) {
+            snprintf(file, sizeof file, "/proc/%s/cwd/%s", d->d_name, args + i);
+            if (ends_with_exe(args + i) && realpath(args[i] == '/' ? args + i : file, got) && strcmp(got, want) == 0)
                 found = 1;
+        }
     }
     closedir(proc);
     return found;

@@ -213,6 +213,7 @@ Public Class Form1Tests
         f.MenuItem8.PerformClick()
         Assert.Equal(Color.Red.ToArgb(), f.lblTIMER1.ForeColor.ToArgb())
         Assert.Equal("Stopwatch", f.Text)
+        Assert.True(f.lblTIMER1.Visible)
     End Sub
 
     <Fact>
@@ -270,11 +271,19 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub HelpWithNoBrowserIsRefused()
-        Dim f = Start()
-        MarkLastError()
-        f.MenuItem23.PerformClick()
-        Assert.Equal(2, Form1.GetLastError())
+    Public Sub HelpNamesAShippedFileAndTheBrowserIsRefused()
+        Dim log = Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("COREDLL_PROCESS_LOG", log)
+        Try
+            Dim f = Start()
+            MarkLastError()
+            f.MenuItem23.PerformClick()
+            Assert.Equal(2, Form1.GetLastError())
+            Assert.True(File.Exists(File.ReadAllLines(log)(0).Split({" "c}, 2)(1)))
+        Finally
+            Environment.SetEnvironmentVariable("COREDLL_PROCESS_LOG", Nothing)
+            File.Delete(log)
+        End Try
     End Sub
 
     <Fact>
@@ -324,5 +333,21 @@ Public Class Form1Tests
         f.AllowSuspend = False
         Run(f, "WakeUpForm")
         Assert.Equal(2, Form1.GetLastError())
+    End Sub
+
+    <Fact>
+    Public Sub KeysReachTheFormAfterTheTrialReminder()
+        ' Takes off the quit an earlier test's Exit leaves queued, which would end the box at once.
+        Application.DoEvents()
+        Dim f = Start()
+        Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               Dim box = Application.OpenForms.OfType(Of Form)().FirstOrDefault(Function(x) x.Modal)
+                               If box IsNot Nothing Then t.Stop() : box.Close()
+                           End Sub
+        t.Start()
+        Run(f, "Timer3_Tick", f, EventArgs.Empty)
+        t.Dispose()
+        Assert.True(f.Focused)
     End Sub
 End Class

@@ -121,6 +121,8 @@ Partial Public Class Form1
         Dim strPocketGear As Object = "www.PocketGear.com"
         Dim strSmartPhone As Object = "www.smartphone.net"
         MsgBox("This is the trial version of" & ChrW(13) & ChrW(10) & "aStopwatch 1.0" & ChrW(13) & ChrW(10) & "Get the full version at:" & ChrW(13) & ChrW(10) & strPocketGear, MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Stopwatch")
+        ' The closed box leaves the keyboard with no window: give it back to the form.
+        Focus()
         Timer3.Interval = 60000 ' 1 min
         Timer3.Enabled = True
     End Sub

@@ -22,6 +22,7 @@ Partial Public Class Form1
         ' On first run only these five get defaults. WriteFile writes the rest as empty lines,
         ' which read back as empty strings.
         If Not File.Exists(s) Then
+            mode = "stopwatch"
             decimals = 1
             dForeColor = "Coral"
             fBackColor = "Black"
