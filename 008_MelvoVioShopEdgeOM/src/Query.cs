@@ -79,6 +79,20 @@ namespace MelvoVio.ShopEdge.OM
 			}
 		}
 
+		private string whereAt = string.Empty;
+
+		public string WhereAt
+		{
+			get
+			{
+				return whereAt;
+			}
+			set
+			{
+				whereAt = value;
+			}
+		}
+
 		private bool searchSimilarItems = false;
 
 		public bool SearchSimilarItems

@@ -187,7 +187,7 @@ namespace MelvoVio.ShopEdge.UI
 
 		private void About_Load(object sender, System.EventArgs e)
 		{
-            // Reads the version pair for the folder holding the executing assembly. CodeBase is
+            // Reads the version pair for the folder holding the executing assembly. Location is
             // passed through Path.GetDirectoryName as is, so the value handed to Config is a
             // directory path, not the assembly file.
             string config = Config.GetCurrentVersion(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location));

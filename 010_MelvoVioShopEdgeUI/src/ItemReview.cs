@@ -341,7 +341,7 @@ namespace MelvoVio.ShopEdge.UI
 			// ItemReview
 			// 
 			this.BackColor = System.Drawing.Color.FromArgb(((System.Byte)(254)), ((System.Byte)(246)), ((System.Byte)(216)));
-			this.ClientSize = new System.Drawing.Size(170, 165);
+			this.ClientSize = new System.Drawing.Size(176, 180);
 			this.Controls.Add(this.panelMain);
 			this.Icon = ((System.Drawing.Icon)(resources.GetObject("$this.Icon")));
 			this.Menu = this.mainMenuReadReview;

@@ -295,6 +295,7 @@ namespace MelvoVio.ShopEdge.UI
 			// 
 			// comboBoxProductTypeList
 			//
+			this.comboBoxProductTypeList.DropDownStyle = ComboBoxStyle.DropDownList;
 			this.comboBoxProductTypeList.Font = new Font("Nina", 9.0f, FontStyle.Bold);
 			this.comboBoxProductTypeList.Location = new Point(7, 33);
 			this.comboBoxProductTypeList.Size = new Size(158, 22);

@@ -159,6 +159,7 @@ namespace MelvoVio.ShopEdge.UI
 			{
 				//Display Progress Bar
 				ShowProgressBar();
+				query.WhereAt = "SearchResults";
 				// The web query runs off the UI thread. Every UI update that follows must go back
 				// through Invoke.
 				Thread thread = new Thread(new ThreadStart(LoadData));
@@ -325,7 +326,7 @@ namespace MelvoVio.ShopEdge.UI
 			// SearchResults
 			// 
 			this.BackColor = System.Drawing.Color.FromArgb(((System.Byte)(254)), ((System.Byte)(246)), ((System.Byte)(216)));
-			this.ClientSize = new System.Drawing.Size(170, 165);
+			this.ClientSize = new System.Drawing.Size(176, 180);
 			this.Controls.Add(this.panelForm);
 			this.Menu = this.mainMenu;
 			this.Text = "ShopEdge";
@@ -560,7 +561,7 @@ namespace MelvoVio.ShopEdge.UI
 			new Thread(new ThreadStart(query.AbortQuery)).Start();
 
             // If within the search flow, update any last minute changes
-            // (The flow check compared a WhereAt that nothing sets, so both sides were always equal.)
+            if (query.WhereAt == WindowManager.Windows.WhereAt)
             {
 				if(statusMessage.Length != 0)
 				{

@@ -326,7 +326,7 @@ namespace MelvoVio.ShopEdge.UI
 			// ShoppingCart
 			// 
 			this.BackColor = System.Drawing.Color.FromArgb(((System.Byte)(254)), ((System.Byte)(246)), ((System.Byte)(216)));
-			this.ClientSize = new System.Drawing.Size(170, 172);
+			this.ClientSize = new System.Drawing.Size(176, 180);
 			this.Controls.Add(this.panelMain);
 			this.Font = new System.Drawing.Font("Nina", 9F, System.Drawing.FontStyle.Regular);
 			this.Menu = this.menuCart;

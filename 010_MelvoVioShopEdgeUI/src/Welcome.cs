@@ -194,6 +194,7 @@ namespace MelvoVio.ShopEdge.UI
 			// 
 			// comboBoxLocale
 			// 
+			this.comboBoxLocale.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
 			this.comboBoxLocale.Font = new System.Drawing.Font("Nina", 9, System.Drawing.FontStyle.Bold);
 			this.comboBoxLocale.Items.Add("United States");
 			this.comboBoxLocale.Items.Add("United Kingdom");

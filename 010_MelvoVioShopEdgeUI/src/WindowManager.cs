@@ -24,11 +24,17 @@ namespace MelvoVio.ShopEdge.UI
 		/// </summary>
 		private Hashtable windowTable = new Hashtable();
 		private WhereFrom whereFrom = WhereFrom.None;
+		private string whereAt = string.Empty;
 
 		public WhereFrom WhereFrom
 		{
 			get { return whereFrom; }
 			set { whereFrom = value; }
+		}
+
+		public string WhereAt
+		{
+			get { return whereAt; }
 		}
 	
 		#region - constructors -
@@ -138,9 +144,13 @@ namespace MelvoVio.ShopEdge.UI
 			{
 				if (windowTable[windowToShow] is Form)
 				{
+					whereAt = windowToShow;
 					try 
 					{ 
-						((Form)windowTable[windowToShow]).Show(); ((Form)windowTable[windowToShow]).BringToFront(); ((Form)windowTable[windowToShow]).Activate(); 
+						((Form)windowTable[windowToShow]).Show(); 
+						((Form)windowTable[windowToShow]).BringToFront();
+						((Form)windowTable[windowToShow]).Activate();
+						((Form)windowTable[windowToShow]).Focus();
 						// The device raised the form's GotFocus here (the screens refresh their Cart menu in
 						// it); the desktop gives focus to a child control instead, so it is raised directly.
 						typeof(Control).GetMethod("OnGotFocus", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(windowTable[windowToShow], new object[] { EventArgs.Empty });

@@ -1,7 +1,9 @@
 // ShopEdge's jobs through its object model and provider, joined as the UI joins them, on the stand-in's catalogue.
 using System;
 using System.IO;
+using System.Reflection;
 using System.Threading;
+using System.Windows.Forms;
 using System.Xml;
 using MelvoVio.ShopEdge.OM;
 using MelvoVio.ShopEdge.UI;
@@ -143,6 +145,51 @@ namespace ShopEdge.Tests
 				WindowManager.Windows.ShowWindow("Search");
 				Assert.Equal("Cart (1)", search.Menu.MenuItems[1].MenuItems[2].Text);
 				Assert.True(search.Menu.MenuItems[1].MenuItems[2].Enabled);
+			}
+			finally
+			{
+				search.Close();
+			}
+		}
+
+		[Fact]
+		public void KeysGoToAScreenShownAgain()
+		{
+			MelvoVio.ShopEdge.UI.Search search = new MelvoVio.ShopEdge.UI.Search(WhereFrom.None);
+			WindowManager.Windows.NewWindow(search);
+			MelvoVio.ShopEdge.UI.ShoppingCart cart = new MelvoVio.ShopEdge.UI.ShoppingCart(WhereFrom.Search);
+			WindowManager.Windows.NewWindow(cart, WhereFrom.Search);
+			try
+			{
+				// As the cart's Escape goes back.
+				WindowManager.Windows.ShowWindow("Search", WhereFrom.ShoppingCart);
+				Assert.True(search.ContainsFocus);
+			}
+			finally
+			{
+				cart.Close();
+				search.Close();
+			}
+		}
+
+		[Fact]
+		public void EnterInTheProductTypeBoxKeepsTheType()
+		{
+			MelvoVio.ShopEdge.UI.Search search = new MelvoVio.ShopEdge.UI.Search(WhereFrom.None);
+			WindowManager.Windows.NewWindow(search);
+			try
+			{
+				ComboBox types = (ComboBox)typeof(MelvoVio.ShopEdge.UI.Search).GetField("comboBoxProductTypeList", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(search);
+				object type = types.SelectedValue;
+				// Enter as the run loop hands it to the box: WM_KEYDOWN, then WM_CHAR.
+				foreach (int msg in new int[] { 0x100, 0x102 })
+				{
+					Message m = Message.Create(types.Handle, msg, (IntPtr)13, IntPtr.Zero);
+					if (types.PreProcessControlMessage(ref m) != PreProcessControlState.MessageProcessed)
+						typeof(Control).GetMethod("WndProc", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(types, new object[] { m });
+				}
+				Assert.NotNull(type);
+				Assert.Equal(type, types.SelectedValue);
 			}
 			finally
 			{
