@@ -221,4 +221,15 @@ Public Class SplitTimerTests
         f.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub ZoneListHasTheKeysAgainWhenASecondScreenHides()
+        pMainForm = New frmMain
+        pMainForm.Show()
+        ShowTimeZone(Nothing)
+        Click(pTimeZoneForm, "mnuCancel_Click")
+        Assert.True(pMainForm.cboTimeZones.Focused)
+        pTimeZoneForm.Dispose()
+        pMainForm.Dispose()
+    End Sub
+
 End Class

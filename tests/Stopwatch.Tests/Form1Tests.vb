@@ -335,8 +335,10 @@ Public Class Form1Tests
         Assert.Equal(2, Form1.GetLastError())
     End Sub
 
-    <Fact>
-    Public Sub KeysReachTheFormAfterTheTrialReminder()
+    <Theory>
+    <InlineData("Timer3_Tick")>
+    <InlineData("MenuItem22_Click")>
+    Public Sub KeysReachTheFormAfterTheTrialReminderAndTheInfoBox(ByVal handler As String)
         ' Takes off the quit an earlier test's Exit leaves queued, which would end the box at once.
         Application.DoEvents()
         Dim f = Start()
@@ -346,7 +348,7 @@ Public Class Form1Tests
                                If box IsNot Nothing Then t.Stop() : box.Close()
                            End Sub
         t.Start()
-        Run(f, "Timer3_Tick", f, EventArgs.Empty)
+        Run(f, handler, f, EventArgs.Empty)
         t.Dispose()
         Assert.True(f.Focused)
     End Sub

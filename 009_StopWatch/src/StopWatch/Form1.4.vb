@@ -477,6 +477,8 @@ Partial Public Class Form1
         "info@author.example" & vbCrLf & _
         "battery 1: " & power.b1 & "%" & vbCrLf & currentb2 & vbCrLf & currentac, MsgBoxStyle.Information + MsgBoxStyle.OKOnly, _
         "Stopwatch")
+        ' As after the trial reminder: the closed box leaves the keyboard with no window.
+        Focus()
         power = Nothing
 
     End Sub

@@ -19,10 +19,10 @@ Module modMain
 #Region " Forms "
 
     Public pMainForm As frmMain
-    Public pTimeZoneChartForm As frmTimeZoneChart
-    Public pTimeZoneForm As frmTimeZone
-    Public pHelpForm As frmHelp
-    Public pRegistrationForm As frmRegistration
+    Public WithEvents pTimeZoneChartForm As frmTimeZoneChart
+    Public WithEvents pTimeZoneForm As frmTimeZone
+    Public WithEvents pHelpForm As frmHelp
+    Public WithEvents pRegistrationForm As frmRegistration
 
 #End Region
 
@@ -135,6 +135,13 @@ Module modMain
         pHelpForm.Show()
 
 
+    End Sub
+
+    ''' <summary>
+    ''' These screens only hide themselves: as on the phone, frmMain takes the keys again when the one above it closes.
+    ''' </summary>
+    Private Sub SecondForm_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles pTimeZoneChartForm.VisibleChanged, pTimeZoneForm.VisibleChanged, pHelpForm.VisibleChanged, pRegistrationForm.VisibleChanged
+        If Not CType(sender, Form).Visible Then pMainForm.Focus()
     End Sub
 
     Public Sub ShowRegistration()
