@@ -145,15 +145,16 @@ namespace MelvoVio.ShopEdge.UI
 				if (windowTable[windowToShow] is Form)
 				{
 					whereAt = windowToShow;
+					Form form = (Form)windowTable[windowToShow];
 					try 
 					{ 
-						((Form)windowTable[windowToShow]).Show(); 
-						((Form)windowTable[windowToShow]).BringToFront();
-						((Form)windowTable[windowToShow]).Activate();
-						((Form)windowTable[windowToShow]).Focus();
+						form.Show(); 
+						form.BringToFront();
+						form.Activate();
+						form.Focus();
 						// The device raised the form's GotFocus here (the screens refresh their Cart menu in
 						// it); the desktop gives focus to a child control instead, so it is raised directly.
-						typeof(Control).GetMethod("OnGotFocus", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(windowTable[windowToShow], new object[] { EventArgs.Empty });
+						typeof(Control).GetMethod("OnGotFocus", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(form, new object[] { EventArgs.Empty });
 					}
 					catch (Exception) { }
 				}

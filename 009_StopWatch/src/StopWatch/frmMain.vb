@@ -278,7 +278,7 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_MenuComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MenuComplete
-        ' Raised as a command is chosen: keys left on a form hidden since then come back to the control that had them.
+        ' Raised as a command of frmMain's menu is chosen: the keys come back to the control that had them.
         Focus()
     End Sub
 
