@@ -222,11 +222,15 @@ Public Class SplitTimerTests
     End Sub
 
     <Fact>
-    Public Sub ZoneListHasTheKeysAgainWhenASecondScreenHides()
+    Public Sub ZoneListHasTheKeysAgainWhenASecondScreenHidesAndAnUntouchedAddCancelsWithoutAQuestion()
         pMainForm = New frmMain
         pMainForm.Show()
         ShowTimeZone(Nothing)
-        Click(pTimeZoneForm, "mnuCancel_Click")
+        pTimeZoneForm.txtName.Text = "Hurdles"
+        pTimeZoneForm.txtName.Modified = True ' as typing leaves it
+        Click(pTimeZoneForm, "mnuSave_Click")
+        ShowTimeZone(Nothing)
+        Assert.Null(ClickAnswering(pTimeZoneForm, "mnuCancel_Click", "No"))
         Assert.True(pMainForm.cboTimeZones.Focused)
         pTimeZoneForm.Dispose()
         pMainForm.Dispose()

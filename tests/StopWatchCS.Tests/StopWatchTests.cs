@@ -1,3 +1,4 @@
+using System.Drawing;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
@@ -18,15 +19,39 @@ public class StopWatchTests
 		o.GetType().GetMethod(name, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(o, args.Length > 0 ? args : new object[] { o, System.EventArgs.Empty });
 	}
 
+	// Paints the form as a paint message does and tells whether anything but the background was
+	// drawn, by comparing with the background drawn alone the same way.
+	static bool PaintShowsDigits(Form f)
+	{
+		var size = f.ClientSize;
+		using (Bitmap screen = new Bitmap(size.Width, size.Height), alone = new Bitmap(size.Width, size.Height))
+		{
+			using (Graphics g = Graphics.FromImage(screen))
+				Call(f, "doPaint", f, new PaintEventArgs(g, f.ClientRectangle));
+			using (Graphics g = Graphics.FromImage(alone))
+			{
+				g.Clear(Color.White);
+				g.DrawImage((Image)Field(f, "background"), 0, 0);
+			}
+			for (int x = 0; x < size.Width; x++)
+				for (int y = 0; y < size.Height; y++)
+					if (screen.GetPixel(x, y) != alone.GetPixel(x, y))
+						return true;
+		}
+		return false;
+	}
+
 	[Fact]
-	public void MainTimerStartsPausesKeepsItsTotalAndResets()
+	public void MainTimerStartsPausesShowingItsTotalAndResets()
 	{
 		using (var f = new Form1())
 		{
 			Call(f, "menuItem1_Click");                       // Start
 			Thread.Sleep(120);
 			Call(f, "doTick");
+			PaintShowsDigits(f);                              // a running paint
 			Call(f, "menuItem1_Click");                       // Pause banks the run
+			Assert.True(PaintShowsDigits(f));                 // and the paint after it keeps the time
 			long banked = (long)Field(f, "pausedElapsedTime");
 			Assert.InRange(banked, 100, 2000);
 			Assert.Equal("Start", ((MenuItem)Field(f, "menuItem1")).Text);
@@ -51,13 +76,18 @@ public class StopWatchTests
 	}
 
 	[Fact]
-	public void CountdownRunsDownToZeroAndStops()
+	public void CountdownPausesShowingTheTimeAndRunsDownToZeroAndStops()
 	{
 		using (var c = new Countdown())
 		{
 			((TextBox)Field(c, "tbSecs")).Text = "01";
 			Call(c, "menuItem1_Click");
 			Assert.Equal(1000L, (long)Field(c, "countDownSetTime"));
+			Call(c, "doTick");
+			PaintShowsDigits(c);
+			Call(c, "menuItem1_Click");                       // Pause
+			Assert.True(PaintShowsDigits(c));
+			Call(c, "menuItem1_Click");                       // Start again
 			Thread.Sleep(1100);
 			Call(c, "doTick");                                // reaches zero: alarm, timer off
 			Assert.False(((System.Windows.Forms.Timer)Field(c, "timer")).Enabled);

@@ -290,6 +290,7 @@ namespace StopWatch
 				// still while stopped.
 				pausedElapsedTime = pausedElapsedTime + elapsedTime;
 				timer.Enabled = false;
+				firstTime = true;
 				menuItem2.Enabled = true;
 				menuItem1.Text = "Start";
 			}

@@ -267,6 +267,7 @@ namespace StopWatch
 				// to one tick interval since the last tick is lost.
 				pausedElapsedTime+=elapsedTime;
 				timer.Enabled=false;
+				firstTime=true;
 				menuItem2.Enabled=true;
 				menuItem1.Text="Start";
 			}

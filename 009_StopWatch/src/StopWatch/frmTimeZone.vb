@@ -32,6 +32,7 @@ Namespace StopWatch
 				dgrSplits.Visible = (Not (Value Is Nothing))
 				If Value Is Nothing Then
 					txtName.Text = ""
+					txtName.Modified = False
 				Else
 					DisplayTimeZoneData()
 				End If
