@@ -286,8 +286,8 @@ namespace SPExcel
             try
             {
                 StreamWriter SW;
-                // false overwrites an existing file of the same name without asking.
-                SW = new StreamWriter(savePath + @"\" + fileName, false);
+                // CreateNew refuses an existing file of the same name, which lands in the catch.
+                SW = new StreamWriter(new FileStream(savePath + @"\" + fileName, FileMode.CreateNew));
                 for (int j = 0; j < Rows; j++)
                 {
                     StringBuilder newline = new StringBuilder();
