@@ -21,8 +21,8 @@ namespace SPExcel
 		{
 			string valeur="";
 
-			// Length is read before the null test, so a null language throws here.
-			if (Config.CurrentLanguage.Length==0 || Config.CurrentLanguage==null)
+			// The null test comes before Length, so an unset language falls back to "fr".
+			if (Config.CurrentLanguage==null || Config.CurrentLanguage.Length==0)
 			{
 				Config.CurrentLanguage="fr";
 			}
