@@ -44,7 +44,8 @@ namespace MilaRa.Windows.Forms
 
         protected override void Dispose(bool disposing)
         {
-            OffScreen.Dispose();
+            if (OffScreen != null)
+                OffScreen.Dispose();
             HScrollBar.Dispose();
             VScrollBar.Dispose();
             base.Dispose(disposing);
@@ -256,8 +257,9 @@ namespace MilaRa.Windows.Forms
         protected override void OnResize(EventArgs e)
         {
             base.OnResize(e);
-            // The bitmap is replaced so it always matches the client size.
-            offScreen = new Bitmap(this.ClientSize.Width, this.ClientSize.Height);
+            // The bitmap is replaced so it matches any non-empty client size.
+            if (this.ClientSize.Width > 0 && this.ClientSize.Height > 0)
+                offScreen = new Bitmap(this.ClientSize.Width, this.ClientSize.Height);
         }
 
         public void EnsureVisible(int index)
