@@ -19,7 +19,7 @@ namespace SmartRss
 		}
 
 		private Control control;
-		Queue argumentInvokeList = new Queue();
+		Queue argumentInvokeList = Queue.Synchronized(new Queue());
 
 		public ControlInvoker(Control control)
 		{
