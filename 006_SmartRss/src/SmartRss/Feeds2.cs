@@ -149,7 +149,7 @@ namespace SmartRss
 		}
 		/// <summary>
 		/// Clears the list first, so an unreadable file leaves it holding only the channels parsed
-		/// before the failure; parse errors are swallowed.
+		/// before the failure; parse errors are rethrown when the file exists.
 		/// </summary>
 		public void FromFile()
 		{
@@ -196,7 +196,7 @@ namespace SmartRss
 											break;
 										case "newItemCount":
 											// A non-numeric count throws, which ends the whole
-											// load through the empty catch.
+											// load and is passed on to the caller.
 											channelLink.NewItemCount = Int32.Parse(reader.ReadString());
 											break;
 										case "totalItemCount":
@@ -219,6 +219,10 @@ namespace SmartRss
 			}
 			catch
 			{
+				if(File.Exists(_config.DataFilePathAndName))
+				{
+					throw;
+				}
 			}
 			finally
 			{

@@ -1342,7 +1342,15 @@ namespace SmartRss
         {
             Cursor.Current = Cursors.WaitCursor;
             
-            feeds2.FromFile();
+            try
+            {
+                feeds2.FromFile();
+            }
+            catch
+            {
+                // An unreadable data file is rebuilt from the .chn files, as a missing one is.
+                this.tryReClaimLost();
+            }
 
             this.fViewDirty = true;
             this.catViewDirty = true;
@@ -1361,7 +1369,8 @@ namespace SmartRss
         /// <summary>
         /// Rebuilds channel links from the .chn files in the sub-data folder. The file name without
         /// folder and extension is the channel key. For example, "\\Data\\abc.chn" gives "abc".
-        /// Channels with no items are skipped. The list is sorted and saved afterwards.
+        /// Channels with no items, or already in the list, are skipped. The list is sorted and saved
+        /// afterwards.
         /// </summary>
         private void tryReClaimLost()
         {
@@ -1374,7 +1383,7 @@ namespace SmartRss
                 int ed = sl[i].IndexOf(".chn");
                 string ff = sl[i].Substring(st+1, ed - st - 1);
                 Rss20Channel fChannel = SmartRssFile.FileToChannel(ff, _theConfig);
-                if (fChannel.Items.Count>0)
+                if (fChannel.Items.Count>0 && feeds2.Items.FindByUrl(fChannel.ChannelUrl) == -1)
                 {
                     ChannelLink fLink = new ChannelLink();
                     fLink.ChannelFileName = ff;
