@@ -182,9 +182,9 @@ namespace SmartRss
 									string opmlFilePath = fileDialog.SelectedFileName;
 									OpmlBrowser f = new OpmlBrowser(_feeds2, _config, _resManager, opmlFilePath, false);
 									f.ShowDialog();
-									// Dirty is replaced with the flag of the browser that just
-									// closed; the other choices below do the same.
-									this._dirty = f.Dirty;									
+									// Dirty stays set once the browser that just closed reports
+									// a change; the other choices below do the same.
+									this._dirty = this._dirty || f.Dirty;
 								}
 							}
 							else if (i == 1)
@@ -208,7 +208,7 @@ namespace SmartRss
 								// numeric argument.
 								FrmAddFeed frmAddFeed = new FrmAddFeed("add", _feeds2, 0 , _config, _resManager);
 								frmAddFeed.ShowDialog();
-								this._dirty = frmAddFeed.Dirty;
+								this._dirty = this._dirty || frmAddFeed.Dirty;
 								frmAddFeed = null;
 							}
 
@@ -231,7 +231,7 @@ namespace SmartRss
 			string opmlFilePath = @"http://www.ipodder.org/discuss/reader$4.opml";
 			OpmlBrowser f = new OpmlBrowser( _feeds2, _config, _resManager, opmlFilePath, false);
 			f.ShowDialog();
-			this._dirty = f.Dirty;
+			this._dirty = this._dirty || f.Dirty;
 		}
 
 		/// ---------------------------------------------------------------------
@@ -244,7 +244,7 @@ namespace SmartRss
 			string opmlFilePath = @"http://www.milara.example/Feeds/picks.xml";
 			OpmlBrowser f = new OpmlBrowser(_feeds2, _config, _resManager, opmlFilePath, false);
 			f.ShowDialog();
-			this._dirty = f.Dirty;
+			this._dirty = this._dirty || f.Dirty;
 		}
 
 		/// ---------------------------------------------------------------------
@@ -261,7 +261,7 @@ namespace SmartRss
 			// Set before ShowDialog so the text is in place when the browser opens.
 			f.IntroText = "Sign up an account at www.bloglines.com";
 			f.ShowDialog();
-			this._dirty = f.Dirty;
+			this._dirty = this._dirty || f.Dirty;
 		}
 
 		

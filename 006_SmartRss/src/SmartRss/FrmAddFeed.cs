@@ -310,7 +310,7 @@ namespace SmartRss
 			rf.ShowDialog();
 			// Copied before the error check, so the caller sees changes even when the form stays
 			// open after an error.
-			_dirty = rf.Dirty;
+			_dirty = _dirty || rf.Dirty;
 			bool HasError = rf.HasError;
 			rf = null;
 
@@ -365,7 +365,7 @@ namespace SmartRss
         }
 
         /// <summary>
-        /// Closes without fetching. Dirty keeps the value from the last Go.
+        /// Closes without fetching. Dirty keeps any change an earlier Go made.
         /// </summary>
         private void mnuMenu_Click(object sender, System.EventArgs e)
         {

@@ -339,7 +339,7 @@ namespace SmartRss
             r = new RetrieveFeeds(_config, _resManager, cl, _feeds2, false);
             r.ShowDialog();
 
-            _dirty = r.Dirty;
+            _dirty = _dirty || r.Dirty;
             bool aborted=r.HasError;
             r = null;
 
