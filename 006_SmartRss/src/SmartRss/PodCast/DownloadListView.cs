@@ -314,6 +314,7 @@ namespace SmartRss.PodCast
 			p.Dispose();
 			f.Dispose();
 			typeBmp.Dispose();
+			font.Dispose();
 		}
 		#endregion
 		
