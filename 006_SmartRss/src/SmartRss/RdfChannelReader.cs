@@ -38,7 +38,10 @@ namespace SmartRss
 							channel.Title = HttpUtility.HtmlDecode(_reader.ReadString());
 						break;
 					case "link":
-						channel.Link = HttpUtility.UrlDecode(_reader.ReadString());
+						// Only the first link is kept; later link elements, such as an image or
+						// text-input link, are ignored.
+						if (string.IsNullOrEmpty(channel.Link))
+							channel.Link = HttpUtility.UrlDecode(_reader.ReadString());
 						break;
 					case "creator":
 						channel.WebMaster = HttpUtility.HtmlDecode(_reader.ReadString());

@@ -48,7 +48,11 @@ namespace SmartRss
 							
 							break;
 						case "link":
-							channel.Link = HttpUtility.UrlDecode(_reader.ReadString().Trim());
+							// Only the first link is kept; an image or text-input link comes later.
+							if (channel.Link == "")
+							{
+								channel.Link = HttpUtility.UrlDecode(_reader.ReadString().Trim());
+							}
 							break;
 						case "webMaster": 
 						case "creator":
