@@ -110,7 +110,8 @@ namespace SmartRss
 						// the new item has its own DesFileName.
 						Helper.DeleteItemDescriptionFile(config.SubDataPath, this[itemIndex].DesFileName);
 						newItem.NewlyAdded = true;
-						this[itemIndex] = newItem;
+						List2.RemoveAt(itemIndex);
+						InsertAt(this.FindInsertPos(newItem.PubDate), newItem);
 						return 1;
 					}
 					else
