@@ -278,11 +278,10 @@ namespace SmartRss
 		
 		private void mnuDone_Click(object sender, System.EventArgs e)
 		{
-			// Set before validation, so the result is already OK even when validation fails and
-			// the form stays open.
-			this.DialogResult = DialogResult.OK;
+			// Set only once validation passes, so the form stays open when validation fails.
 			if (ValidateFields())
 			{
+				this.DialogResult = DialogResult.OK;
 				SetupSchedule();
 				Close();
 			}
@@ -463,8 +462,11 @@ namespace SmartRss
 
 			if (chkUseSchedule.Checked)
 			{
-				// The combo must have a selection here; a null SelectedItem makes int.Parse throw.
-				this._config.ScheduleHour = int.Parse((string)this.comboEveryHour.SelectedItem);
+				// Without a selection in the combo the stored hour is kept.
+				if (this.comboEveryHour.SelectedItem != null)
+				{
+					this._config.ScheduleHour = int.Parse((string)this.comboEveryHour.SelectedItem);
+				}
 				this._config.ScheduleMinute = int.Parse(this.txtMinutes.Text.Trim());
 				// Stored as "H:M" from the raw text without zero padding, for example "7:5".
 				this._config.StartAppTime = this.txtStartTimeH.Text.Trim() + ":" + this.txtStartTimeM.Text.Trim();
