@@ -1323,6 +1323,15 @@ namespace SmartRss
                 return;
             }
 
+            if (this._preFetchBrowser == null)
+            {
+                this._preFetchBrowser = new OpenNETCF.Windows.Forms.WebBrowser();
+                this._preFetchBrowser.Parent = this;
+                this._preFetchBrowser.Bounds = this.ClientRectangle;
+                this._preFetchBrowser.Visible = false;
+                this._preFetchBrowser.DocumentCompleted += new OpenNETCF.Windows.Forms.WebBrowserDocumentCompletedEventHandler(this._preFetchBrowser_DocumentCompleted);
+            }
+
             this._preFetchBrowser.Clear();
             this._preFetchBrowser.DocumentText = this.feeds2.PreFetchedHtml;
             // Cleared after use so the same HTML is not rendered again for the next channel.
@@ -2392,6 +2401,10 @@ namespace SmartRss
                     // reboot keeps the start time without the five-minute offset. The wake-up
                     // trigger below uses that time, while the re-arm timer uses the offset one.
                     System.DateTime reboot = f0;
+                    if (System.DateTime.Now >= reboot)
+                    {
+                        reboot = reboot.AddDays(1);
+                    }
                     f0 = f0.AddMinutes(5);
 
 
