@@ -151,6 +151,7 @@ namespace MelvoVio.ShopEdge.OM
 				{
 					isAborted = "false";
 				}
+				SetSearchEventHandlers(false);
 				SetSearchEventHandlers(true);
 				// Wish-list searches return a list ID that is kept and passed to the next
 				// wish-list call.
@@ -188,6 +189,7 @@ namespace MelvoVio.ShopEdge.OM
 				{
 					isAborted = "false";
 				}
+				SetReviewEventHandlers(false);
 				SetReviewEventHandlers(true);
 				itemReview.GetReviews(amazonProductId);
 			}
@@ -448,6 +450,7 @@ namespace MelvoVio.ShopEdge.OM
 			}
 			catch (Exception exception)
 			{
+				Query_OnException(exception);
 			}
 		}
 
@@ -476,6 +479,7 @@ namespace MelvoVio.ShopEdge.OM
 			}
 			catch (Exception exception)
 			{
+				Query_OnException(exception);
 			}
 		}
 
