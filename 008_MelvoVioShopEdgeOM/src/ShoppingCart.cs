@@ -165,6 +165,10 @@ namespace MelvoVio.ShopEdge.OM
 						// Since the price would be "NA" for some products,
 						// Do nothing for such a case
 					}
+					catch (ArgumentOutOfRangeException)
+					{
+						// Empty or too short price, nothing to add
+					}
 				}
 			}
 			
