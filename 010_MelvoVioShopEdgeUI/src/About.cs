@@ -66,6 +66,10 @@ namespace MelvoVio.ShopEdge.UI
 
 		protected override void Dispose(bool disposing)
 		{
+			if (disposing)
+			{
+				ApplicationEx.RemoveMessageHandler(this);
+			}
 			base.Dispose(disposing);
 		}
 

@@ -25,6 +25,12 @@ namespace MelvoVio.ShopEdge.UI
 				handlers.Add(handler);
 		}
 
+		public static void RemoveMessageHandler(IMessageFilter handler)
+		{
+			lock (handlers)
+				handlers.Remove(handler);
+		}
+
 		public static void Run(Form mainForm)
 		{
 			Application.AddMessageFilter(new Relay());

@@ -61,6 +61,10 @@ namespace MelvoVio.ShopEdge.UI
 
 		protected override void Dispose( bool disposing )
 		{
+			if (disposing)
+			{
+				ApplicationEx.RemoveMessageHandler(this);
+			}
 			base.Dispose( disposing );
 		}
 
