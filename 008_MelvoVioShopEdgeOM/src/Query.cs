@@ -119,8 +119,8 @@ namespace MelvoVio.ShopEdge.OM
 		#region Public Methods
 		/// <summary>
 		/// Builds the service request from the current properties and starts it; results arrive
-		/// later through BuildSearchResults. SearchFieldList must be set before calling, and every
-		/// failure here is swallowed.
+		/// later through BuildSearchResults. SearchFieldList must be set before calling; a failure
+		/// here is reported through OnException.
 		/// </summary>
 		public void ExecuteQuery()
 		{
@@ -166,6 +166,7 @@ namespace MelvoVio.ShopEdge.OM
 			}
 			catch (Exception exception)
 			{
+				Query_OnException(exception);
 			}
 		}
 

@@ -143,7 +143,8 @@ namespace MelvoVio.ShopEdge.UI
             switch((WindowMessage)m.Msg)
             {
                 case WindowMessage.WM_CLOSE:
-                    AbortDataLoad();
+                    if (menuAddToCart.Text.Equals("Cancel"))
+                        AbortDataLoad();
                     break;
 
                 case WindowMessage.WM_HIBERNATE:

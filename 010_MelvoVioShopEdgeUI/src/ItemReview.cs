@@ -107,7 +107,8 @@ namespace MelvoVio.ShopEdge.UI
 			switch((WindowMessage)m.Msg)
 			{
 				case WindowMessage.WM_CLOSE:
-					AbortDataLoad();
+					if(menuItemNextReview.Text.Equals("Cancel"))
+						AbortDataLoad();
 					break;
 				case WindowMessage.WM_HIBERNATE:
 					break;
@@ -572,8 +573,7 @@ namespace MelvoVio.ShopEdge.UI
 					else
 					{
 						resultItem.Review.CurrentPage-=1;
-						System.Threading.Thread thread = new System.Threading.Thread(new System.Threading.ThreadStart(this.BuildMenuItems));
-						thread.Start();
+						this.BuildMenuItems();
 						buildMenu = true;
 						this.currentPageReviewNumber = 5;
 						this.BuildPage();
@@ -695,8 +695,7 @@ namespace MelvoVio.ShopEdge.UI
 					else
 					{
 						resultItem.Review.CurrentPage+= 1;
-						System.Threading.Thread thread = new System.Threading.Thread(new System.Threading.ThreadStart(this.BuildMenuItems));
-						thread.Start();
+						this.BuildMenuItems();
 						buildMenu = true;
 						this.currentPageReviewNumber = 1;
 						this.BuildPage();
@@ -849,7 +848,8 @@ namespace MelvoVio.ShopEdge.UI
                 // out and the up-arrow code goes to the previous review. Every key is marked
                 // handled, so the read-only box ignores typing.
                 if(28 == e.KeyChar) {
-                    MenuItemNextReview_Click(menuItemNextReview, e);
+                    if(menuItemNextReview.Enabled)
+                        MenuItemNextReview_Click(menuItemNextReview, e);
                 } 
                 else if(27 == e.KeyChar) {
                     // Back out
@@ -874,12 +874,14 @@ namespace MelvoVio.ShopEdge.UI
                 else if (57441 == e.KeyChar)
                 {
                     // Down Arrow
-                    MenuItemNextReview_Click(menuItemNextReview, e);
+                    if(menuItemNextReview.Enabled)
+                        MenuItemNextReview_Click(menuItemNextReview, e);
                 }
                 else if (57440 == e.KeyChar)
                 {
                     // Up Arrow
-                    DisplayPreviousReview();
+                    if(customerReviewNumber > 1)
+                        DisplayPreviousReview();
                 }
 			}
 			catch(Exception exception)

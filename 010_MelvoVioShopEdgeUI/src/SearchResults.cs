@@ -112,7 +112,8 @@ namespace MelvoVio.ShopEdge.UI
 				case  (int)WindowMessage.WM_CLOSE:	
 				{
 					// Closing the window stops any load still in flight.
-					AbortDataLoad();
+					if (this.menuItemLeft.Text.Equals("Cancel"))
+						AbortDataLoad();
 					break;
 				}
 				case (int)WindowMessage.WM_HOTKEY:
