@@ -824,7 +824,7 @@ namespace MelvoVio.ShopEdge.UI
 				// whole input, not just part of it. In this branch fields 2 and 3 are not trimmed.
 				this.textBoxSearchField1.Text = this.textBoxSearchField1.Text.Trim();//removing the blank spaces
 				string input = this.textBoxSearchField1.Text;
-				string regStr = @"(([a-z]*[A-Z]*)+[0-9]*[_]*)+[@](([a-z]*[A-Z]*)+[0-9]*[_]*)+[.][a-z]+([.][a-z]+)?";
+				string regStr = @"^[A-Za-z0-9_.-]*[@][A-Za-z0-9_.-]*[.][A-Za-z]+$";
 				Regex r = new Regex(regStr);
 				try
 				{
