@@ -454,6 +454,15 @@ namespace MelvoVio.ShopEdge.UI
 		}
 
 		/// <summary>
+		/// Builds the sort by and goto page menus on the UI thread
+		/// </summary>
+		private void BuildMenus(object sender, System.EventArgs e)
+		{
+			BuildSortMenu();
+			BuildGotoPageMenu();
+		}
+
+		/// <summary>
 		/// This method is used to load data from Amazon Web Services
 		/// </summary>
 		private void LoadData()
@@ -470,7 +479,9 @@ namespace MelvoVio.ShopEdge.UI
 				// Handlers are added on every load. BuildUI and the exception handlers detach
 				// DataAvailable again, so one result does not build the page several times.
 				query.DataAvailable += new Query.DataAvailableEventHandler (this.BuildUI);  
+                query.OnWebException -= new Query.WebExceptionEventHandler(this.SearchResults_OnWebException);
                 query.OnWebException += new Query.WebExceptionEventHandler(this.SearchResults_OnWebException);
+                query.OnException -= new Query.ExceptionEventHandler(this.SearchResults_OnException);
                 query.OnException += new Query.ExceptionEventHandler(this.SearchResults_OnException);
 				query.ExecuteQuery();
 					
@@ -514,14 +525,14 @@ namespace MelvoVio.ShopEdge.UI
 				// Stored before the menus and list are built, because all of them read this field.
 				this.searchResult = searchResult;
 
-				//Build sort by submenu 
-				new Thread(new ThreadStart(this.BuildSortMenu)).Start();
-
-				// Build goto page sub menu
-				new Thread(new ThreadStart(this.BuildGotoPageMenu)).Start();
+				//Build sort by and goto page sub menus in org UI thread context
+				Invoke(new System.EventHandler(this.BuildMenus));
 
 				//Build search result list view in org UI thread context
 				Invoke(new System.EventHandler(this.BuildSearchResultListView));
+
+				// The new sort order is in place, so there is nothing to restore later.
+				lastSortOption = string.Empty;
 
 				//Reset the navigation context
 				WindowManager.Windows.WhereFrom = WhereFrom.None;
