@@ -593,14 +593,24 @@ namespace MelvoVio.ShopEdge.UI
 			}
 			finally
 			{
-				// This runs on the worker thread, so the progress panel is hidden through Invoke
-				// on the UI thread.
-				this.Invoke(new EventHandler(this.HideProgressBar));
 				// Marks the transfer as finished. This sits in finally so that the close wait in
-				// PreFilterMessage ends even when the transfer throws.
+				// PreFilterMessage ends even when the transfer throws, and comes before the Invoke
+				// below so that wait never holds up the UI thread the Invoke needs.
 				lock(threadRunning)
 				{
 					threadRunning = "false";
+				}
+				// This runs on the worker thread, so the progress panel is hidden through Invoke
+				// on the UI thread. The form may already be closed by then.
+				try
+				{
+					this.Invoke(new EventHandler(this.HideProgressBar));
+				}
+				catch(ObjectDisposedException)
+				{
+				}
+				catch(InvalidOperationException)
+				{
 				}
 			}
         }
