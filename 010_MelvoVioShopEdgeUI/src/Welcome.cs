@@ -25,6 +25,7 @@ namespace MelvoVio.ShopEdge.UI
 		private System.Windows.Forms.ComboBox comboBoxLocale;
 		private string configThreadStatus = string.Empty;
 		private string exitRequest = string.Empty;
+		private readonly object statusLock = new object();
 		private IntPtr windowHandle = IntPtr.Zero;
 		
 		private WhereFrom backPage;
@@ -281,7 +282,7 @@ namespace MelvoVio.ShopEdge.UI
 			{
 				// The exit flag is read by the loader thread when setup ends, so Exit takes effect
 				// only after loading finishes.
-				lock (exitRequest)
+				lock (statusLock)
 				{
 					exitRequest = "true";
 				}
@@ -349,7 +350,7 @@ namespace MelvoVio.ShopEdge.UI
 
 		private void LoadSetupDetails()
 		{
-			lock(configThreadStatus)
+			lock(statusLock)
 			{
 				configThreadStatus = "running";
 			}
@@ -359,30 +360,33 @@ namespace MelvoVio.ShopEdge.UI
 				"Version.txt");
 			Query.SetServiceUrl();
 			initializer.Setup();
-			lock(configThreadStatus)
+			bool exitRequested;
+			lock(statusLock)
 			{
 				configThreadStatus = "stopped";
+				exitRequested = exitRequest.Equals("true");
 			}
-			lock(exitRequest)
+			if(!exitRequested)
 			{
-				if(!exitRequest.Equals("true"))
+				// Screen changes go through Invoke because this method runs on the worker
+				// thread, not the UI thread.
+				this.Invoke(new EventHandler(GotoSearchPage));
+			}
+			else
+			{
+				try
 				{
-					// Screen changes go through Invoke because this method runs on the worker
-					// thread, not the UI thread.
-					this.Invoke(new EventHandler(GotoSearchPage));
-					labelLoading.Visible = false;
+					this.Invoke(new EventHandler(CloseWelcome));
 				}
-				else
+				catch(Exception)
 				{
-					try
-					{
-						this.Close();
-					}
-					catch(Exception)
-					{
-					}
 				}
 			}
+		}
+
+		private void CloseWelcome(object sender, System.EventArgs e)
+		{
+			this.Close();
 		}
 
 		/// <summary>
@@ -403,6 +407,7 @@ namespace MelvoVio.ShopEdge.UI
 			{
 				WindowManager.Windows.NewWindow(new Search(WhereFrom.None), WhereFrom.None);
 			}
+			labelLoading.Visible = false;
 		}
 	}
 }
