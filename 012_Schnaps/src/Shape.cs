@@ -119,8 +119,15 @@ namespace Schnaps
 		
 			// Set the form region (and disable it's ability to redraw....this prevents flicker in PPC)
 			Utils.SetWindowRgn(hForm, Region, 1);
+			// The window now owns the region.
+			m_hRgn = IntPtr.Zero;
 		}
 
-		public void Dispose() => Utils.DeleteObject(m_hRgn);
+		public void Dispose()
+		{
+			if (m_hRgn != IntPtr.Zero)
+				Utils.DeleteObject(m_hRgn);
+			m_hRgn = IntPtr.Zero;
+		}
     } 
 } 
