@@ -120,9 +120,9 @@ namespace Sanktrum
 		public static void DropDownArtefact()
 		{
 			if (SelectedIndex >= 0) {
-				// Picking up is refused when mdft is 1 and four counted artefacts are already
+				// Picking up is refused when mdfl is 1 and four counted artefacts are already
 				// carried.
-				if (arts[SelectedIndex].mdft == 1 && ArtCount >=4) {
+				if (arts[SelectedIndex].mdfl == 1 && ArtCount >=4) {
 					Shared.SH.Output(Shared.MessageType.MSG_NOTICE, "Your unit has maximum artefacts weared already!", DateTime.Now, 0, 0, 0, true, false);
 					return;
 				}
@@ -141,7 +141,7 @@ namespace Sanktrum
 
 		public static void GetArtefactInfo()
 		{
-			if (bart != null && bart.Down) {
+			if (bart != null && bart.Down && bart.ArtefactInfo != null) {
 				// Simple bold and break tags are removed so the description reads as a plain
 				// notice.
 				string s = bart.ArtefactInfo.sz_desc;
@@ -301,13 +301,13 @@ namespace Sanktrum
 
 					// Usable 1 with both counters at zero acts at once. The Use button then does
 					// not stay down, and the early return leaves Drop enabled.
-					if (bart.ArtefactInfo.usable == 1 && bart.Artefact.c_count == 0 && bart.Artefact.t_count == 0) {
+					if (bart.ArtefactInfo != null && bart.ArtefactInfo.usable == 1 && bart.Artefact.c_count == 0 && bart.Artefact.t_count == 0) {
 						Shared.ShGui.pDrawFrm.btnArtUse.FixedClick = false;
 						Shared.ShGui.pDrawFrm.btnArtUse.Down = false;
 						Shared.ShGui.pDrawFrm.btnArtUse.Enabled = true;
 						Shared.ShGui.pDrawFrm.btnArtDrop.Enabled = true;
 						return;
-					} else if (bart.ArtefactInfo.usable == 2 && bart.Artefact.c_count == 0 && bart.Artefact.t_count == 0) {
+					} else if (bart.ArtefactInfo != null && bart.ArtefactInfo.usable == 2 && bart.Artefact.c_count == 0 && bart.Artefact.t_count == 0) {
 						Shared.ShGui.pDrawFrm.btnArtUse.FixedClick = true;
 						Shared.ShGui.pDrawFrm.btnArtUse.Enabled = true;
 					} else {
