@@ -112,15 +112,18 @@ namespace Sanktrum.Shared
 		{
 			if(list.Count > 0)
 			{
-				foreach(TextDrawer td in list)
+				lock(SH.L)
 				{
-					if(td.started)
-					if(td.count > 0) 
+					foreach(TextDrawer td in list)
 					{
-						td.count --;
-						td.c -= td.step;
-						td.oo += td.oostep;
-						td.instep ++;
+						if(td.started)
+						if(td.count > 0) 
+						{
+							td.count --;
+							td.c -= td.step;
+							td.oo += td.oostep;
+							td.instep ++;
+						}
 					}
 				}
 				SH.Post(SH.State.Redraw);
@@ -177,10 +180,13 @@ namespace Sanktrum.Shared
 			{
 				ArrayList removeList = new ArrayList();
 				TextDrawer tclast = null;
-				foreach(TextDrawer td in list)
+				lock(SH.L)
 				{
-					tclast = td;
-					if(td.Draw() <= 0) removeList.Add(td);
+					foreach(TextDrawer td in list)
+					{
+						tclast = td;
+						if(td.Draw() <= 0) removeList.Add(td);
+					}
 				}
 				// The next queued message starts once the last listed one has had more than 10
 				// ticks, so queued messages appear staggered.
