@@ -335,13 +335,14 @@ namespace Sanktrum.TCP
                     {
                         HRecv(buff, 0, 1);
 
-                        // The declared length is capped at 40, so any extra parameter bytes stay
-                        // unread in the stream.
-                        if (buff[0] > 40) buff[0] = 40;
+                        // All declared parameter bytes are read from the stream; only the first 40
+                        // are kept.
                         inSize = buff[0];
+                        if (inSize > buff.Length) buff = new byte[inSize];
 
                         HRecv(buff, 0, inSize);
 
+                        if (inSize > 40) inSize = 40;
                         cmd.ReadParameters(buff, inSize); 
                     }
 
