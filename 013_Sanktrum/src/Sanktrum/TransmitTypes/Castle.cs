@@ -81,11 +81,10 @@ namespace Sanktrum.TransmitTypes
             Array.Copy(BitConverter.GetBytes(h_upgrade), 0, buff, 19, 2);
             Array.Copy(BitConverter.GetBytes(h_siege), 0, buff, 21, 2);
             Array.Copy(BitConverter.GetBytes(id_sieger), 0, buff, 23, 4);
-            // Copies name.Length bytes, which matches the encoded length only when each character
-            // encodes to one byte; a null or over-long name throws.
-            Array.Copy(System.Text.Encoding.Default.GetBytes(name), 0, buff, 27, name.Length);
-            Array.Copy(System.Text.Encoding.Default.GetBytes(owner), 0, buff, 58, owner.Length);
-            Array.Copy(System.Text.Encoding.Default.GetBytes(kingdom), 0, buff, 89, kingdom.Length);
+            // Copies the encoded bytes, at most 31 per field; a null name throws.
+            Array.Copy(System.Text.Encoding.Default.GetBytes(name), 0, buff, 27, Math.Min(System.Text.Encoding.Default.GetBytes(name).Length, 31));
+            Array.Copy(System.Text.Encoding.Default.GetBytes(owner), 0, buff, 58, Math.Min(System.Text.Encoding.Default.GetBytes(owner).Length, 31));
+            Array.Copy(System.Text.Encoding.Default.GetBytes(kingdom), 0, buff, 89, Math.Min(System.Text.Encoding.Default.GetBytes(kingdom).Length, 31));
 
             Array.Copy(BitConverter.GetBytes(dwAccess), 0, buff, 120, 4);
             return buff;
