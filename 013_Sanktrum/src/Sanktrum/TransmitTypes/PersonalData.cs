@@ -72,20 +72,20 @@ namespace Sanktrum.TransmitTypes
 
 			byte[] temp;
 
-			// The added zero ends the string on the wire; text that encodes to more than 31 bytes
-			// overflows its slot and throws at the last field.
+			// The added zero ends the string on the wire; text that encodes to more than 30 bytes
+			// is cut so the last byte of its slot stays zero.
 			temp=System.Text.Encoding.Default.GetBytes(this.FirstName+'\0');
-			Array.Copy(temp,0,buff,0,temp.Length);
+			Array.Copy(temp,0,buff,0,Math.Min(temp.Length,30));
 			temp=System.Text.Encoding.Default.GetBytes(this.SecondName+'\0');
-			Array.Copy(temp,0,buff,1*31,temp.Length);
+			Array.Copy(temp,0,buff,1*31,Math.Min(temp.Length,30));
 			temp=System.Text.Encoding.Default.GetBytes(this.HomePage+'\0');
-			Array.Copy(temp,0,buff,2*31,temp.Length);
+			Array.Copy(temp,0,buff,2*31,Math.Min(temp.Length,30));
 			temp=System.Text.Encoding.Default.GetBytes(this.EMail+'\0');
-			Array.Copy(temp,0,buff,3*31,temp.Length);
+			Array.Copy(temp,0,buff,3*31,Math.Min(temp.Length,30));
 			temp=System.Text.Encoding.Default.GetBytes(this.ICQ+'\0');
-			Array.Copy(temp,0,buff,4*31,temp.Length);
+			Array.Copy(temp,0,buff,4*31,Math.Min(temp.Length,30));
 			temp=System.Text.Encoding.Default.GetBytes(this.City+'\0');
-			Array.Copy(temp,0,buff,5*31,temp.Length);
+			Array.Copy(temp,0,buff,5*31,Math.Min(temp.Length,30));
 			
 			return buff;
 		}
