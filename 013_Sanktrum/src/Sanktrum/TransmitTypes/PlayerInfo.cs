@@ -76,6 +76,7 @@ namespace Sanktrum.TransmitTypes
             {
                 MemoryStream ms = new MemoryStream();
                 ms.Write(flag, 0, (int)flag_length);
+                ms.Position = 0;
                 Flag = new Bitmap(ms);
                 // The top-left pixel's colour becomes transparent when the flag is drawn through
                 // ia.
