@@ -59,6 +59,7 @@ namespace Sanktrum.TransmitTypes
 
 		public object Clone()
 		{
+			if(this.buff==null) return new Transmitter();
 			return new Transmitter().Parse(this.ToData());
 		}
 
