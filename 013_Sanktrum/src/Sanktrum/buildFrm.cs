@@ -344,8 +344,8 @@ namespace Sanktrum
 				CTCPCmd pkt = new CTCPCmd(TCP_CMD.CMD_CHANGE_CASTLE_NAME);
                 SH.GetCastleCenter(SH.Castles[SH.SEL_X, SH.SEL_Y].type, SH.SEL_X, SH.SEL_Y, ref x, ref y);
 
-				pkt.SetPW(1, 1, SH.SEL_X);
-				pkt.SetPW(1, 2, SH.SEL_Y);
+				pkt.SetPW(1, 1, x);
+				pkt.SetPW(1, 2, y);
 				// The name is sent in the device default code page with a trailing NUL terminator.
 				pkt.Attach(Encoding.Default.GetBytes(this.textCastleName.Text+'\0'));
 				this.textCastleName.Enabled = false;
