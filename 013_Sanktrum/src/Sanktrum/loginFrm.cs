@@ -565,8 +565,8 @@ namespace Sanktrum
 					this.Show();
 					ShGui.pDrawFrm.Hide();
 					this.btnJoin.Enabled	= true;
-					this.btnL.Enabled		= true;
-					this.btnR.Enabled		= true;
+					this.btnL.Enabled		= SH.PartiesIndex > 0;
+					this.btnR.Enabled		= SH.PartiesIndex < SH.Parties.Count-1;
 					break;
 				}
 
