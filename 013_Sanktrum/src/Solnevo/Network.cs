@@ -715,6 +715,7 @@ namespace Sanktrum
 									// Copies of both units are kept before changes so a test
 									// combat can show the result and then restore them.
 									tmp_unit_dst = (TransmitTypes.Unit)(unit_dst.Clone());
+									bool						src_known = null != unit_src;
 
 									// A missing attacker is replaced by a placeholder bomb at the
 									// source cell, so the message and markers still work.
@@ -820,8 +821,15 @@ namespace Sanktrum
 									if (Shared.ShGui.pDrawFrm.mu_test_combat.Checked && unit_dst.id_tbl_player==Shared.SH.UID)
 									{
 										text = "TC: " + text;
-										unit_dst = (TransmitTypes.Unit)(tmp_unit_dst.Clone());
-										unit_src = (TransmitTypes.Unit)(tmp_unit_src.Clone());
+										unit_dst.CopyFrom(tmp_unit_dst);
+										unit_src.CopyFrom(tmp_unit_src);
+										if (cmd.GetPB(1, 1) == 0)
+										{
+											Shared.SH.SetFog(unit_dst.x, unit_dst.y, (ushort)unit_dst.rov, 1);
+											Shared.SH.Units.Add(unit_dst);
+										}
+										if (cmd.GetPB(1, 2) == 0 && src_known)
+											Shared.SH.Units.Add(unit_src);
 									}
 
 									if (cmd.GetPB(1, 3) > 0)
