@@ -77,6 +77,8 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
             }//try
             catch (Exception ex)
             {
+                if (OnException != null)
+                    OnException(ex);
             }//catch
         }//GetReviews
 
