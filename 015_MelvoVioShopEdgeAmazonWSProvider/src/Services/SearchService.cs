@@ -142,6 +142,8 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
             }//try
             catch (Exception ex)
             {
+                if (OnException != null)
+                    OnException(ex);
                 
             }//catch
         }//Search
@@ -415,8 +417,10 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
                             }
                             itemResponse.OperationRequest = listLookupResponse.OperationRequest;
                         }
-                        // If the list is missing, this sends the previous itemResponse, or null if
-                        // none was made.
+                        else {
+                            itemResponse = null;
+                        }
+                        // If the list is missing, this sends null, which the caller reads as no items.
                         DataAvailable(itemResponse);
                     }//try
                     catch (WebException webException) {
