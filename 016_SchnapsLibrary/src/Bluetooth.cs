@@ -30,6 +30,10 @@ namespace SchnapsLibrary
         /// reconnect.
         /// </summary>
         string lastCommand = "";
+        /// <summary>
+        /// The start of a deal that has not fully arrived yet; the next read is appended to it.
+        /// </summary>
+        string pendingIn = "";
 
 
         public Bluetooth(Game g)
@@ -70,6 +74,7 @@ namespace SchnapsLibrary
             cmdRecevied = true;
             tableCleared = true;
             lastCommand = "";
+            pendingIn = "";
             drawed = false;
         }
 
@@ -173,7 +178,8 @@ namespace SchnapsLibrary
             string cmdIn = "";
             try
             {
-                cmdIn = byteArrayToString(inPort.Input);
+                cmdIn = pendingIn + byteArrayToString(inPort.Input);
+                pendingIn = "";
                 CommandChecker(cmdIn);
             }
             catch (Exception host)
@@ -301,6 +307,11 @@ namespace SchnapsLibrary
         {
             try
             {
+                if (cmd.StartsWith("Deal") && cmd.Length < 148)
+                {
+                    pendingIn = cmd;
+                    return;
+                }
                 if (cmd.Length > 4)
                     if (cmd.StartsWith("Thrw") && cmd.Length > 5)
                     {
@@ -450,7 +461,11 @@ namespace SchnapsLibrary
             {
                 Message("Error transmiting your move! Reconnect and try again!");
                 WriteToErrorLog(host.Message + " " + cmd + " " + param);
-                lastCommand = "";
+                // A tracked move that failed was not applied here, so it is not pending either.
+                if (lastCommand == cmd.ToString() + param)
+                    cmdRecevied = true;
+                if (cmdRecevied)
+                    lastCommand = "";
 
                 return false;
             }
