@@ -154,16 +154,31 @@ namespace SchnapsLibrary
             }
         }
         /// <summary>
-        /// Copies the array of card references, not the cards. The unlock loop therefore also
-        /// clears Locked on the cards in this hand.
+        /// Copies each card and the suit statistics. The unlock loop clears Locked only on the
+        /// copies, not on the cards in this hand.
         /// </summary>
         public object Clone()
         {
             Hand retCards = new Hand();
             retCards.cards = (Card[])this.cards.Clone();
             retCards.count = count;
+            retCards.hasPik = hasPik;
+            retCards.hasHerc = hasHerc;
+            retCards.hasKara = hasKara;
+            retCards.hasTref = hasTref;
+            retCards.countPik = countPik;
+            retCards.countHerc = countHerc;
+            retCards.countKara = countKara;
+            retCards.countTref = countTref;
+            retCards.topPik = topPik;
+            retCards.topHerc = topHerc;
+            retCards.topKara = topKara;
+            retCards.topTref = topTref;
             for (int i = 0; i < 5; i++)
+            {
+                retCards[i] = (Card)this[i].Clone();
                 retCards[i].Locked = false;
+            }
             return retCards;
         }
     }
