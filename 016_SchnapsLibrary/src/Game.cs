@@ -811,7 +811,8 @@ namespace SchnapsLibrary
         }
         private void table_TableCleard()
         {
-            TableCleard();
+            if (TableCleard != null)
+                TableCleard();
         }
         private void player_Called20(Player p)
         {

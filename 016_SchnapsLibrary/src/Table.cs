@@ -65,11 +65,12 @@ namespace SchnapsLibrary
           /// </summary>
           public void ClearTabel()
           {
-               // Fresh empty cards replace those played; TableCleard is raised without a null
-               // check.
+               // Fresh empty cards replace those played; TableCleard is raised only when
+               // a handler has subscribed.
                firstCard = new Card();
                secondCard = new Card();
-               TableCleardEvent();
+               if (TableCleardEvent != null)
+                    TableCleardEvent();
           }
 
           #endregion
