@@ -168,17 +168,25 @@ namespace SPExcel.Tests
 		{
 			string sub = Path.Combine(dir, "sub");
 			Directory.CreateDirectory(sub);
+			File.WriteAllText(Path.Combine(sub, "old.csv"), "1;2\n");
+			string error = null;
 			using(MainForm f = Start())
 			{
 				Drive(() => Click(f, "menuNewFile_Click"),
 					nf => {
 						Get<ComboBox>(nf, "RowsTb").Text = "2";
 						Get<ComboBox>(nf, "ColsTb").Text = "3";
-						Get<TextBox>(nf, "FileNameBox").Text = "Made";
+						Get<TextBox>(nf, "FileNameBox").Text = "Old";
 						Click(nf, "menuChangeFldr_Click");
+						// The name of an existing sheet is refused, and another name can be given.
+						Click(nf, "mnuDone_Click");
+						error = Get<Label>(nf, "ErrorLabel").Text;
+						Get<TextBox>(nf, "FileNameBox").Text = "Made";
 						Click(nf, "mnuDone_Click");
 					},
 					fb => PickInBrowser(fb, "sub"));
+				Assert.Equal("1;2\n", File.ReadAllText(Path.Combine(sub, "old.csv")));
+				Assert.Equal("Création du fichier impossible", error);
 				Assert.Equal(";;\n;;\n", File.ReadAllText(Path.Combine(sub, "made.csv")).Replace("\r", ""));
 				Assert.Equal(2, Table(f, "Values").Rows.Count);
 				Assert.Equal(3, Table(f, "Values").Columns.Count);
