@@ -123,6 +123,11 @@ namespace Sanktrum.Tests
 			Click(ShGui.pLoginFrm, "btnR_Click");
 			Assert.Equal("Closed party", Ui(() => ShGui.pLoginFrm.lblGameName.Text));
 			Assert.Equal("2/2", Ui(() => ShGui.pLoginFrm.lblGames.Text));
+			// A refused join on the last party leaves no arrow past the end of the list.
+			Click(ShGui.pLoginFrm, "btnJoin_Click");
+			WaitFor(() => BoxText.Contains("Only one account per map allowed."));
+			WaitUi(() => ShGui.pLoginFrm.btnJoin.Enabled);
+			Assert.False(Ui(() => ShGui.pLoginFrm.btnR.Enabled));
 			Click(ShGui.pLoginFrm, "btnL_Click");
 			Assert.Equal("Stand-in party", Ui(() => ShGui.pLoginFrm.lblGameName.Text));
 		}
@@ -295,7 +300,7 @@ namespace Sanktrum.Tests
 		{
 			InGame();
 			_settFrm f = Ui(() => new _settFrm());
-			Ui(delegate { f.textFN.Text = "Ann"; });
+			Ui(delegate { f.textFN.Text = "Ann"; f.textCity.Text = "M\u00fcnchenstein \u00fcber Gr\u00fcnw\u00e4ldchen"; });
 			Click(f, "btnData_Click");
 			WaitFor(() => Srv.Log.Contains("personal data of 1001 stored: ['Ann'"));
 			string name = "Player" + Guid.NewGuid().ToString("N").Substring(0, 6);

@@ -78,6 +78,10 @@ namespace Sanktrum.Tests
 			p.id = 7; p.sz_game_name = "Party"; p.size_x = 40; p.size_y = 13; p.castles_left = 3;
 			PartyDescription p2 = (PartyDescription)new PartyDescription().Parse(p.ToData());
 			Assert.Equal("7 Party 40 13 3 125", p2.id + " " + p2.sz_game_name + " " + p2.size_x + " " + p2.size_y + " " + p2.castles_left + " " + p.ToData().Length);
+			Castle c = new Castle();
+			c.id = 11; c.name = "K\u00f6nigsburg"; c.owner = "J\u00f6rg"; c.kingdom = "Kingdom";
+			Castle c2 = (Castle)new Castle().Parse(c.ToData());
+			Assert.Equal("11 K\u00f6nigsburg J\u00f6rg Kingdom", c2.id + " " + c2.name + " " + c2.owner + " " + c2.kingdom);
 		}
 
 		/// <summary>Runs a rule on a small game of the shared state while the program is offline.</summary>
