@@ -155,11 +155,20 @@ namespace Schnaps.Tests
 
 				b.ReplaceTrump(b.Player1);
 				pump.Until(() => a.StockVisibleCard == "GHerc2");
+				// A call whose sending fails is not made, and after a reconnect it is made again once.
+				pump.Settle();
+				Environment.SetEnvironmentVariable("SERIAL_TCP_BASE", "70000");
+				b.Call20(b.Player1);
+				Environment.SetEnvironmentVariable("SERIAL_TCP_BASE", null);
+				Assert.Equal("Error transmiting your move! Reconnect and try again!", Messages.Last());
+				As(b); b.Connect();
+				pump.Settle();
 				// Each move waits for the peer's receipt of the one before ("Last move was not received...").
 				pump.Until(() => { if (b.Player1.PlayersTricks.TrickCount < 20) b.Call20(b.Player1); return a.Player2.PlayersTricks.TrickCount == 20; });
 				pump.Until(() => { if (b.Player1.PlayersTricks.TrickCount < 60) b.Call40(b.Player1); return a.Player2.PlayersTricks.TrickCount == 60; });
 				pump.Until(() => { if (!b.StockG.Closed) b.CloseStock(b.Player1); return a.StockG.Closed; });
 				Assert.Equal(turned, a.Player2.PlayersHand[Enumerable.Range(0, 5).First(i => a.Player2.PlayersHand[i].Path == turned)].Path);
+				Assert.Equal(b.Player1.PlayersTricks.TrickCount, a.Player2.PlayersTricks.TrickCount);
 			});
 		}
 
@@ -233,6 +242,13 @@ namespace Schnaps.Tests
 				raw.Open();
 				raw.Output = System.Text.Encoding.ASCII.GetBytes("TxOKClrTNameZed");
 				pump.Until(() => b.Player2.Name == "Zed");
+				// A deal that arrives in two reads is dealt whole.
+				string deal = "Deal77" + string.Join(",", new[] { "Herc", "Kara", "Pik", "Tref" }.SelectMany(s => new[] { "2", "3", "4", "10", "11" }.Select(r => "G" + s + r)));
+				raw.Output = System.Text.Encoding.ASCII.GetBytes(deal.Substring(0, 70));
+				pump.Settle();
+				raw.Output = System.Text.Encoding.ASCII.GetBytes(deal.Substring(70));
+				pump.Until(() => b.StockG != null);
+				Assert.Equal("GHerc11,GHerc10,GHerc4,GHerc3,GHerc2", Cards(b.Player1));
 				raw.Dispose();
 			});
 		}
