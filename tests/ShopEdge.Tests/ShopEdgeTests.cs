@@ -212,7 +212,7 @@ namespace ShopEdge.Tests
 		public void CartTotalSkipsUnpricedItemsAndKeepsTwoDecimals()
 		{
 			MelvoVio.ShopEdge.OM.ShoppingCart cart = new MelvoVio.ShopEdge.OM.ShoppingCart();
-			foreach (string price in new[] { "$10.25", "NA", "$2.25" })
+			foreach (string price in new[] { "$10.25", "NA", "", "$2.25" })
 			{
 				ResultItem item = new ResultItem();
 				item.AmazonProductId = price;
