@@ -145,6 +145,15 @@ namespace SmartRss.Tests
 			Assert.Equal(1, news.NewItemCount);
 			Assert.Equal(3, news.TotalItemCount);
 			Assert.Equal("Un-Categorized", news.Category);
+
+			// A damaged count in the list file: the next start still has both channels.
+			string list = Path.Combine(Dir, "SmartRss.xml");
+			File.WriteAllText(list, File.ReadAllText(list).Replace("<newItemCount>2<", "<newItemCount>two<"));
+			f = new mainFrm();
+			f.Show();
+			Application.DoEvents();
+			Assert.Equal(2, Get<Feeds2>(f, "feeds2").Count);
+			Close(f);
 		}
 
 		[Fact]
@@ -375,6 +384,76 @@ namespace SmartRss.Tests
 			FrmSettings s = new FrmSettings(Config(), Helper.GetResManager());
 			s.Shown += delegate { Get<MenuItem>(s, "mnuDone").PerformClick(); };
 			Assert.Equal(DialogResult.OK, s.ShowDialog());
+		}
+
+		/// <summary>Answers each message box the program shows, as the user does with OK.</summary>
+		static Timer MessageCloser()
+		{
+			Timer closer = new Timer();
+			closer.Interval = 100;
+			closer.Tick += delegate
+			{
+				foreach (Form open in Application.OpenForms)
+					if (open.GetType().Name == "MessageBoxForm") { open.Close(); break; }
+			};
+			closer.Start();
+			return closer;
+		}
+
+		[Fact]
+		public void ScheduleSettings_DoneKeepsABadValueOpenAndSavesAGoodOne()
+		{
+			SmartRssConfig c = Config();
+			ScheduleSettings s = new ScheduleSettings(c, Helper.GetResManager());
+			s.Show();
+			Get<CheckBox>(s, "chkUseSchedule").Checked = true;
+			Get<TextBox>(s, "txtMinutes").Text = "75";
+			Timer closer = MessageCloser();
+			Get<MenuItem>(s, "mnuDone").PerformClick();
+			closer.Stop();
+			Assert.Equal(DialogResult.None, s.DialogResult);
+			Get<TextBox>(s, "txtMinutes").Text = "30";
+			// The desktop's editable combo drops its selection on Enter.
+			Get<ComboBox>(s, "comboEveryHour").SelectedIndex = -1;
+			Get<MenuItem>(s, "mnuDone").PerformClick();
+			Assert.Equal(DialogResult.OK, s.DialogResult);
+			Assert.True(c.UseSchedule);
+			Assert.Equal(30, c.ScheduleMinute);
+			Assert.Equal(1, c.ScheduleHour);
+			s.Dispose();
+		}
+
+		[Fact]
+		public void ScheduledFetch_PreFetchTurnedOnFromMenu_TakesTheNews()
+		{
+			Directory.CreateDirectory(Path.Combine(Dir, "Data"));
+			string feed = Path.Combine(Dir, "Data", "pics.xml");
+			string item = "<item><title>{0}</title><description>&lt;img src=\"http://www.feeds.example/{0}.png\"&gt;</description></item>";
+			File.WriteAllText(feed, "<rss version=\"2.0\"><channel><title>Pics</title>" + string.Format(item, "a") + "</channel></rss>");
+			Feeds2 feeds = new Feeds2(Config(), null);
+			feeds.AddChannel(new Rss20Reader(feed).Read(), null);
+			feeds.ToFile();
+			File.WriteAllText(feed, "<rss version=\"2.0\"><channel><title>Pics</title>" + string.Format(item, "b") + string.Format(item, "a") + "</channel></rss>");
+
+			mainFrm f = new mainFrm();
+			f.Show();
+			Application.DoEvents();
+			Timer closer = MessageCloser();
+			Get<MenuItem>(f, "mnuPreFetchImages").PerformClick();
+			closer.Stop();
+			// The timer's thread runs the scheduled fetch.
+			Exception error = null;
+			System.Threading.Thread timer = new System.Threading.Thread(delegate ()
+			{
+				try { Call(f, "GetNewsTimerProc", (object)null); } catch (Exception e) { error = e; }
+			});
+			timer.IsBackground = true;
+			timer.Start();
+			for (int t = 0; t < 500 && timer.IsAlive; t++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+			Assert.Null(error);
+			Assert.False(timer.IsAlive);
+			Assert.Equal(2, Get<Feeds2>(f, "feeds2")[0].TotalItemCount);
+			Close(f);
 		}
 
 		[Fact]
