@@ -65,12 +65,11 @@ namespace SmartDeviceTest
 				FileStream fs = new FileStream(sPath, FileMode.Open);
 				XmlTextReader xr = new XmlTextReader(fs);
 				xr.XmlResolver = null;
-				bool flag = false;
-				int ii = 0;
+				bool fInChannel = false;
+				int nItem = 0;
 				// Each channel starts again from the first programme.
 				nIndToSel = 0;
-				TimeSpan curTimeSpan=new TimeSpan(0);
-				curTimeSpan=DateTime.Now.TimeOfDay;
+				TimeSpan curTimeSpan=DateTime.Now.TimeOfDay;
 				// The first two letters of the weekday name prefix the channel in the title.
 				this.Text="["+GetCurDate().Substring(0,2)+"] "+sCName;
 				double dMinTime=Double.MaxValue;
@@ -79,7 +78,7 @@ namespace SmartDeviceTest
 					if (xr.NodeType == XmlNodeType.EndElement) {
 						// Reading stops at the end of the matched channel's element. Closing tags
 						// of other channels are skipped.
-						if (xr.Name == "Channel" && flag) 
+						if (xr.Name == "Channel" && fInChannel) 
 						{
 							break;
 						}
@@ -95,19 +94,19 @@ namespace SmartDeviceTest
 						xr.Read();
 						if (xr.Value == sCName) 
 						{
-							flag=true;
+							fInChannel=true;
 						}
 
 					}
 					if (xr.Name == "Item") 
 					{
-						if (flag) 
+						if (fInChannel) 
 						{
 							
 							bool fInfo=false;
 							if (xr.GetAttribute("Info")!=null) fInfo=true;
 							olv.Items.Add(new TVItem(xr.GetAttribute("Time"), xr.GetAttribute("Prog"), fInfo));
-							ii++;
+							nItem++;
 
 							
 							// Time must be "HH?MM": two-digit hours and minutes at fixed offsets.
@@ -122,7 +121,7 @@ namespace SmartDeviceTest
 							if (curTimeSpan.TotalMinutes>=360 && curTimeSpan.TotalMinutes-curProgTimeSpan.TotalMinutes<dMinTime && curTimeSpan.TotalMinutes-curProgTimeSpan.TotalMinutes>0)
 							{
 								dMinTime=Math.Abs(curTimeSpan.TotalMinutes-curProgTimeSpan.TotalMinutes);
-								nIndToSel=ii;
+								nIndToSel=nItem;
 							} //time > 06:00
 							// Before 06:00 the schedule day began yesterday. Any item at 06:00 or
 							// later is taken as a candidate, and any earlier item that started
@@ -134,19 +133,19 @@ namespace SmartDeviceTest
 								if (curProgTimeSpan.TotalMinutes>=360) 
 								{
 									dMinTime=1440-curProgTimeSpan.TotalMinutes;
-									nIndToSel=ii;
+									nIndToSel=nItem;
 								}
 								if (curTimeSpan.TotalMinutes>curProgTimeSpan.TotalMinutes)
 								{
 									dMinTime=Math.Abs(curTimeSpan.TotalMinutes-curProgTimeSpan.TotalMinutes);
-									nIndToSel=ii;
+									nIndToSel=nItem;
 								}
 							}
 						
-						}//if flag
+						}//if fInChannel
 					}//if item
 				}//while
-				// ii is counted after the Add, so nIndToSel holds a 1-based position and is
+				// nItem is counted after the Add, so nIndToSel holds a 1-based position and is
 				// shifted back to the 0-based list index. A result of 0 means no item matched.
 				if (nIndToSel>0) nIndToSel=nIndToSel-1;
 				xr.Close();
@@ -164,8 +163,8 @@ namespace SmartDeviceTest
 
 			string s1;
 			s1=Enum.ToObject(typeof(DayOfWeek),MainForm.nCurDay).ToString();
-			// Before 06:00 the previous weekday's file is used. On Sunday that is Saturday, value
-			// 6, because nCurDay-1 would fall below the enum range.
+			// Before 06:00 the previous weekday's file is used. On Sunday that is Saturday, named
+			// directly, because nCurDay-1 would fall below the enum range.
 			if (DateTime.Now.Hour<6)
 			{
 				if (MainForm.nCurDT.DayOfWeek!=DayOfWeek.Sunday)
@@ -174,7 +173,7 @@ namespace SmartDeviceTest
 				}
 				else
 				{
-					s1=Enum.ToObject(typeof(DayOfWeek), 6).ToString();
+					s1=DayOfWeek.Saturday.ToString();
 				}
 			}
 			return s1;
