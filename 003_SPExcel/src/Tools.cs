@@ -47,12 +47,11 @@ namespace SPExcel
         /// </summary>
         public static void SetInputMode(InputModes InputMode)
         {
-            IntPtr wParam = new IntPtr(0);
+            IntPtr wParam = IntPtr.Zero;
             IntPtr lParam = new IntPtr((int)InputMode);
 
-            Message m = new Message();
             IntPtr hWnd = GetFocus();
-            m = Message.Create(hWnd, 222, wParam, lParam);
+            Message m = Message.Create(hWnd, 222, wParam, lParam);
 
             MessageWindow.PostMessage(ref m);
         }
