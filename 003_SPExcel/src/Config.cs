@@ -120,8 +120,8 @@ namespace SPExcel
                 {
                     // Keys are matched case-insensitively and with spaces trimmed, so "Header =
                     // True" is read as key "header".
-                    param = line.Split(Convert.ToChar("="))[0].ToLower().Trim();
-                    val = line.Split(Convert.ToChar("="))[1].Trim();
+                    param = line.Split('=')[0].ToLower().Trim();
+                    val = line.Split('=')[1].Trim();
                     // Unknown keys are skipped, and a key that appears twice keeps its last value.
                     switch (param)
                     {

@@ -239,7 +239,7 @@ namespace SPExcel
 			{
 				DirectoryInfo di = new DirectoryInfo(path);
 				// A filter such as "*.csv|*.txt" runs GetFiles once per pattern, in that order.
-				foreach(string s1 in this.m_filterstring.Split(Convert.ToChar("|")))
+				foreach(string s1 in this.m_filterstring.Split('|'))
 				{
 					foreach(FileInfo f in di.GetFiles(s1))
 					{

@@ -161,8 +161,8 @@ namespace SPExcel
 					// "#VAL?", not just the bad reference.
 					try
 					{
-						ColX = int.Parse(element.Split(Convert.ToChar(":"))[0]) - 1;
-						LineY = int.Parse(element.Split(Convert.ToChar(":"))[1]) - 1;
+						ColX = int.Parse(element.Split(':')[0]) - 1;
+						LineY = int.Parse(element.Split(':')[1]) - 1;
 						sb = sb.Append(theDg[ColX, LineY].ToString());
 					}
 					catch
@@ -207,7 +207,7 @@ namespace SPExcel
 					replace = replace.Replace("])", "");
 					replace = replace.Replace("],[", ":");
 
-					string[] tabCoord = replace.Split(Convert.ToChar(":"));
+					string[] tabCoord = replace.Split(':');
 					string replaceStr = "";
 					int[] tabSorted = SortCellArray(tabCoord);
 					// Walks the rectangle column by column. For corners 1:1 and 2:2 with all cells
@@ -255,7 +255,7 @@ namespace SPExcel
 					replace = replace.Replace("])", "");
 					replace = replace.Replace("],[", ":");
 
-					string[] tabCoord = replace.Split(Convert.ToChar(":"));
+					string[] tabCoord = replace.Split(':');
 					string replaceStr = "";
 					StringBuilder sb = new StringBuilder();
 					int[] tabSorted = SortCellArray(tabCoord);
@@ -273,7 +273,7 @@ namespace SPExcel
 						}
 					}
 					replaceStr = sb.ToString();
-					replaceStr = replaceStr.TrimEnd(Convert.ToChar("+"));
+					replaceStr = replaceStr.TrimEnd('+');
 					// The divisor counts every cell of the rectangle, empty ones included. For
 					// example, 3 and 5 in a 2x2 range with two empty cells give "((3+5)/4)".
 					int cellCount = (1 + tabSorted[2] - tabSorted[0]) * (1 + tabSorted[3] - tabSorted[1]);
@@ -306,7 +306,7 @@ namespace SPExcel
 					replace = replace.Replace("])", "");
 					replace = replace.Replace("],[", ":");
 
-					string[] tabCoord = replace.Split(Convert.ToChar(":"));
+					string[] tabCoord = replace.Split(':');
 					string replaceStr = "";
 					int tabSum = 0;
 					int[] tabSorted = SortCellArray(tabCoord);
@@ -358,7 +358,7 @@ namespace SPExcel
 					replace = replace.Replace("])", "");
 					replace = replace.Replace("],[", ":");
 
-					string[] tabCoord = replace.Split(Convert.ToChar(":"));
+					string[] tabCoord = replace.Split(':');
 					string replaceStr = "";
 					int maxValue;
 					int[] tabSorted = SortCellArray(tabCoord);
@@ -418,7 +418,7 @@ namespace SPExcel
 					replace = replace.Replace("])", "");
 					replace = replace.Replace("],[", ":");
 
-					string[] tabCoord = replace.Split(Convert.ToChar(":"));
+					string[] tabCoord = replace.Split(':');
 					string replaceStr = "";
 					int minValue;
 					int[] tabSorted = SortCellArray(tabCoord);
