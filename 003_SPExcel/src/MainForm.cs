@@ -101,9 +101,7 @@ namespace SPExcel
 			{
 				// Arguments are joined with spaces, so a file path that contains spaces and was
 				// split into several arguments is rebuilt.
-				string tmpArg= String.Join(" ",args);
-				tmpArg= tmpArg.Trim();
-				myFile.Path= tmpArg;
+				myFile.Path= String.Join(" ",args).Trim();
 				DisplayCsv();
 			}
 		}
@@ -850,11 +848,11 @@ namespace SPExcel
 		{
 			ds.Tables["Formulas"].Columns.Add();
 			ds.Tables["Values"].Columns.Add();
-			int tmpint= ds.Tables["Values"].Columns.Count;
+			int colCount= ds.Tables["Values"].Columns.Count;
 			for(int i=0; i < ds.Tables["Values"].Rows.Count; i++)
 			{
 				// The new value column is filled with "" through the grid, one cell per row.
-				this.MyDg[i,tmpint-1]="";
+				this.MyDg[i,colCount-1]="";
 			}			
 			// AcceptChanges commits the new column and the blank cells in both tables.
 			ds.AcceptChanges();
