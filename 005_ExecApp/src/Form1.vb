@@ -46,20 +46,19 @@ Public Class Form1
 	Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Me.Hide
 		
-		Dim k As Int32
-		Dim i As PROCESS_INFORMATION
-		Dim strT As String
+		Dim result As Int32
+		Dim procInfo As PROCESS_INFORMATION
+		Dim exePath As String
 		
-		strT = Me.AppDir & "Stopwatch.exe"
+		exePath = Me.AppDir & "Stopwatch.exe"
 		
-		i = New PROCESS_INFORMATION
 		' The literal 0 selects the Int32 overload, so no command line is passed, and zero flags
 		' start the child running rather than suspended.
-		k = CreateProcess (strT, 0,0,0,0,0,0,0,0, i)
-		If k > 0 Then 
+		result = CreateProcess (exePath, 0,0,0,0,0,0,0,0, procInfo)
+		If result > 0 Then 
 			' Closing only releases this launcher's handles; the stopwatch keeps running.
-			CloseHandle(i.hProcess)
-			CloseHandle(i.hThread)
+			CloseHandle(procInfo.hProcess)
+			CloseHandle(procInfo.hThread)
 		End If
 		
 		' Exits whether or not the launch succeeded.
@@ -69,12 +68,10 @@ Public Class Form1
 	
 	Private Function AppDir() as string
 		Dim strT As String
-		Dim strF As String
 		strT = System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName 
 		' Keeps the trailing backslash so a file name can be appended. With no backslash the index
 		' is -1 + 1 = 0, giving an empty string.
-		strF = strT.Substring(0,strT.LastIndexOf(IO.Path.DirectorySeparatorChar)+1)
-		AppDir = strF
+		AppDir = strT.Substring(0,strT.LastIndexOf(IO.Path.DirectorySeparatorChar)+1)
 	End Function
 	
 
