@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 
 Public Class Form1
-    Public strtext, bp, fName As String
+    Public strtext, logEntry, fName As String
     Public cSec, cMin, cHour, cDay, cMonth, cYear
 
     ''' <summary>
@@ -32,7 +32,7 @@ Public Class Form1
         ' rewrites with the new entry appended.
         ReadFile()
         BuildString()
-        strtext = strtext + bp
+        strtext = strtext + logEntry
         WriteFile()
         Me.Menu = Nothing
         Application.Exit()
@@ -64,7 +64,7 @@ Public Class Form1
     End Sub
     Private Sub BuildString()
 
-        bp = ""
+        logEntry = ""
         cDay = Day(Now)
         cMonth = Month(Now)
         cYear = Year(Now)
@@ -81,8 +81,8 @@ Public Class Form1
         If (cHour < 10) Then
             cHour = "0" & cHour
         End If
-        bp = cHour & ":" & cMin & ":" & cSec
-        bp = bp + " - " + pstatus.b1
+        logEntry = cHour & ":" & cMin & ":" & cSec
+        logEntry = logEntry + " - " + pstatus.b1
     End Sub
 
 
@@ -90,7 +90,7 @@ Public Class Form1
         Dim reader As TextReader
         Dim allLines() As String
         Dim i As Integer
-        Dim filename As String = String.Empty
+        Dim filename As String
 
         'create log dir if not excists
         If (IO.Directory.Exists(AppDir() + "log\") = False) Then
@@ -121,7 +121,7 @@ Public Class Form1
     Private Sub WriteFile()
         Dim fs As FileStream
         Dim sw As StreamWriter
-        Dim filename As String = String.Empty
+        Dim filename As String
 
         Dim Enc As Encoding = Encoding.Default
 
@@ -132,7 +132,6 @@ Public Class Form1
             IO.File.Create(filename).Close()
         End If
 
-        Enc = Encoding.Default
         ' Truncate requires an existing file, hence the create above.
         fs = New FileStream(filename, FileMode.Truncate)
         sw = New StreamWriter(fs, Enc)
