@@ -101,8 +101,8 @@ int CreateProcess(const char *image, const char *cmdline, void *pa, void *ta, in
     child = fork();
     if (child == 0) {
         /* The grandchild runs the program, so the caller never has to reap it. */
-        pid_t g = fork();
-        if (g == 0) {
+        pid_t grandchild = fork();
+        if (grandchild == 0) {
             close(fds[0]);
             close(fds[1]);
             setsid();
@@ -112,7 +112,7 @@ int CreateProcess(const char *image, const char *cmdline, void *pa, void *ta, in
                 execlp("mono", "mono", exe, (char *)NULL);
             _exit(127);
         }
-        write(fds[1], &g, sizeof g);
+        write(fds[1], &grandchild, sizeof grandchild);
         _exit(0);
     }
     close(fds[1]);
