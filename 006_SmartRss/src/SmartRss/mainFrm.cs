@@ -2316,8 +2316,8 @@ namespace SmartRss
             // example, if today is 2024/03/05 and StartAppTime is "07:30", then fStr is
             // "2024/03/05 07:30". AddDays(1) then makes that 2024/03/06 07:30.
             string fStr = System.DateTime.Now.ToString("yyyy/MM/dd ") + this._theConfig.StartAppTime;
-            System.DateTime ff = System.DateTime.Parse(fStr);
-            ff = ff.AddDays(1);
+            System.DateTime reboot = System.DateTime.Parse(fStr);
+            reboot = reboot.AddDays(1);
             if (this._theConfig.StartAppTriggerHandle > 0)
             {
                 UserNotifications.ClearNotification(this._theConfig.StartAppTriggerHandle);
@@ -2328,7 +2328,7 @@ namespace SmartRss
             {
                 string streamPath;
                 streamPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetModules()[0].FullyQualifiedName) + "\\SmartRss.exe";
-                this._theConfig.StartAppTriggerHandle = (int)UserNotifications.RunApplication(streamPath, "", ff);
+                this._theConfig.StartAppTriggerHandle = (int)UserNotifications.RunApplication(streamPath, "", reboot);
             }
             catch
             {
@@ -2354,27 +2354,26 @@ namespace SmartRss
                 // minutes.
                 string fStr = System.DateTime.Now.ToString("yyyy/MM/dd HH:");
                 fStr = fStr + this._theConfig.ScheduleMinute.ToString() + ":00";
-                System.DateTime f0 = System.DateTime.Parse(fStr);
+                System.DateTime nextRun = System.DateTime.Parse(fStr);
 
-                if (System.DateTime.Now >= f0)
+                if (System.DateTime.Now >= nextRun)
                 {
-                    f0 = f0.AddHours(1);
+                    nextRun = nextRun.AddHours(1);
                 }
 
-                System.TimeSpan f1 = f0 - System.DateTime.Now;
+                System.TimeSpan dueTime = nextRun - System.DateTime.Now;
                 // The repeat period is ScheduleHour hours in milliseconds. For example, 3 gives
                 // 3*3600*1000 = 10800000 ms. The long cast is applied before multiplying, so large
                 // hour counts do not overflow int.
-                long f2 = (long)this._theConfig.ScheduleHour * 60 * 60 * 1000;
+                long period = (long)this._theConfig.ScheduleHour * 60 * 60 * 1000;
 
                 if (_getNewsTimer == null)
                 {
-                    TimerCallback f3 = new TimerCallback(GetNewsTimerProc);
-                    _getNewsTimer = new System.Threading.Timer(f3, null, (long)f1.TotalMilliseconds, f2);
+                    _getNewsTimer = new System.Threading.Timer(new TimerCallback(GetNewsTimerProc), null, (long)dueTime.TotalMilliseconds, period);
                 }
                 else
                 {
-                    _getNewsTimer.Change((long)f1.TotalMilliseconds, f2);
+                    _getNewsTimer.Change((long)dueTime.TotalMilliseconds, period);
                 }
 
                 // The hidden browser is created only once and only when pre-fetch is on. It is
@@ -2397,34 +2396,33 @@ namespace SmartRss
                 if (this._theConfig.StartApp)
                 {
                     fStr = System.DateTime.Now.ToString("yyyy/MM/dd ") + this._theConfig.StartAppTime;
-                    f0 = System.DateTime.Parse(fStr);
+                    nextRun = System.DateTime.Parse(fStr);
                     // reboot keeps the start time without the five-minute offset. The wake-up
                     // trigger below uses that time, while the re-arm timer uses the offset one.
-                    System.DateTime reboot = f0;
+                    System.DateTime reboot = nextRun;
                     if (System.DateTime.Now >= reboot)
                     {
                         reboot = reboot.AddDays(1);
                     }
-                    f0 = f0.AddMinutes(5);
+                    nextRun = nextRun.AddMinutes(5);
 
 
-                    if (System.DateTime.Now >= f0)
+                    if (System.DateTime.Now >= nextRun)
                     {
-                        f0 = f0.AddDays(1);
+                        nextRun = nextRun.AddDays(1);
                     }
 
-                    f1 = f0 - System.DateTime.Now;
+                    dueTime = nextRun - System.DateTime.Now;
                     // Once a day in milliseconds: 24*60*60*1000 = 86400000.
-                    f2 = 24 * 60 * 60 * 1000;
+                    period = 24 * 60 * 60 * 1000;
 
                     if (_setTriggerTimer == null)
                     {
-                        TimerCallback f3 = new TimerCallback(SetTriggerTimerProc);
-                        _setTriggerTimer = new System.Threading.Timer(f3, null, (long)f1.TotalMilliseconds, f2);
+                        _setTriggerTimer = new System.Threading.Timer(new TimerCallback(SetTriggerTimerProc), null, (long)dueTime.TotalMilliseconds, period);
                     }
                     else
                     {
-                        _setTriggerTimer.Change((long)f1.TotalMilliseconds, f2);
+                        _setTriggerTimer.Change((long)dueTime.TotalMilliseconds, period);
                     }
 
                     // Any earlier trigger is cleared before a new one is registered, so at most
