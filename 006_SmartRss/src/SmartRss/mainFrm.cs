@@ -258,16 +258,13 @@ namespace SmartRss
         /// </summary>
         private void keyFilter_KeyProc(int key)
         {
-            int i;
-            
-            i = key;
-            switch (i)
+            switch (key)
             {
-                case 50:
+                case (int)Keys.D2:
                     this.MoveToPreviousArticle();
                     break;
 
-                case 53:
+                case (int)Keys.D5:
                     this.MoveToNextArticle();
                     break;                
             }
