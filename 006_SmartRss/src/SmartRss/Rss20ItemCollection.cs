@@ -10,21 +10,21 @@ namespace SmartRss
 	public class Rss20ItemCollection
 	{
 		#region constructor, data member and properties
-		private ArrayList _list2;
-		public ArrayList List2
+		private ArrayList _list;
+		public ArrayList List
 		{
-			get {return _list2;}
-			set {_list2 = value;}
+			get {return _list;}
+			set {_list = value;}
 		}
 
 		public void Clear()
 		{
-			_list2.Clear();
+			_list.Clear();
 		}
 
 		public Rss20ItemCollection()
 		{
-			List2 = new ArrayList();
+			List = new ArrayList();
 		}
 
 
@@ -33,8 +33,8 @@ namespace SmartRss
 		#region capsuling
 		public Rss20Item this[int index]
 		{
-			get {return (Rss20Item) List2[index];}
-			set {List2[index] = value;}
+			get {return (Rss20Item) List[index];}
+			set {List[index] = value;}
 		}
 
 		/// <summary>
@@ -42,13 +42,13 @@ namespace SmartRss
 		/// </summary>
 		public int Add(Rss20Item value)
 		{
-			List2.Add(value);
+			List.Add(value);
 			return 1;
 		}
 
 		public int InsertAt(int pPos, Rss20Item pNewItem)
 		{
-			List2.Insert(pPos, pNewItem);
+			List.Insert(pPos, pNewItem);
 
 			return 1;
 		}
@@ -77,7 +77,7 @@ namespace SmartRss
 				{
 					// The old entry is removed before inserting at 0, so itemIndex is no longer
 					// valid afterwards. compareItem was saved earlier for this reason.
-					List2.RemoveAt(itemIndex);
+					List.RemoveAt(itemIndex);
 					InsertAt(0, newItem);
 
 					string str = SmartRssFile.ReadFile(config.SubDataPath, compareItem.DesFileName);
@@ -110,7 +110,7 @@ namespace SmartRss
 						// the new item has its own DesFileName.
 						Helper.DeleteItemDescriptionFile(config.SubDataPath, this[itemIndex].DesFileName);
 						newItem.NewlyAdded = true;
-						List2.RemoveAt(itemIndex);
+						List.RemoveAt(itemIndex);
 						InsertAt(this.FindInsertPos(newItem.PubDate), newItem);
 						return 1;
 					}
@@ -131,27 +131,27 @@ namespace SmartRss
 			{
 				Helper.DeleteItemDescriptionFile(config.SubDataPath, this[i].DesFileName);
 			}
-			List2.RemoveRange(index, count);
+			List.RemoveRange(index, count);
 		}
 
 		public int Count
 		{
-			get {return List2.Count;}
+			get {return List.Count;}
 		}
 		#endregion
 
 		#region sort
-		public void Sort2()
+		public void Sort()
 		{
 			Rss20ItemComparer comparer = new Rss20ItemComparer();
-			this.List2.Sort(comparer);
+			this.List.Sort(comparer);
 		}
 		#endregion
 
 		#region find item
 		public int FindIndexByGuid(string guid)
 		{
-			for (int i = 0; i < List2.Count; i++)
+			for (int i = 0; i < List.Count; i++)
 			{
 				if (this[i].Guid == guid)
 					return i;
@@ -166,7 +166,7 @@ namespace SmartRss
 		/// </summary>
 		public int FindInsertPos(DateTime pDate)
 		{
-			for (int i = List2.Count - 1; i >= 0; i--)
+			for (int i = List.Count - 1; i >= 0; i--)
 			{
 				if (this[i].PubDate >= pDate)
 					return i+1;
