@@ -31,7 +31,7 @@ namespace SmartRss {
         /// the string as UTF-8 so a wrong declared encoding or unresolvable DTD no longer stops
         /// parsing.
         /// </summary>
-        private Rss20Channel read2()
+        private Rss20Channel readCleaned()
         {
             string content =Helper.GetHTMLFromUrl(_url);
 
@@ -73,7 +73,7 @@ namespace SmartRss {
         }
 
         /// <summary>
-        /// Each failure of the direct read triggers one full second download through read2, whose
+        /// Each failure of the direct read triggers one full second download through readCleaned, whose
         /// errors surface as SmartRssException.
         /// </summary>
         public Rss20Channel Read() {
@@ -83,11 +83,11 @@ namespace SmartRss {
             try {
                 return doRead(reader);
             }catch (XmlException){
-                return read2();
+                return readCleaned();
             }catch(NotSupportedException) {
-                return read2();
+                return readCleaned();
             }catch(WebException){
-                return read2();
+                return readCleaned();
             }finally{
                 reader.Close();
             }
