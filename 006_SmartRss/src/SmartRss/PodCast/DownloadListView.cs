@@ -155,26 +155,26 @@ namespace SmartRss.PodCast
 			// because DrawItem shortens their titles to fit.
 			if(index==SelectedIndex)
 			{
-				SizeF tmpSizeF=Helper.MeasureStringExtend(e.Graphics,show.Title,font,width);
-				Items[index].Height=(int)(tmpSizeF.Height)+1;
-				Items[index].SubItemHeight[0]=((int)tmpSizeF.Height);
+				SizeF titleSize=Helper.MeasureStringExtend(e.Graphics,show.Title,font,width);
+				Items[index].Height=(int)(titleSize.Height)+1;
+				Items[index].SubItemHeight[0]=((int)titleSize.Height);
 			}
 			else
 			{
-				SizeF tmpSizeF=e.Graphics.MeasureString(show.Title,font);
-				Items[index].Height=(int)(tmpSizeF.Height)+1;
-				Items[index].SubItemHeight[0]=((int)tmpSizeF.Height);
+				SizeF titleSize=e.Graphics.MeasureString(show.Title,font);
+				Items[index].Height=(int)(titleSize.Height)+1;
+				Items[index].SubItemHeight[0]=((int)titleSize.Height);
 			}
 			
 			// The status row uses a font one point smaller. Its height is at least one line of
 			// sample text, so a downloading show still gets room for its bar when Msg is empty,
 			// plus 3 pixels of padding.
 			font=new Font(font.Name,font.Size-1,FontStyle.Regular);
-			SizeF tmpSizeF1=e.Graphics.MeasureString("AHWl98%",font);
-			int heightSubSecond=(int)tmpSizeF1.Height;
+			SizeF statusSize=e.Graphics.MeasureString("AHWl98%",font);
+			int heightSubSecond=(int)statusSize.Height;
 
-			tmpSizeF1=Helper.MeasureStringExtend(e.Graphics,show.Msg,font,width);
-			heightSubSecond=heightSubSecond > (int)tmpSizeF1.Height ?  heightSubSecond : (int)tmpSizeF1.Height;
+			statusSize=Helper.MeasureStringExtend(e.Graphics,show.Msg,font,width);
+			heightSubSecond=heightSubSecond > (int)statusSize.Height ?  heightSubSecond : (int)statusSize.Height;
 			this.items[index].Height+=heightSubSecond+3;
 
 			Items[index].SubItemHeight[1]=(heightSubSecond+3);
@@ -204,7 +204,7 @@ namespace SmartRss.PodCast
 				contentColor=this.ForeColor;
 			}
 			
-			SolidBrush f=new SolidBrush(contentColor);
+			SolidBrush brush=new SolidBrush(contentColor);
 
 			PodcastShow show=(PodcastShow)Items[e.Index].Tag;
 
@@ -261,7 +261,7 @@ namespace SmartRss.PodCast
 				title=Helper.ShortString(show.Title,e.Graphics,font,width);
 			}
 			RectangleF rectFirst=new Rectangle(rect.X+typeBmp.Width+8-this.HScrollBar.Value,rect.Top,width,heightSubFirst);
-			e.Graphics.DrawString(title,font,f,rectFirst);
+			e.Graphics.DrawString(title,font,brush,rectFirst);
 
 			rectFirst=new Rectangle(rect.X+typeBmp.Width+8-this.HScrollBar.Value,rect.Top+heightSubFirst,width,heightSubSecond);
 			font=new Font(font.Name,font.Size-1,FontStyle.Regular);
@@ -269,7 +269,7 @@ namespace SmartRss.PodCast
 			// instead.
 			if(show.State!=PodcastShowState.Downloading)
 			{
-				e.Graphics.DrawString(show.Msg,font,f,rectFirst);
+				e.Graphics.DrawString(show.Msg,font,brush,rectFirst);
 			}
 			else
 			{
@@ -298,13 +298,13 @@ namespace SmartRss.PodCast
 				ProgressBar loadingBar=new ProgressBar(e.Graphics,barRect,Color.Green,Color.Yellow,show.Length);
 				loadingBar.PaintProgressBar(show.DownloadedLength);
 				string progress=percent.ToString("P")+" - " + downloaded;
-				SizeF fStr=e.Graphics.MeasureString(progress,font);
+				SizeF progressSize=e.Graphics.MeasureString(progress,font);
 				// Centres the label in the bar row. A 60-pixel label in a 200-pixel width starts
 				// 70 pixels in.
-				int topSpan=(int)((heightSubSecond-fStr.Height)/2);
-				int leftSpan=(int)((width-fStr.Width)/2);
-				RectangleF drawString=new Rectangle(rect.X+typeBmp.Width+8+leftSpan-this.HScrollBar.Value,rect.Top+heightSubFirst+topSpan+1,(int)fStr.Width,(int)fStr.Height);
-				e.Graphics.DrawString(progress,font,f,drawString);
+				int topSpan=(int)((heightSubSecond-progressSize.Height)/2);
+				int leftSpan=(int)((width-progressSize.Width)/2);
+				RectangleF drawString=new Rectangle(rect.X+typeBmp.Width+8+leftSpan-this.HScrollBar.Value,rect.Top+heightSubFirst+topSpan+1,(int)progressSize.Width,(int)progressSize.Height);
+				e.Graphics.DrawString(progress,font,brush,drawString);
 			}
 
 			Pen p=new Pen(Color.DarkGray);
@@ -312,7 +312,7 @@ namespace SmartRss.PodCast
 			// is visible.
 			e.Graphics.DrawLine(p,1,rect.Top+rect.Height,this.ClientSize.Width-(this.VScrollBar.Visible ?  this.VScrollBar.Width : 2),rect.Top+rect.Height);
 			p.Dispose();
-			f.Dispose();
+			brush.Dispose();
 			typeBmp.Dispose();
 			font.Dispose();
 		}
