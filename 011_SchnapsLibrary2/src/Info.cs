@@ -26,8 +26,8 @@ namespace SchnapsLibrary2
             BackColor = Color.FromArgb(193, 137, 100);
             // The label takes the form color so it blends with the painted image.
             label1.BackColor = BackColor;
-            btnOk.BackgroundImage = (Bitmap)Resources.GetImage("ok");
-            btnOk.BackgroundImagePressed = (Bitmap)Resources.GetImage("okDown");
+            btnOk.BackgroundImage = Resources.GetImage("ok");
+            btnOk.BackgroundImagePressed = Resources.GetImage("okDown");
         }
 
         protected override void Dispose(bool disposing) 
@@ -50,9 +50,9 @@ namespace SchnapsLibrary2
             // Texts over 49 characters switch to a 7-point regular font so they fit the 106x55
             // label; shorter ones use 8-point bold.
             if (mess.Length > 49)
-                label1.Font = new Font(label1.Font.Name, (float)7, FontStyle.Regular);
+                label1.Font = new Font(label1.Font.Name, 7, FontStyle.Regular);
             else
-                label1.Font = new Font(label1.Font.Name, (float)8, FontStyle.Bold);
+                label1.Font = new Font(label1.Font.Name, 8, FontStyle.Bold);
 
             label1.Text = mess;
             // Blocks until the OK click sets DialogResult, which closes the modal form.

@@ -132,7 +132,7 @@ namespace Schnaps
 					int iOffset = (Height - y - 1) * scLine + (x * 3);
 					// The first stored byte lands in bits 16-23; BMP stores blue, green, red, so
 					// the result is 0xBBGGRR and the mask colour must use that order.
-					return ((int)Data[iOffset] << 16) + (((int)Data[iOffset + 1]) << 8)
+					return (Data[iOffset] << 16) + (Data[iOffset + 1] << 8)
 					+ Data[iOffset + 2];
 				}
 

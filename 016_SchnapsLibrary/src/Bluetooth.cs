@@ -69,8 +69,8 @@ namespace SchnapsLibrary
         /// </summary>
         internal void GetPlayers()
         {
-            btPly = ((Game)game).Player2;
-            localPly = ((Game)game).Player1;
+            btPly = game.Player2;
+            localPly = game.Player1;
             cmdRecevied = true;
             tableCleared = true;
             lastCommand = "";
@@ -418,7 +418,7 @@ namespace SchnapsLibrary
                         // Leading a new trick, when the table's first card has no path, is refused
                         // until the peer has acknowledged clearing the previous trick. Answering a
                         // card is always allowed.
-                        if (((Game)game).table.FirstCard.Path == "" && !tableCleared)
+                        if (game.table.FirstCard.Path == "" && !tableCleared)
                         {
                             Message("Your opponent did not clear the table!");
                             return false;
@@ -503,7 +503,7 @@ namespace SchnapsLibrary
         {
             StringBuilder sb = new StringBuilder();
             foreach (byte x in b)
-                if (x != (byte)0)
+                if (x != 0)
                     sb.Append((char)x);
             return sb.ToString();
         }

@@ -14,7 +14,7 @@ namespace SchnapsLibrary
         {
             get
             {
-                return (Card)cards[index];
+                return cards[index];
             }
             set { cards[index] = value; }
         }

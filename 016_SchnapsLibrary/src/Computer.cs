@@ -388,9 +388,9 @@ namespace SchnapsLibrary
             }
 
 
-            if (s && d != false && higherGame != false && (decimal)(sum + comp.PlayersTricks.TrickCount) + avgValue >= 66)
+            if (s && d != false && higherGame != false && sum + comp.PlayersTricks.TrickCount + avgValue >= 66)
                 return true;
-            else if (s && (decimal)sum > avgValue && (decimal)(sum + comp.PlayersTricks.TrickCount) + avgValue >= 66)
+            else if (s && sum > avgValue && sum + comp.PlayersTricks.TrickCount + avgValue >= 66)
                 return true;
             else
                 return false;
