@@ -182,9 +182,9 @@ namespace SchnapsLibrary
                 pendingIn = "";
                 CommandChecker(cmdIn);
             }
-            catch (Exception host)
+            catch (Exception ex)
             {
-                WriteToErrorLog(host.Message + " " + cmdIn);
+                WriteToErrorLog(ex.Message + " " + cmdIn);
                 Message("Error reveiving command!");
             }
         }
@@ -290,9 +290,9 @@ namespace SchnapsLibrary
 
                 }
             }
-            catch (Exception host)
+            catch (Exception ex)
             {
-                WriteToErrorLog(host.Message + " " + cmd);
+                WriteToErrorLog(ex.Message + " " + cmd);
                 Message("Error receiving command!");
             }
         }
@@ -341,9 +341,9 @@ namespace SchnapsLibrary
                 else
                     DataReceived(cmd);
             }
-            catch (Exception host)
+            catch (Exception ex)
             {
-                WriteToErrorLog(host.Message + " " + cmd);
+                WriteToErrorLog(ex.Message + " " + cmd);
                 Message("Error while checking command!");
             }
         }
@@ -457,10 +457,10 @@ namespace SchnapsLibrary
                 }
 
             }
-            catch (Exception host)
+            catch (Exception ex)
             {
                 Message("Error transmiting your move! Reconnect and try again!");
-                WriteToErrorLog(host.Message + " " + cmd + " " + param);
+                WriteToErrorLog(ex.Message + " " + cmd + " " + param);
                 // A tracked move that failed was not applied here, so it is not pending either.
                 if (lastCommand == cmd.ToString() + param)
                     cmdRecevied = true;
@@ -478,9 +478,9 @@ namespace SchnapsLibrary
                 if (lastCommand != "" && outPort != null)
                     outPort.Output = stringToByteArray(lastCommand);
             }
-            catch (Exception host)
+            catch (Exception ex)
             {
-                WriteToErrorLog(host.Message);
+                WriteToErrorLog(ex.Message);
             }
         }
 
