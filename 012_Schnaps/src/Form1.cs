@@ -589,23 +589,23 @@ namespace Schnaps
                 // The sprite sheet holds two sets of signs. Which set is used depends on whether
                 // the first card path starts with "G". Each case copies a fixed source rectangle
                 // to a target near (104, 144).
-                bool hekusBack = Config.CardPaths[0].StartsWith("G");
+                bool germanSet = Config.CardPaths[0].StartsWith("G");
                 switch (game.TrumpG.CardSuit)
                 {
                     case Suit.Herc:
-                        if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 33, 33), 181, 27, 33, 33, GraphicsUnit.Pixel, imageAttributes);
+                        if (germanSet) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 33, 33), 181, 27, 33, 33, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 32, 32), 182, 123, 32, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
                     case Suit.Pik:
-                        if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 143, 33, 34), 14, 27, 33, 34, GraphicsUnit.Pixel, imageAttributes);
+                        if (germanSet) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 143, 33, 34), 14, 27, 33, 34, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(104, 144, 33, 32), 14, 123, 33, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
                     case Suit.Tref:
-                        if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(103, 143, 34, 35), 118, 3, 34, 35, GraphicsUnit.Pixel, imageAttributes);
+                        if (germanSet) this.CreateGraphics().DrawImage(signs, new Rectangle(103, 143, 34, 35), 118, 3, 34, 35, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(105, 144, 31, 32), 120, 93, 31, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
                     case Suit.Kara:
-                        if (hekusBack) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 140, 32, 41), 72, 0, 32, 41, GraphicsUnit.Pixel, imageAttributes);
+                        if (germanSet) this.CreateGraphics().DrawImage(signs, new Rectangle(104, 140, 32, 41), 72, 0, 32, 41, GraphicsUnit.Pixel, imageAttributes);
                         else this.CreateGraphics().DrawImage(signs, new Rectangle(105, 144, 31, 32), 72, 94, 31, 32, GraphicsUnit.Pixel, imageAttributes);
                         break;
                 }
