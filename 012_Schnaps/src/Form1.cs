@@ -815,7 +815,7 @@ namespace Schnaps
         /// <summary>
         /// Slots 3 and 4 (or 8 and 9) have two jobs. While that player's tricks are open they show
         /// two trick cards, so a tap pages back or forward through the tricks instead of throwing.
-        /// Player2's slots are only playable in Zaba mode, where both hands are played on this
+        /// Player2's slots are only playable in HvsH mode, where both hands are played on this
         /// device. Slot 7 maps to hand index 2.
         /// </summary>
         private void Cards_Click(object sender, System.EventArgs e)
@@ -932,7 +932,7 @@ namespace Schnaps
 			ShowPoints(picPoints1P2, picPoints2P2, result, "R");
 		}
         /// <summary>
-        /// Shows how many cards are left in the stock by reusing the point digit boxes. In Zaba
+        /// Shows how many cards are left in the stock by reusing the point digit boxes. In HvsH
         /// mode the count goes to the side opposite the player on turn, in that side's orientation,
         /// and the boxes on the other side are hidden. Example: 12 with Player1 on turn puts "1" at
         /// x 15 and "2" at x 24.
@@ -1023,7 +1023,7 @@ namespace Schnaps
 		}
 
 		/// <summary>
-		/// Player2's controls act only in Zaba mode. In the other modes the opponent is not played
+		/// Player2's controls act only in HvsH mode. In the other modes the opponent is not played
 		/// from this screen.
 		/// </summary>
 		private void btnZv20P2_Click(object sender, System.EventArgs e)
@@ -1047,7 +1047,7 @@ namespace Schnaps
 		}
         /// <summary>
         /// After the trump exchange, the face-up card changes, so slot 12 is reloaded. The hand is
-        /// reopened so locked and playable borders are recomputed. Outside Zaba mode this happens
+        /// reopened so locked and playable borders are recomputed. Outside HvsH mode this happens
         /// only when Player1 is on turn, so the opponent's hand stays hidden.
         /// </summary>
         private void game_TurnUpUsed()
@@ -1061,7 +1061,7 @@ namespace Schnaps
             if (game != null) game.ClearTable();
         }
         /// <summary>
-        /// Outside Zaba mode, Player1's hand is redrawn only once the stock is closed or exhausted,
+        /// Outside HvsH mode, Player1's hand is redrawn only once the stock is closed or exhausted,
         /// so the borders reflect the restrictions that now apply.
         /// </summary>
         private void game_TableCleard()
@@ -1080,7 +1080,7 @@ namespace Schnaps
             _tempShowCompCards();
         }
         /// <summary>
-        /// Outside Zaba mode only Player1, on their own turn, may close the stock by tapping it.
+        /// Outside HvsH mode only Player1, on their own turn, may close the stock by tapping it.
         /// </summary>
         private void card13_Click(object sender, System.EventArgs e)
         {
@@ -1118,7 +1118,7 @@ namespace Schnaps
             if (game != null) game.Draw();
         }
         /// <summary>
-        /// In Zaba mode both hands are face-down backs. Otherwise Player1's hand is shown face up
+        /// In HvsH mode both hands are face-down backs. Otherwise Player1's hand is shown face up
         /// and only the opponent's is hidden.
         /// </summary>
         private void game_CardDrawed (Player p1, Player p2)
@@ -1163,7 +1163,7 @@ namespace Schnaps
                     if (p.PlayersHand[i].Path != "")
                         ShowCardsBackground(i + 5, i + 5);
                     else HideAndClearCards(i + 5, i + 5, false, true);
-                    // Outside Zaba mode, Player1's cards are redrawn after each opponent throw.
+                    // Outside HvsH mode, Player1's cards are redrawn after each opponent throw.
                     // They are marked locked (red border) whenever the table already has a second
                     // card.
                     if (game.GMode != Mode.HvsH)
@@ -1246,7 +1246,7 @@ namespace Schnaps
         }
 
         /// <summary>
-        /// Only face-down slots get the new back. Player1's hand is face down only in Zaba mode,
+        /// Only face-down slots get the new back. Player1's hand is face down only in HvsH mode,
         /// while Player2's hand is always face down. The stock back is swapped only while both slot
         /// 12 and slot 13 are visible, which means the stock is still open.
         /// </summary>
