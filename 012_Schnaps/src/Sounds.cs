@@ -14,40 +14,40 @@ namespace Schnaps
 		/// </summary>
 		private HekkusNet.HekkusSound Sound = new HekkusNet.HekkusSound();
 
-		private HekkusNet.HekkusSoundFX SoundFx1 = new HekkusNet.HekkusSoundFX();
-		private HekkusNet.HekkusSoundFX SoundFx2 = new HekkusNet.HekkusSoundFX();
-		private HekkusNet.HekkusSoundFX SoundFx3 = new HekkusNet.HekkusSoundFX();
-		private HekkusNet.HekkusSoundFX SoundFx4 = new HekkusNet.HekkusSoundFX();
-		private HekkusNet.HekkusSoundFX SoundFx5 = new HekkusNet.HekkusSoundFX();
-		private HekkusNet.HekkusSoundFX SoundFx6 = new HekkusNet.HekkusSoundFX();
-		private HekkusNet.HekkusSoundFX SoundFx7 = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX slidingFx = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX dealFx = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX clickFx = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX call20Fx = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX call40Fx = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX throwFx = new HekkusNet.HekkusSoundFX();
+		private HekkusNet.HekkusSoundFX handOverFx = new HekkusNet.HekkusSoundFX();
 
 		/// <summary>
-		/// Field numbers follow the load order in the constructor, not the order of these
-		/// properties; Deal is SoundFx2 from deal.wav.
+		/// Each field is named for the sound the constructor loads into it; Throw's throwFx comes
+		/// from Thorow.wav.
 		/// </summary>
 		public HekkusSoundFX Deal {
-			get { return SoundFx2; }	
+			get { return dealFx; }	
 		}
 		public HekkusSoundFX Sliding {
-			get { return SoundFx1; }	
+			get { return slidingFx; }	
 		}
 		public HekkusSoundFX Call20 {
-			get { return SoundFx4; }	
+			get { return call20Fx; }	
 		}
 
 		public HekkusSoundFX Call40 {
-			get { return SoundFx5; }	
+			get { return call40Fx; }	
 		}
 
 		public HekkusSoundFX Throw {
-			get { return SoundFx6; }	
+			get { return throwFx; }	
 		}
 		public HekkusSoundFX HandOver {
-			get { return SoundFx7; }	
+			get { return handOverFx; }	
 		}
 		public HekkusSoundFX Click {
-			get { return SoundFx3; }	
+			get { return clickFx; }	
 		}
 		/// <summary>
 		/// Static, so switching it off silences every Sounds instance.
@@ -90,19 +90,19 @@ namespace Schnaps
 
 		public Sounds()
 		{
-			if (!SoundFx1.LoadFile(@"Resources\sliding.wav"))
+			if (!slidingFx.LoadFile(@"Resources\sliding.wav"))
 				soundsLoaded = false;
-			if (!SoundFx2.LoadFile(@"Resources\deal.wav"))
+			if (!dealFx.LoadFile(@"Resources\deal.wav"))
 				soundsLoaded = false;
-			if (!SoundFx3.LoadFile(@"Resources\click.wav"))
+			if (!clickFx.LoadFile(@"Resources\click.wav"))
 				soundsLoaded = false;
-			if (!SoundFx4.LoadFile(@"Resources\20.wav"))
+			if (!call20Fx.LoadFile(@"Resources\20.wav"))
 				soundsLoaded = false;
-			if (!SoundFx5.LoadFile(@"Resources\40.wav"))
+			if (!call40Fx.LoadFile(@"Resources\40.wav"))
 				soundsLoaded = false;
-			if (!SoundFx6.LoadFile(@"Resources\Thorow.wav"))
+			if (!throwFx.LoadFile(@"Resources\Thorow.wav"))
 				soundsLoaded = false;
-			if (!SoundFx7.LoadFile(@"Resources\handover.wav"))
+			if (!handOverFx.LoadFile(@"Resources\handover.wav"))
 				soundsLoaded = false;
 		}
 
