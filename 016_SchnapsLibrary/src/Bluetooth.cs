@@ -358,7 +358,7 @@ namespace SchnapsLibrary
         /// Writes to the activity log; the type text is prefixed to the line. Any write failure is
         /// ignored so that logging can never break play.
         /// </summary>
-        void WriteToErrorLog(string type, string line)
+        void WriteToActivityLog(string type, string line)
         {
 
             try

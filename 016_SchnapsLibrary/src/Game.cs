@@ -270,7 +270,7 @@ namespace SchnapsLibrary
                     }
         }
 
-        private void WriteToErrorLog(string type, string line)
+        private void WriteToStateLog(string type, string line)
         {
             try
             {
