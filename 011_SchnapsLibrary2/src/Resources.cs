@@ -16,8 +16,7 @@ namespace SchnapsLibrary2
         {
             // Set on every call because the lookup is static and shared.
             rm.IgnoreCase = true;
-            Bitmap bmp = (Bitmap)rm.GetObject(resourceName);
-            return bmp;
+            return (Bitmap)rm.GetObject(resourceName);
         }
         public static Bitmap GetRotatedImage(String resourceName)
         {

@@ -78,9 +78,6 @@ namespace Schnaps
 						// CreateRectRgn excludes the right and bottom edges; a run with iStart 3
 						// and j 7 on row 5 gives the rectangle (2,4)-(6,5).
 						m_hRgn = Utils.CreateRectRgn(x + iStart - 1, y + i - 1, x + j - 1, y + i);
-						bool bTest = Utils.PtInRegion(m_hRgn, x + iStart, y + i);
-						bTest = Utils.PtInRegion(m_hRgn, x + iStart, y + i + 1);
-						bTest = false;
 					}
 					// Add the 1 pix tall region to the current one...
 					else

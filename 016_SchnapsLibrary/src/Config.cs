@@ -187,12 +187,11 @@ namespace SchnapsLibrary
         {
             // There are 20 names, five per suit in the order Herc, Kara, Pik, Tref, each with the
             // values 2, 3, 4, 10 and 11. The F set below has the same order.
-            string[] s1 = new string[] {"GHerc2","GHerc3","GHerc4","GHerc10","GHerc11",
+            arrayPath = new string[] {"GHerc2","GHerc3","GHerc4","GHerc10","GHerc11",
                                            "GKara2","GKara3","GKara4","GKara10","GKara11",
                                            "GPik2","GPik3","GPik4","GPik10","GPik11",
                                            "GTref2","GTref3","GTref4","GTref10","GTref11"
                                        };
-            arrayPath = s1;
         }
 
         /// <summary>
@@ -201,12 +200,11 @@ namespace SchnapsLibrary
         /// </summary>
         public static void CardPathsF()
         {
-            string[] s1 = new string[] {"FHerc2","FHerc3","FHerc4","FHerc10","FHerc11",
+            arrayPath = new string[] {"FHerc2","FHerc3","FHerc4","FHerc10","FHerc11",
                                            "FKara2","FKara3","FKara4","FKara10","FKara11",
                                            "FPik2","FPik3","FPik4","FPik10","FPik11",
                                            "FTref2","FTref3","FTref4","FTref10","FTref11"
                                        };
-            arrayPath = s1;
         }
 
         /// <summary>
