@@ -37,7 +37,7 @@ namespace Sanktrum.Tests
 			});
 		}
 
-		// ---- issue 16: login screen and forms
+		// ---- login screen and forms
 
 		[Fact]
 		public void EveryFormOpensWithItsResources()
@@ -91,7 +91,7 @@ namespace Sanktrum.Tests
 			WaitFor(() => !Running);
 		}
 
-		// ---- issue 17: network jobs
+		// ---- network jobs
 
 		[Fact]
 		public void RegisterShowsTheNewUin()
