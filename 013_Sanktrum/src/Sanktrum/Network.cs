@@ -875,18 +875,12 @@ namespace Sanktrum
 								break;
 
 							case TCP.TCP_CMD.SVR_TICK_REQUEST:
-								string		text0;
-
-								text0 = "Tick will be in " + cmd.GetPB(1, 1).ToString() + " minutes.";
-								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK, text0,
+								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK, "Tick will be in " + cmd.GetPB(1, 1).ToString() + " minutes.",
 									System.DateTime.Now, 0, 0, 0, true, false);
 								break;
 
 							case TCP.TCP_CMD.SVR_VACATION:
-								string		text1;
-
-								text1 = "Your have " + cmd.GetPW(1, 1).ToString() + " days for vacation.";
-								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK, text1,
+								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK, "Your have " + cmd.GetPW(1, 1).ToString() + " days for vacation.",
 									System.DateTime.Now, 0, 0, 0, true, false);
 								break;
 
@@ -902,13 +896,11 @@ namespace Sanktrum
 								hours	= (ushort)(cmd.GetPW(2, 1) / 60);
 								minutes	= (ushort)(cmd.GetPW(2, 1) - hours*60);
 
-								string		text2;
-
-								text2 = "Your " + Shared.SH.GetUnitString((byte)(tick_unit.type)) +
+								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK,
+									"Your " + Shared.SH.GetUnitString((byte)(tick_unit.type)) +
 									" will be ready to move again in " +
 									hours.ToString() + "h:" +
-									minutes.ToString() + "m.";
-								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK, text2,
+									minutes.ToString() + "m.",
 									System.DateTime.Now, cmd.GetPW(1, 1), cmd.GetPW(1, 2), 0, true, false);
 								break;
 
@@ -930,11 +922,10 @@ namespace Sanktrum
 									Shared.SH.CenterTo(x_nearest, y_nearest);
 								}
 
-								string		text3;
-								text3 = "Nearest turn will be avaible in " +
+								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK,
+									"Nearest turn will be avaible in " +
 									hours_nearest.ToString() + "h:" +
-									minutes_nearest.ToString() + "m.";
-								Shared.SH.Output(Shared.MessageType.MSG_COMBAT_ATTACK, text3,
+									minutes_nearest.ToString() + "m.",
 									System.DateTime.Now, x_nearest, y_nearest, 0, true, false);
 								break;
 
@@ -1020,16 +1011,15 @@ namespace Sanktrum
 									dt = System.DateTime.Now;
 								}
 
-								string			msg_0_, msg_1_, msg_2_;
+								string			notice, shown;
 
-								msg_0_ = Encoding.Default.GetString(cmd.GetData(), 0, cmd.DataLength);
-								msg_1_ = msg_0_.Trim('\0');
-								msg_2_ = msg_1_;
+								notice = Encoding.Default.GetString(cmd.GetData(), 0, cmd.DataLength).Trim('\0');
+								shown = notice;
 
 								// The server marks the end of stored messages with this text. From
 								// here on new messages play a sound and the client is told to
 								// start.
-								if (-1 != msg_1_.IndexOf("messages ended."))
+								if (-1 != notice.IndexOf("messages ended."))
 								{
 									alert = false;
 									first_after_msgs_end = true;
@@ -1042,29 +1032,25 @@ namespace Sanktrum
 
 								// Tagged texts are stripped of the tag and shown as notices
 								// instead of messages.
-								if (-1 != msg_1_.IndexOf("<"))	// tags: <SOLNEVO> ; <Random Event>
+								if (-1 != notice.IndexOf("<"))	// tags: <SOLNEVO> ; <Random Event>
 								{
-									if (-1 != msg_1_.IndexOf("<SOLNEVO>"))
+									if (-1 != notice.IndexOf("<SOLNEVO>"))
 									{
-										string	str;
-										str = msg_1_.Replace("<SOLNEVO>", "");
-										msg_2_ = str.Trim(' ');
+										shown = notice.Replace("<SOLNEVO>", "").Trim(' ');
 										message_type = Shared.MessageType.MSG_NOTICE;
 									}
 
-									if (-1 != msg_1_.IndexOf("<Random Event>"))
+									if (-1 != notice.IndexOf("<Random Event>"))
 									{
-										string	str;
-										str = msg_1_.Replace("<Random Event>", "");
-										msg_2_ = str.Trim(' ');
+										shown = notice.Replace("<Random Event>", "").Trim(' ');
 										message_type = Shared.MessageType.MSG_NOTICE;
 									}
 								}
 
 								if (message_type != Shared.MessageType.MSG_MESSAGE)
-									Shared.SH.Output(message_type, msg_2_, dt, cmd.GetPW(3, 1), cmd.GetPW(3, 2), 0, true, alert);
+									Shared.SH.Output(message_type, shown, dt, cmd.GetPW(3, 1), cmd.GetPW(3, 2), 0, true, alert);
 								else
-									Shared.SH.Output(message_type, msg_2_, dt, 0, 0, cmd.GetP(3), true, alert);
+									Shared.SH.Output(message_type, shown, dt, 0, 0, cmd.GetP(3), true, alert);
 
 								// Messages replayed from the mailbox play no sound.
 								if (!first_after_msgs_end)
@@ -1076,9 +1062,7 @@ namespace Sanktrum
 
 							case TCP.TCP_CMD.SVR_POINTED_NOTICE:
 								Shared.MessageType	mt = (Shared.MessageType)(cmd.GetPB(3, 1)>0 ? Shared.MessageType.MSG_NOTICE : Shared.MessageType.MSG_MESSAGE);
-								string				msg_0_2 = Encoding.Default.GetString(cmd.GetData(), 0, cmd.DataLength);
-								string				msg_1_2 = msg_0_2.Trim('\0');
-								Shared.SH.Output(mt, msg_1_2, System.DateTime.Now, cmd.GetPW(2, 1), cmd.GetPW(2, 2), 0, true, true);
+								Shared.SH.Output(mt, Encoding.Default.GetString(cmd.GetData(), 0, cmd.DataLength).Trim('\0'), System.DateTime.Now, cmd.GetPW(2, 1), cmd.GetPW(2, 2), 0, true, true);
 
 								if (!first_after_msgs_end)
 									break;
