@@ -128,8 +128,8 @@ namespace Sanktrum
 				}
 
 				Sanktrum.TCP.CTCPCmd cmd = new Sanktrum.TCP.CTCPCmd(Sanktrum.TCP.TCP_CMD.CMD_ART_PICKUP_DROP);
-				cmd.SetPW(1, 1, (ushort)Shared.SH.SEL_X);
-				cmd.SetPW(1, 2, (ushort)Shared.SH.SEL_Y);
+				cmd.SetPW(1, 1, Shared.SH.SEL_X);
+				cmd.SetPW(1, 2, Shared.SH.SEL_Y);
 				cmd.SetP(2, arts[SelectedIndex].id);
 				// The selection is cleared before sending, so the next redraw starts from the
 				// first slot.
@@ -156,8 +156,8 @@ namespace Sanktrum
 		public static void BurnArtefact()
 		{
 			Sanktrum.TCP.CTCPCmd cmd = new Sanktrum.TCP.CTCPCmd(Sanktrum.TCP.TCP_CMD.CMD_ART_BURN);
-			cmd.SetPW(1, 1, (ushort)Shared.SH.SEL_X);
-			cmd.SetPW(1, 2, (ushort)Shared.SH.SEL_Y);
+			cmd.SetPW(1, 1, Shared.SH.SEL_X);
+			cmd.SetPW(1, 2, Shared.SH.SEL_Y);
 			cmd.SetP(2, arts[SelectedIndex].mdft);
 			cmd.SetP(3, arts[SelectedIndex].id);
 			Reset();
@@ -169,8 +169,8 @@ namespace Sanktrum
 		{
 			if (bart.ArtefactInfo.usable == 1) {
 				Sanktrum.TCP.CTCPCmd cmd = new Sanktrum.TCP.CTCPCmd(Sanktrum.TCP.TCP_CMD.CMD_ART_USE);
-				cmd.SetPW(1, 1, (ushort)Shared.SH.SEL_X);
-				cmd.SetPW(1, 2, (ushort)Shared.SH.SEL_Y);
+				cmd.SetPW(1, 1, Shared.SH.SEL_X);
+				cmd.SetPW(1, 2, Shared.SH.SEL_Y);
 				cmd.SetP(2, arts[SelectedIndex].mdft);
 				cmd.SetP(3, arts[SelectedIndex].id);
 				Reset();
@@ -188,12 +188,12 @@ namespace Sanktrum
 		{
 			if (bart.ArtefactInfo.usable == 2) {
 				Sanktrum.TCP.CTCPCmd cmd = new Sanktrum.TCP.CTCPCmd(Sanktrum.TCP.TCP_CMD.CMD_ART_USE);
-				cmd.SetPW(1, 1, (ushort)Shared.SH.SEL_X);
-				cmd.SetPW(1, 2, (ushort)Shared.SH.SEL_Y);
+				cmd.SetPW(1, 1, Shared.SH.SEL_X);
+				cmd.SetPW(1, 2, Shared.SH.SEL_Y);
 				cmd.SetP(2, arts[SelectedIndex].mdft);
 				cmd.SetP(3, arts[SelectedIndex].id);
-				cmd.SetPW(4, 1, (ushort)x);
-				cmd.SetPW(4, 2, (ushort)y);
+				cmd.SetPW(4, 1, x);
+				cmd.SetPW(4, 2, y);
 				// Only the selection is cleared; Index is kept so the panel stays on the same
 				// page.
 				SelectedIndex = -1;

@@ -389,8 +389,8 @@ namespace Sanktrum
 										// for their range of view.
 										if (unit1.enemy == 0)
 										{
-											Shared.SH.SetFog(unit1.x, unit1.y, (ushort)unit1.rov, 1);
-											transmitter.Add(Shared.SH.MapRequest(unit1.x, unit1.y, (ushort)unit1.rov));
+											Shared.SH.SetFog(unit1.x, unit1.y, unit1.rov, 1);
+											transmitter.Add(Shared.SH.MapRequest(unit1.x, unit1.y, unit1.rov));
 										}
 
 										// Map requests are flushed in batches once more than 10000
@@ -450,7 +450,7 @@ namespace Sanktrum
 									else
 										Shared.SH.Units.Add(unit_own);
 
-									Shared.SH.SetFog(unit_own.x, unit_own.y, (ushort)unit_own.rov, 1);
+									Shared.SH.SetFog(unit_own.x, unit_own.y, unit_own.rov, 1);
 									Shared.SH.SendMapRequest(Shared.SH.MapRequest(unit_own.x, unit_own.y));
 									Shared.SH.Post(Shared.SH.State.Redraw);
 								}
@@ -470,7 +470,7 @@ namespace Sanktrum
 										// Only friendly units added fog coverage, so only they
 										// remove it.
 										if (hiding_unit.enemy==0)
-											Shared.SH.SetFog(hiding_unit.x, hiding_unit.y, (ushort)hiding_unit.rov, -1);
+											Shared.SH.SetFog(hiding_unit.x, hiding_unit.y, hiding_unit.rov, -1);
 										Shared.SH.Units.Remove(hiding_unit);
 										Shared.SH.Post(Shared.SH.State.Redraw);
 									}
@@ -508,7 +508,7 @@ namespace Sanktrum
 
 									if (unit_enemy.relation==TransmitTypes.Relation.Ally)
 									{
-										Shared.SH.SetFog(unit_enemy.x, unit_enemy.y, (ushort)unit_enemy.rov, 1);
+										Shared.SH.SetFog(unit_enemy.x, unit_enemy.y, unit_enemy.rov, 1);
 										unit_enemy.enemy = 0;
 
 										Shared.SH.SendMapRequest(Shared.SH.MapRequest(unit_enemy.x, unit_enemy.y));
@@ -564,14 +564,14 @@ namespace Sanktrum
 									}
 									if (unit_exit_enemy.relation==TransmitTypes.Relation.Ally)
 									{
-										Shared.SH.SetFog(unit_exit_enemy.x, unit_exit_enemy.y, (ushort)unit_exit_enemy.rov, 1);
+										Shared.SH.SetFog(unit_exit_enemy.x, unit_exit_enemy.y, unit_exit_enemy.rov, 1);
 										TransmitTypes.Unit		hide_unit;
 										// Parameter 2 gives the cell the allied unit left; the fog
 										// from its old position is removed.
 										hide_unit = Shared.SH.Units[cmd.GetPW(2, 1), cmd.GetPW(2, 2)];
 										if (null != hide_unit)
 										{
-											Shared.SH.SetFog(cmd.GetPW(2, 1), cmd.GetPW(2, 2), (ushort)hide_unit.rov, -1);
+											Shared.SH.SetFog(cmd.GetPW(2, 1), cmd.GetPW(2, 2), hide_unit.rov, -1);
 										}
 										unit_exit_enemy.enemy = 0;
 									}

@@ -372,19 +372,19 @@ namespace Sanktrum
 				if(pd[PartyDescription.PD.Scoreless]!=0)
 				{
 					Bitmap	img = new Bitmap(base.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.pd_scoreless.gif"));
-					gfx.DrawImage((Image)img,HintPos,16);
+					gfx.DrawImage(img,HintPos,16);
 					HintPos-=28;
 				}
 				if(pd[PartyDescription.PD.Nipple]!=0)
 				{
 					Bitmap	img = new Bitmap(base.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.pd_nipple.gif"));
-					gfx.DrawImage((Image)img,HintPos,16);
+					gfx.DrawImage(img,HintPos,16);
 					HintPos-=28;
 				}
 				if(pd[PartyDescription.PD.Frozen]!=0)
 				{
 					Bitmap	img = new Bitmap(base.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.pd_frozen.gif"));
-					gfx.DrawImage((Image)img,HintPos,16);
+					gfx.DrawImage(img,HintPos,16);
 					HintPos-=28;
 				}
 				if(pd[PartyDescription.PD.Teams]!=0)
@@ -402,7 +402,7 @@ namespace Sanktrum
 				if(pd[PartyDescription.PD.Artefacts]!=0)
 				{
 					Bitmap	img = new Bitmap(base.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.pd_artefacts.gif"));
-					gfx.DrawImage((Image)img,HintPos,16);
+					gfx.DrawImage(img,HintPos,16);
 					HintPos-=28;
 				}
 				if(pd[PartyDescription.PD.AI]!=0)
@@ -426,7 +426,7 @@ namespace Sanktrum
 				if(pd[PartyDescription.PD.Eternal]!=0)
 				{
 					Bitmap	img = new Bitmap(base.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.pd_eternal.gif"));
-					gfx.DrawImage((Image)img,HintPos,16);
+					gfx.DrawImage(img,HintPos,16);
 					HintPos-=28;
 				}
 				if(pd[PartyDescription.PD.Quorum]!=0)

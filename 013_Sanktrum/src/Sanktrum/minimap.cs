@@ -173,7 +173,7 @@ namespace Sanktrum
 			map.Image = new Bitmap(map.Width, map.Height);
 			// One pixel per map cell, so scroll values and click offsets are plain cell
 			// coordinates.
-			offscreen = new Bitmap((int)SH.Party.size_x, (int)SH.Party.size_y);
+			offscreen = new Bitmap(SH.Party.size_x, SH.Party.size_y);
 			b = new Bitmap(map.Width, map.Height);
 			
 			// Scroll values give the top-left cell of the visible window within the offscreen map.

@@ -296,8 +296,8 @@ namespace Sanktrum.Shared
 									if(u1y < y) u1y ++;
 									if(u1y > y) u1y --;
 
-									p = new Point((int)u1x,(int)u1y);
-									u1.path.Enqueue((Point)p);
+									p = new Point(u1x,u1y);
+									u1.path.Enqueue(p);
 									turns --;
 								}
 								LastPoint = p;
@@ -384,7 +384,7 @@ namespace Sanktrum.Shared
 				Remove(u);
 				u.x = dx;
 				u.y = dy;
-				u.terrain = SH.GetTerrain((ushort)dx, (ushort)dy);
+				u.terrain = SH.GetTerrain(dx, dy);
 				Add(u);
 
 				SH.SetFog(dx,dy,u.rov,1);

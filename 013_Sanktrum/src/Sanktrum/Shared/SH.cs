@@ -331,7 +331,7 @@ namespace Sanktrum.Shared
 			ShGui.pDrawFrm.mu_2.Checked = false;
 			ShGui.pDrawFrm.mu_3.Checked = false;
 			
-            switch ((CUnits.EUnitsScrollParam)SH.UnitsScrollParam)
+            switch (SH.UnitsScrollParam)
 			{
                 case CUnits.EUnitsScrollParam.AllUnits:
 					ShGui.pDrawFrm.mu_1.Checked = true;
@@ -650,8 +650,8 @@ namespace Sanktrum.Shared
 					}
 				f.Close();
 			}
-			SH.Units = new CUnits((ushort)SH.Party.size_x, (ushort)SH.Party.size_y);
-			SH.Castles = new CCastles((ushort)SH.Party.size_x, (ushort)SH.Party.size_y);
+			SH.Units = new CUnits(SH.Party.size_x, SH.Party.size_y);
+			SH.Castles = new CCastles(SH.Party.size_x, SH.Party.size_y);
 			SH.Castles.Load();
 			SH.Players = new PlayersHolder();
 			SH.Players.Load();
@@ -670,7 +670,7 @@ namespace Sanktrum.Shared
 				Log.AppendChild(SH.LogNode);
 			}
 
-			GA = new GroundArtefacts((ushort)Party.size_x, (ushort)Party.size_y);
+			GA = new GroundArtefacts(Party.size_x, Party.size_y);
 			PD.Load();
 			SH.RestoreSettings();
 			SH.RState = RunState.Ready;
@@ -772,21 +772,21 @@ namespace Sanktrum.Shared
 			byte b = SH.Map[x, y];
 			// Map byte ranges map to terrain; 0 and values above 192 are Unknown. A castle or fort
 			// on the square takes precedence.
-			if(b > (byte)0 && b <= (byte)32)
+			if(b > 0 && b <= 32)
 				return Terrain.Plains;
-			if(b >= (byte)33 && b <= (byte)64)
+			if(b >= 33 && b <= 64)
 				return Terrain.Mountains;
-			if(b >= (byte)65 && b <= (byte)89)
+			if(b >= 65 && b <= 89)
 				return Terrain.Water;
-			if(b == (byte)90)
+			if(b == 90)
 				return Terrain.Plains;
-			if(b >= (byte)91 && b <= (byte)95)
+			if(b >= 91 && b <= 95)
 				return Terrain.Water;
-			if(b >= (byte)96 && b <= (byte)127)
+			if(b >= 96 && b <= 127)
 				return Terrain.Hills;
-			if(b >= (byte)128 && b <= (byte)160)
+			if(b >= 128 && b <= 160)
 				return Terrain.Rough;
-			if(b >= (byte)161 && b <= (byte)192)
+			if(b >= 161 && b <= 192)
 				return Terrain.Forest;
 			return Terrain.Unknown;
 		}
@@ -834,7 +834,7 @@ namespace Sanktrum.Shared
 		{
 			// Converts Unix seconds to a file time: 10,000,000 ticks per second plus the offset of
 			// 1970-01-01 from 1601-01-01 in ticks.
-			long filetime = (long)((10000000L * time_t) + 116444736000000000L);
+			long filetime = (10000000L * time_t) + 116444736000000000L;
 			return DateTime.FromFileTimeUtc(filetime);
 		}
 

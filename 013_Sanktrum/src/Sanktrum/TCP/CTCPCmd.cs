@@ -166,7 +166,7 @@ namespace Sanktrum.TCP
 
         public int DataLength
         {
-            get { return (int)pkt.data_length; }
+            get { return pkt.data_length; }
         }
 
         /// <summary>
@@ -179,7 +179,7 @@ namespace Sanktrum.TCP
 
             // PacketLength is read before the data section so that pending XML is prepared and
             // data_length is already set.
-            int psize = (int)PacketLength + 3;
+            int psize = PacketLength + 3;
             byte[] buff = new byte[psize];
 
             buff[0] = pkt.header;
@@ -207,7 +207,7 @@ namespace Sanktrum.TCP
                 Array.Copy(temp, 0, buff, idx, 2);
                 idx += 2;
 
-                Array.Copy(data, 0, buff, idx, (int)pkt.data_length);                
+                Array.Copy(data, 0, buff, idx, pkt.data_length);                
             }
 
             return buff;

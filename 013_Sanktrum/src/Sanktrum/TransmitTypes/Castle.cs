@@ -77,7 +77,7 @@ namespace Sanktrum.TransmitTypes
             Array.Copy(BitConverter.GetBytes(x), 0, buff, 13, 2);
             Array.Copy(BitConverter.GetBytes(y), 0, buff, 15, 2);
             buff[17] = (byte)(((capital)?1:0));
-            buff[18] = (byte)(this.tl2v);
+            buff[18] = this.tl2v;
             Array.Copy(BitConverter.GetBytes(h_upgrade), 0, buff, 19, 2);
             Array.Copy(BitConverter.GetBytes(h_siege), 0, buff, 21, 2);
             Array.Copy(BitConverter.GetBytes(id_sieger), 0, buff, 23, 4);

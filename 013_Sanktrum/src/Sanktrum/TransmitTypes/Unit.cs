@@ -185,7 +185,7 @@ namespace Sanktrum.TransmitTypes
             get
             {
                // Bits 2 and 3 are shifted down, so misc_0 of 0x08 gives relation 2.
-               return ((Relation)((int)(this.misc_0&0xC)>>2))  ;
+               return ((Relation)((this.misc_0&0xC)>>2))  ;
             }
         }
 
@@ -280,7 +280,7 @@ namespace Sanktrum.TransmitTypes
 
             this.type = (Type)inbuff[13];
             this.attack = inbuff[14];
-            this.defence = (byte)inbuff[15];
+            this.defence = inbuff[15];
             this.rov = inbuff[16];
             this.turns_full = inbuff[17];
             this.turns_real = inbuff[18];
