@@ -40,7 +40,7 @@ public class BtnCastleBuild : SanktrumControls.BitmapButton
 		base.OnPaint (e);
 
 		// The icon and turns appear only while the button is held down, and only for a real unit
-		// at or above Settlers.
+		// at or above UNIT_PEASANT.
 		if (Down && _UnitType >= (int)TransmitTypes.Unit.Type.UNIT_PEASANT)
 		{
 			Graphics g = CreateGraphics();

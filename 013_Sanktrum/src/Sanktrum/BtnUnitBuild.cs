@@ -38,8 +38,8 @@ public class BtnUnitBuild : SanktrumControls.BitmapButton
 	{
 		base.OnPaint (e);
 
-		// Draws only while enabled and only for a real unit: any value below Settlers, including
-		// None, leaves the plain button image.
+		// Draws only while enabled and only for a real unit: any value below UNIT_PEASANT, including
+		// -1, leaves the plain button image.
 		if (Enabled && _UnitType >= (int)TransmitTypes.Unit.Type.UNIT_PEASANT)
 		{
 			Graphics g = CreateGraphics();
