@@ -168,12 +168,12 @@ namespace Sanktrum
 		
 		private void text_GotFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM(1);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_ON);
 		}
 
 		private void text_LostFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM(0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 		}
 
 		private void closeBtn_Click(object sender, System.EventArgs e)

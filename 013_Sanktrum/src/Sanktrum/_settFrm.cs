@@ -309,12 +309,12 @@ namespace Sanktrum
 		
 		private void text_GotFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM(1);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_ON);
 		}
 
 		private void text_LostFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM(0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 		}
 
 		private void closeBtn_Click(object sender, System.EventArgs e)
@@ -327,7 +327,7 @@ namespace Sanktrum
 		{
 			// The input panel is hidden by hand because hiding the form may not raise LostFocus on
 			// the text box.
-			API.SipShowIM(0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 			ShGui.pDrawFrm.Show();
 			Hide();
 
@@ -356,7 +356,7 @@ namespace Sanktrum
 			Shared.SH.PD.EMail=textEMail.Text;
 			Shared.SH.PD.Save();
 
-			API.SipShowIM(0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 			ShGui.pDrawFrm.Show();
 			Hide();
 

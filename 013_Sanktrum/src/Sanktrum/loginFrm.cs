@@ -517,12 +517,12 @@ namespace Sanktrum
 		{
 			// Shows the soft input panel while a text box has focus. text_LostFocus hides it
 			// again.
-			API.SipShowIM((uint)1);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_ON);
 		}
 
 		public void text_LostFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM((uint)0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 		}
 
 		private void ConnectPrepare()

@@ -328,12 +328,12 @@ namespace Sanktrum
 
 		private void textY_GotFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM(1);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_ON);
 		}
 
 		private void textX_LostFocus(object sender, System.EventArgs e)
 		{
-			API.SipShowIM(0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 		}
 
 		public void Draw()
@@ -366,7 +366,7 @@ namespace Sanktrum
 				ushort px = Convert.ToUInt16(this.textX.Text);
 				ushort py = Convert.ToUInt16(this.textY.Text);
 				SH.CenterTo(px, py);
-				API.SipShowIM(0);
+				API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 				Draw();
 			}
 			catch

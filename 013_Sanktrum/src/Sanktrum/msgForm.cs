@@ -150,7 +150,7 @@ namespace Sanktrum
 		private void closeBtn_Click(object sender, System.EventArgs e)
 		{
 			ShGui.pDrawFrm.Show();
-			API.SipShowIM(0);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_OFF);
 			Close();
 		}
 
@@ -158,7 +158,7 @@ namespace Sanktrum
 		{
 			this.WindowState = FormWindowState.Maximized;
 			pct.Image = new Bitmap(this.GetType().Module.Assembly.GetManifestResourceStream("SanktrumNET.pics.mainback.gif"));
-			API.SipShowIM(1);
+			API.SipShowIM(API.SIPF_FLAG.SIPF_ON);
 			this.textB2.Focus();
 
 			// The form registers itself as the open messenger on load and clears that on close.
@@ -213,7 +213,7 @@ namespace Sanktrum
 			else
 			{
 				SH.Error("Please select recepient first!");
-				API.SipShowIM(1);
+				API.SipShowIM(API.SIPF_FLAG.SIPF_ON);
 			}
 		}
 	}

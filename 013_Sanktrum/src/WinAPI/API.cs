@@ -34,7 +34,7 @@ namespace WinAPI
         public static extern bool KernelIoControl(int IoControlCode, IntPtr InputBuffer, int InputBufferSize, byte[] OutputBuffer, int OutputBufferSize, ref int BytesReturned);
 
         [DllImport("coredll.dll", EntryPoint = "SipShowIM")]
-        public static extern bool SipShowIM(uint p);
+        public static extern bool SipShowIM(SIPF_FLAG p);
 
         private API()
         {
