@@ -23,14 +23,14 @@ namespace Sanktrum
 				// refreshing with the same one costs nothing.
 				if (_Artefact != value) {
 					_Artefact = value;			
-					Sanktrum.TransmitTypes.ArtefactInfo zz = new Sanktrum.TransmitTypes.ArtefactInfo();
-					zz.id = _Artefact.mdft;
+					Sanktrum.TransmitTypes.ArtefactInfo key = new Sanktrum.TransmitTypes.ArtefactInfo();
+					key.id = _Artefact.mdft;
 					// The null comparer makes BinarySearch use each element's own IComparable
 					// ordering, so Shared.SH.Artefacts must stay sorted by that same ordering or
 					// lookups miss. A miss leaves _ArtefactInfo null and the button draws as
 					// empty.
-					int z = Shared.SH.Artefacts.BinarySearch(0, Shared.SH.Artefacts.Count, zz, null);
-					if (z >= 0) _ArtefactInfo = (Sanktrum.TransmitTypes.ArtefactInfo)(Shared.SH.Artefacts[z]);
+					int found = Shared.SH.Artefacts.BinarySearch(0, Shared.SH.Artefacts.Count, key, null);
+					if (found >= 0) _ArtefactInfo = (Sanktrum.TransmitTypes.ArtefactInfo)(Shared.SH.Artefacts[found]);
 					else		_ArtefactInfo = null;
 					this.Invalidate();
 				}

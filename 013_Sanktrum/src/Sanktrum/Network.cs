@@ -220,16 +220,16 @@ namespace Sanktrum
 									}
 									// Sorting is required before BinarySearch below; with the null
 									// comparer the lookup uses ArtefactInfo's own comparison, and
-									// ii carries only the id.
+									// key carries only the id.
 									Shared.SH.Artefacts.Sort();
 
 									TransmitTypes.TPiInfo		pi = new Solnevo.TransmitTypes.TPiInfo();
-									TransmitTypes.ArtefactInfo		ii = new Solnevo.TransmitTypes.ArtefactInfo();
+									TransmitTypes.ArtefactInfo		key = new Solnevo.TransmitTypes.ArtefactInfo();
 									for (int i=0; i<cmd.GetP(1); i++)
 									{
 										pi.Parse(cmd.GetDataChunk(i, pi.Size));
-										ii.id = pi.id;
-										int			index = Shared.SH.Artefacts.BinarySearch(0, Shared.SH.Artefacts.Count, ii, null);
+										key.id = pi.id;
+										int			index = Shared.SH.Artefacts.BinarySearch(0, Shared.SH.Artefacts.Count, key, null);
 										// timet equal to the server's team value means the cached
 										// copy is current and no request is sent.
 										if (index>=0 && ((TransmitTypes.ArtefactInfo)Shared.SH.Artefacts[index]).timet == pi.team)

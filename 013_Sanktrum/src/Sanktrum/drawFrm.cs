@@ -52,7 +52,7 @@ namespace Sanktrum
 		private System.Drawing.Bitmap Black;
 		public System.Drawing.Graphics G;
 		private System.Drawing.Pen pen_green;
-		private System.Drawing.Pen pen_ggren;
+		private System.Drawing.Pen pen_dark_green;
 		private System.Drawing.Pen pen_red;
 		private System.Windows.Forms.PictureBox pctUnit;
 		private System.Windows.Forms.PictureBox healthBox;
@@ -190,7 +190,7 @@ namespace Sanktrum
                 ShadowUnits[i] = new System.Drawing.Bitmap(this.GetType().Module.Assembly.GetManifestResourceStream("FenleVan.units.unit_s" + i.ToString() + ".gif"));
             }
 			pen_green	= new Pen(System.Drawing.Color.Lime);
-			pen_ggren	= new Pen(System.Drawing.Color.Green);
+			pen_dark_green	= new Pen(System.Drawing.Color.Green);
 			pen_red		= new Pen(System.Drawing.Color.Red);
 			pen_yellow	= new Pen(System.Drawing.Color.Yellow);
 			pen_black	= new Pen(System.Drawing.Color.Black);
@@ -1172,7 +1172,7 @@ namespace Sanktrum
 							double hp = u_.hp_full/10d;
 							hp = (double)u_.hp_real/hp;
 							hp*=(23d/10d);
-							G.DrawRectangle((u_.moving)?new Pen(System.Drawing.Color.BlueViolet):pen_ggren,cur_x+21,(int)(cur_y+23-hp),1,(int)hp);			
+							G.DrawRectangle((u_.moving)?new Pen(System.Drawing.Color.BlueViolet):pen_dark_green,cur_x+21,(int)(cur_y+23-hp),1,(int)hp);			
 							
 							if (u_.build_time_remains>0)
 							{

@@ -338,17 +338,17 @@ namespace Sanktrum
 
 		public void Draw()
 		{
-			Graphics bubu = Graphics.FromImage(this.b);
+			Graphics gfx = Graphics.FromImage(this.b);
 			Graphics gr = Graphics.FromImage(this.map.Image);
 
 			// The black fill shows wherever the 1:1 source window runs past the map edge.
-			bubu.FillRectangle(new SolidBrush(System.Drawing.Color.Black), 
+			gfx.FillRectangle(new SolidBrush(System.Drawing.Color.Black), 
 				new Rectangle(0, 0, map.Width, map.Height));
-			bubu.DrawImage(this.offscreen, new Rectangle(0, 0, map.Width, map.Height),
+			gfx.DrawImage(this.offscreen, new Rectangle(0, 0, map.Width, map.Height),
 				new Rectangle(scrH.Value, scrV.Value, map.Width, map.Height), GraphicsUnit.Pixel);
 
 			// The 10×10 marker at SH.LT is shifted by the scroll offset into view coordinates.
-			bubu.DrawRectangle(new Pen(System.Drawing.Color.White), 
+			gfx.DrawRectangle(new Pen(System.Drawing.Color.White), 
 				new Rectangle(SH.LT.X-scrH.Value, SH.LT.Y-scrV.Value, 10, 10));
 
 			// The frame is composed in b and copied once, so the control never shows a half-drawn

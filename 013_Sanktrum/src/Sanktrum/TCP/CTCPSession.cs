@@ -243,7 +243,7 @@ namespace Sanktrum.TCP
             int inSize = 0;
 
             try {
-                byte[] tbp;
+                byte[] unpacked;
                 byte[] buff = new byte[50];
 
                 try
@@ -272,7 +272,7 @@ namespace Sanktrum.TCP
                     buff = new byte[csize];
                     // Twice the stated uncompressed size is allocated, leaving headroom for the
                     // inflate.
-                    tbp = new byte[sdata * 2];
+                    unpacked = new byte[sdata * 2];
 
                     HRecv(buff, 0, csize);
 
@@ -285,7 +285,7 @@ namespace Sanktrum.TCP
 
                             zipin.SetInput(buff);
 
-                            iStatus = zipin.Inflate(tbp);
+                            iStatus = zipin.Inflate(unpacked);
                         }
                     }
                     }
@@ -302,7 +302,7 @@ namespace Sanktrum.TCP
                     }
                     if ((cmd.PacketHeader.header & (byte)TCP_PKT.PKT_PACKET_EXISTS) > 0)
                     {
-                        inSize = tbp[0];
+                        inSize = unpacked[0];
                         // Each field is checked against the decompressed byte count before it is
                         // read, so a short stream fails instead of reading stale bytes.
                         if (offset + 1 + inSize > iStatus) throw new Exception("NETWORK_ERROR");
@@ -311,20 +311,20 @@ namespace Sanktrum.TCP
 
                         // Parameters beyond 40 bytes are dropped to fit the parameter block.
                         if (inSize > 40) inSize = 40;
-                        cmd.ReadParameters(tbp, 1, inSize);  // params
+                        cmd.ReadParameters(unpacked, 1, inSize);  // params
                     }
 
                     if ((cmd.PacketHeader.header & (byte)TCP_PKT.PKT_DATA_EXISTS) > 0)
                     {
                         if (offset + 2 > iStatus) throw new Exception("NETWORK_ERROR");
 
-                        sdata = BitConverter.ToUInt16(tbp, offset);
+                        sdata = BitConverter.ToUInt16(unpacked, offset);
                         offset += 2;
 
                         if (offset + sdata > iStatus) throw new Exception("NETWORK_ERROR");
 
                         byte[] pd = new byte[sdata];
-                        Array.Copy(tbp, offset, pd, 0, sdata);
+                        Array.Copy(unpacked, offset, pd, 0, sdata);
 
                         cmd.Attach(pd);  // data
                     }
