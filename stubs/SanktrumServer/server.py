@@ -44,8 +44,8 @@ MAP_W, MAP_H = 40, 40
 PARTY_ID, PARTY_NAME, TICK_MINUTES = 7, "Stand-in party", 30
 CLOSED_ID, CLOSED_NAME = 8, "Closed party"
 ART_INFO_ID, ART_STAMP = 1, 3
-# unit types the castles offer: (type, turns to build, cost)
 DIRECTIONS = {1: (1, -1), 2: (1, 0), 3: (1, 1), 4: (0, 1), 5: (-1, 1), 6: (-1, 0), 7: (-1, -1), 8: (0, -1)}
+# unit types the castles offer: (type, turns to build, cost)
 BUILD_MENU = [(0, 2, 10), (1, 3, 20), (2, 3, 25)]
 
 

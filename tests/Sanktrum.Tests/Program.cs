@@ -348,9 +348,7 @@ namespace Sanktrum.Tests
 			ns.ReadTimeout = 15000;
 		}
 
-		public byte[] ReadRaw(int n) { return Read(n); }
-
-		byte[] Read(int n)
+		public byte[] Read(int n)
 		{
 			byte[] b = new byte[n];
 			for (int got = 0; got < n; )

@@ -46,18 +46,18 @@ namespace Sanktrum.Tests
 				CTCPCmd small = new CTCPCmd(TCP_CMD.CMD_PING);
 				small.Attach(new byte[30]);
 				s.Send(small);
-				Assert.Equal(0, f.ReadRaw(3)[0] & 0x02);
-				f.ReadRaw(32);
+				Assert.Equal(0, f.Read(3)[0] & 0x02);
+				f.Read(32);
 				CTCPCmd big = new CTCPCmd(TCP_CMD.CMD_PERSONAL_INFO2);
 				byte[] data = new byte[186];
 				data[5] = 42;
 				big.Attach(data);
 				s.Send(big);
-				byte[] h = f.ReadRaw(7);
+				byte[] h = f.Read(7);
 				Assert.Equal(0x02, h[0] & 0x02);
 				Assert.Equal(188, BitConverter.ToUInt16(h, 5));
 				byte[] body = new byte[188];
-				new InflaterInputStream(new MemoryStream(f.ReadRaw(BitConverter.ToUInt16(h, 3)))).Read(body, 0, 188);
+				new InflaterInputStream(new MemoryStream(f.Read(BitConverter.ToUInt16(h, 3)))).Read(body, 0, 188);
 				Assert.Equal("186 0 42", body[0] + " " + body[1] + " " + body[7]);
 				s.Disconnect();
 			}
