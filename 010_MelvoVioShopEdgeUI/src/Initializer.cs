@@ -26,8 +26,8 @@ namespace MelvoVio.ShopEdge.UI
             this.applicationConfigFile = applicationConfigFile;
 
             //If the version or config files doesnt exist in the app directory copy them from the resource DLL
-            FileInfo fileVersion = new FileInfo(applicationPath + @"\" + applicationConfigFile);
-            if (!fileVersion.Exists)
+            FileInfo configFileInfo = new FileInfo(applicationPath + @"\" + applicationConfigFile);
+            if (!configFileInfo.Exists)
             {
                 // Throws if no resource with this name exists, so the config file name must match
                 // an embedded resource.
@@ -43,8 +43,8 @@ namespace MelvoVio.ShopEdge.UI
 
             // Checks the version file, which is seeded from ShopEdge.Resources.Version in the same
             // way.
-            FileInfo fileConfig = new FileInfo(applicationPath + @"\" + applicationVersionFile);
-            if (!fileConfig.Exists)
+            FileInfo versionFileInfo = new FileInfo(applicationPath + @"\" + applicationVersionFile);
+            if (!versionFileInfo.Exists)
             {
                 XmlTextReader xReader = new XmlTextReader(Assembly.GetExecutingAssembly().GetManifestResourceStream("ShopEdge.Resources.Version." + applicationVersionFile));
                 XmlTextWriter tWriter = new XmlTextWriter(applicationPath + @"\" + applicationVersionFile, Encoding.UTF8);
