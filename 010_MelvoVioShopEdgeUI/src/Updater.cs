@@ -37,21 +37,21 @@ namespace MelvoVio.ShopEdge.UI
 		{	
             try
             {
-                string[] appVersion;
-                string[] configVersion;
+                string[] currentVersion;
+                string[] newVersion;
 
                 // Get the current and new versions
                 string currentVersionString = Config.GetCurrentVersion(this.applicationPath);
-                appVersion = currentVersionString.Split(new Char[] { ',' });
-                currentAppVersion = Int32.Parse(appVersion[0]);
-                currentConfigVersion = Int32.Parse(appVersion[1]);
+                currentVersion = currentVersionString.Split(new Char[] { ',' });
+                currentAppVersion = Int32.Parse(currentVersion[0]);
+                currentConfigVersion = Int32.Parse(currentVersion[1]);
 
                 // After a failed request this returns "0, 0" and has already zeroed the current
                 // versions. Int32.Parse accepts the leading space, so all four become 0.
                 string newVersionString = GetLatestApplicationVersion();
-                configVersion = newVersionString.Split(new Char[] { ',' });
-                newAppVersion = Int32.Parse(configVersion[0]);
-                newConfigVersion = Int32.Parse(configVersion[1]);
+                newVersion = newVersionString.Split(new Char[] { ',' });
+                newAppVersion = Int32.Parse(newVersion[0]);
+                newConfigVersion = Int32.Parse(newVersion[1]);
             }
             catch
             {
