@@ -118,9 +118,9 @@ namespace MelvoVio.ShopEdge.UI
 				}
 				case (int)WindowMessage.WM_HOTKEY:
 				{
-					// Acts only on back-key hotkey messages (WParam 2) that target this form's
+					// Acts only on back-key hotkey messages (VK_TBACK) that target this form's
 					// handle. The handle was captured at load time.
-					if (((int)m.WParam) == 2 && windowHandle.Equals(m.HWnd))
+					if ((int)m.WParam == (int)HotKey.VK_TBACK && windowHandle.Equals(m.HWnd))
 					{
 						// One press raises two WM_HOTKEY messages, so the first only arms the flag
 						// and the second does the work.
