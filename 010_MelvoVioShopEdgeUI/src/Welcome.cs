@@ -82,7 +82,7 @@ namespace MelvoVio.ShopEdge.UI
 				case WindowMessage.WM_HOTKEY:
 					// Swallows the Back hotkey only when it targets this form, so Back cannot
 					// leave the welcome screen; other windows still get it.
-					if (((IntPtr)m.WParam).ToInt32() == (int)HotKey.VK_TBACK)
+					if (m.WParam.ToInt32() == (int)HotKey.VK_TBACK)
 					{
 						if (windowHandle.Equals(m.HWnd))
 						{
