@@ -1055,7 +1055,7 @@ namespace MelvoVio.ShopEdge.UI
 				Preferences.SortFieldValue = string.Empty;
 			else
 			{
-				IEnumerator sortEnum = (IEnumerator)this.menuSort.MenuItems.GetEnumerator();
+				IEnumerator sortEnum = this.menuSort.MenuItems.GetEnumerator();
 				while(sortEnum.MoveNext())
 				{
 					MenuItem sortMenu = (MenuItem)sortEnum.Current;
