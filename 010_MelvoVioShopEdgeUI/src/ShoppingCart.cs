@@ -438,7 +438,7 @@ namespace MelvoVio.ShopEdge.UI
 		{
 			// Rounds up so a partial last page counts. With 23 items and 10 per page, 23/10.0 =
 			// 2.3 gives 3 pages.
-			totalPages = (int)Math.Ceiling((double)(shoppingCart.CartItems.Count/(double)maxCartItemsPerPage));
+			totalPages = (int)Math.Ceiling(shoppingCart.CartItems.Count/(double)maxCartItemsPerPage);
 			currentPage = 1;
 			PopulateCartItemListBox(shoppingCart.CartItems.Count-1);
 			BuildGotoPageSubMenu();
