@@ -17,14 +17,14 @@ namespace MelvoVio.ShopEdge.UI
 			{
                 // Only the exception message is appended, one per line, with no time or stack
                 // trace.
-                string configFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + @"\ErrorLog.txt";
-                string timestamp = ((Exception)e).Message+"\n";
-                if (!File.Exists(configFile))
-                    File.Create(configFile).Close();
+                string logFile = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + @"\ErrorLog.txt";
+                string entry = e.Message+"\n";
+                if (!File.Exists(logFile))
+                    File.Create(logFile).Close();
                 //Create a File Stream Object
-                StreamWriter fileWriterStream = File.AppendText(configFile);
+                StreamWriter fileWriterStream = File.AppendText(logFile);
                 //Write the Log to the file
-                fileWriterStream.Write(timestamp);
+                fileWriterStream.Write(entry);
                 // Close the StreamWriter
                 fileWriterStream.Close();
 			}
