@@ -973,8 +973,8 @@ namespace MelvoVio.ShopEdge.UI
 
 		private void Configure()
 		{
-			string code = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-			Initializer initializer = new Initializer(code, "Config.xml", "Version.txt");
+			string folderPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+			Initializer initializer = new Initializer(folderPath, "Config.xml", "Version.txt");
 			initializer.ApplyLocaleSettings();
 			this.comboBoxProductTypeList.SelectedIndex = 0;
 			this.LoadProductTypes();
