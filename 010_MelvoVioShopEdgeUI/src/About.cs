@@ -194,10 +194,10 @@ namespace MelvoVio.ShopEdge.UI
             // Reads the version pair for the folder holding the executing assembly. Location is
             // passed through Path.GetDirectoryName as is, so the value handed to Config is a
             // directory path, not the assembly file.
-            string config = Config.GetCurrentVersion(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location));
+            string currentVersion = Config.GetCurrentVersion(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location));
             // The version string must hold at least two comma-separated parts; with fewer,
             // versions[1] throws and the labels keep their designer text.
-            string[] versions = config.Split(new char[] { ','});
+            string[] versions = currentVersion.Split(new char[] { ','});
 
             string applicationVersion = versions[0];
             string configVersion = versions[1];
