@@ -474,13 +474,13 @@ namespace MelvoVio.ShopEdge.UI
 					currentPageReviewNumber = 5;
 				if(buildMenu)
 				{
-					int temp = resultItem.Review.CurrentPage;
+					int savedPage = resultItem.Review.CurrentPage;
 					// BuildMenuItems starts the menu at CurrentPage itself unless CurrentPage is a
 					// multiple of PageMenuSize. So the page is moved to the first page of its
 					// block (with size 5, page 7 becomes 6) just for the rebuild, then restored.
 					resultItem.Review.CurrentPage = resultItem.Review.CurrentPage - (resultItem.Review.CurrentPage - 1) % Config.PageMenuSize;
 					this.BuildMenuItems();
-					resultItem.Review.CurrentPage = temp;
+					resultItem.Review.CurrentPage = savedPage;
 					this.buildMenu = false;
 				}
 				this.SetContent();
