@@ -234,14 +234,14 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
         /// </summary>
         private void LookupSimilarItem()
         {
-            SimilarityLookupRequest itemLookupRequest   = new SimilarityLookupRequest();
-            itemLookupRequest.ItemId                    = new string[] {System.Convert.ToString(searchFieldList["ItemId"])};
-            itemLookupRequest.ResponseGroup             = new string[] {"Small", "Offers"}; //this is by default set
+            SimilarityLookupRequest similarityLookupRequest = new SimilarityLookupRequest();
+            similarityLookupRequest.ItemId              = new string[] {System.Convert.ToString(searchFieldList["ItemId"])};
+            similarityLookupRequest.ResponseGroup       = new string[] {"Small", "Offers"}; //this is by default set
 
             SimilarityLookup similarLookup              = new SimilarityLookup();
             similarLookup.AssociateTag                  = amazonId;
             similarLookup.SubscriptionId                = subscriptionID;
-            similarLookup.Request                       = new SimilarityLookupRequest[]{itemLookupRequest};
+            similarLookup.Request                       = new SimilarityLookupRequest[]{similarityLookupRequest};
         
             lock(isAborted) 	isAborted			= "false"; 
             amazonWebService.BeginSimilarityLookup(similarLookup, 
