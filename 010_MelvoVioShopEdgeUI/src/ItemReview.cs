@@ -844,14 +844,14 @@ namespace MelvoVio.ShopEdge.UI
 			try
 			{
 				e.Handled = true;
-                // A key value of 28 and the down-arrow code both go to the next review. 27 backs
+                // A key value of 28 and the down-arrow code both go to the next review. Escape backs
                 // out and the up-arrow code goes to the previous review. Every key is marked
                 // handled, so the read-only box ignores typing.
                 if(28 == e.KeyChar) {
                     if(menuItemNextReview.Enabled)
                         MenuItemNextReview_Click(menuItemNextReview, e);
                 } 
-                else if(27 == e.KeyChar) {
+                else if((char)Keys.Escape == e.KeyChar) {
                     // Back out
                     if(menuItemNextReview.Text.Equals("Cancel"))
 					{

@@ -1020,7 +1020,7 @@ namespace MelvoVio.ShopEdge.UI
             {
                 // Character 27 is Escape. It is handled here as well as in KeyDown, so the key is
                 // caught in either event.
-                if (e.KeyChar == 27)
+                if (e.KeyChar == (char)Keys.Escape)
                 {
                     e.Handled = true;
                     if (WindowManager.Windows.DoesWindowExist(backPage.ToString()))
