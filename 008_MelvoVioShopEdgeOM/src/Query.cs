@@ -430,7 +430,7 @@ namespace MelvoVio.ShopEdge.OM
 							}
 							else
 							{
-								searchResult.TotalResults = Convert.ToInt32(itemResponse.Items[0].Item.Length);
+								searchResult.TotalResults = itemResponse.Items[0].Item.Length;
 							}
 						}
 						else
