@@ -239,7 +239,7 @@ namespace MelvoVio.ShopEdge.OM
         }
 
         /// <summary>
-        /// Reads version.txt under the application folder. Any failure, such as a missing file,
+        /// Reads Version.txt under the application folder. Any failure, such as a missing file,
         /// yields "0,0" instead of throwing.
         /// </summary>
         public static string GetCurrentVersion(string applicationPath)
