@@ -9,7 +9,7 @@ Module General
     ''' <summary>A tweak was written: the device needs a soft reset. Main reads it on Exit.</summary>
     Public RegChd As Boolean
     ''' <summary>The last answer of the time service; empty when there was none.</summary>
-    Public text1 As String = ""
+    Public timeAnswer As String = ""
 
     <StructLayout(LayoutKind.Sequential)> Private Structure SYSTEMTIME
         Public wYear, wMonth, wDayOfWeek, wDay, wHour, wMinute, wSecond, wMilliseconds As Short
@@ -72,23 +72,23 @@ Module General
     End Function
 
     ''' <summary>Asks the NIST Internet Time Service (daytime protocol) for the time and keeps its answer
-    ''' in text1. The server is TWEAKS2K2_TIME_SERVER ("host" or "host:port"), else time.nist.gov.</summary>
+    ''' in timeAnswer. The server is TWEAKS2K2_TIME_SERVER ("host" or "host:port"), else time.nist.gov.</summary>
     Public Sub TimeSynchr()
         Dim server() As String = (Environment.GetEnvironmentVariable("TWEAKS2K2_TIME_SERVER") & "").Split(":"c)
         If server(0) = "" Then server = New String() {"time.nist.gov"}
         Try
             Dim c As New Net.Sockets.TcpClient(server(0), IIf(server.Length > 1, CInt(server(server.Length - 1)), 13))
             c.ReceiveTimeout = 5000
-            text1 = New IO.StreamReader(c.GetStream()).ReadToEnd().Trim()
+            timeAnswer = New IO.StreamReader(c.GetStream()).ReadToEnd().Trim()
             c.Close()
         Catch ex As Exception
-            text1 = ""
+            timeAnswer = ""
         End Try
     End Sub
 
-    ''' <summary>Sets the device clock from text1 ("JJJJJ YY-MM-DD HH:MM:SS ... UTC(NIST) *").</summary>
+    ''' <summary>Sets the device clock from timeAnswer ("JJJJJ YY-MM-DD HH:MM:SS ... UTC(NIST) *").</summary>
     Public Sub ponHora()
-        Dim f() As String = text1.Split(" "c), t As Date, st As SYSTEMTIME
+        Dim f() As String = timeAnswer.Split(" "c), t As Date, st As SYSTEMTIME
         Try
             t = Date.ParseExact(f(1) & " " & f(2), "yy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal Or Globalization.DateTimeStyles.AdjustToUniversal)
             st.wYear = t.Year : st.wMonth = t.Month : st.wDay = t.Day : st.wDayOfWeek = t.DayOfWeek
@@ -96,7 +96,7 @@ Module General
             If SetSystemTime(st) = 0 Then Throw New Exception()
             MessageBox.Show("Clock adjusted: " & t.ToLocalTime().ToString(), "Adjust Clock")
         Catch ex As Exception
-            MessageBox.Show("Could not set the clock from: " & text1, "Adjust Clock", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            MessageBox.Show("Could not set the clock from: " & timeAnswer, "Adjust Clock", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
         End Try
     End Sub
 

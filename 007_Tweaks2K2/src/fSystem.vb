@@ -252,11 +252,11 @@ Public Class fSystem
     End Sub
 
     Private Sub MenuItem4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
-        General.text1 = ""
+        General.timeAnswer = ""
         General.TimeSynchr()
-        ' TimeSynchr reports success by leaving text in General.text1. It is cleared first so an
+        ' TimeSynchr reports success by leaving text in General.timeAnswer. It is cleared first so an
         ' earlier result cannot count as success.
-        If General.text1.Length > 0 Then
+        If General.timeAnswer.Length > 0 Then
             General.ponHora()
         Else
             MessageBox.Show("Could not get the time from NIST Internet Time Service (ITS)", "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
