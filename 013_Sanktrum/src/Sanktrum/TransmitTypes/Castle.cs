@@ -82,9 +82,12 @@ namespace Sanktrum.TransmitTypes
             Array.Copy(BitConverter.GetBytes(h_siege), 0, buff, 21, 2);
             Array.Copy(BitConverter.GetBytes(id_sieger), 0, buff, 23, 4);
             // Copies the encoded bytes, at most 31 per field; a null name throws.
-            Array.Copy(System.Text.Encoding.Default.GetBytes(name), 0, buff, 27, Math.Min(System.Text.Encoding.Default.GetBytes(name).Length, 31));
-            Array.Copy(System.Text.Encoding.Default.GetBytes(owner), 0, buff, 58, Math.Min(System.Text.Encoding.Default.GetBytes(owner).Length, 31));
-            Array.Copy(System.Text.Encoding.Default.GetBytes(kingdom), 0, buff, 89, Math.Min(System.Text.Encoding.Default.GetBytes(kingdom).Length, 31));
+            byte[] temp = System.Text.Encoding.Default.GetBytes(name);
+            Array.Copy(temp, 0, buff, 27, Math.Min(temp.Length, 31));
+            temp = System.Text.Encoding.Default.GetBytes(owner);
+            Array.Copy(temp, 0, buff, 58, Math.Min(temp.Length, 31));
+            temp = System.Text.Encoding.Default.GetBytes(kingdom);
+            Array.Copy(temp, 0, buff, 89, Math.Min(temp.Length, 31));
 
             Array.Copy(BitConverter.GetBytes(dwAccess), 0, buff, 120, 4);
             return buff;

@@ -50,7 +50,8 @@ namespace Sanktrum.TransmitTypes
             byte[] buff = new byte[Size];
             Array.Copy(BitConverter.GetBytes(UIN), 0, buff, 0, 4);
             Array.Copy(BitConverter.GetBytes(UID), 0, buff, 4, 4);
-            buff[8] = timestamp;        Array.Copy(System.Text.Encoding.Default.GetBytes(name), 0, buff, 9, Math.Min(System.Text.Encoding.Default.GetBytes(name).Length, 31));
+            byte[] temp = System.Text.Encoding.Default.GetBytes(name);
+            buff[8] = timestamp;        Array.Copy(temp, 0, buff, 9, Math.Min(temp.Length, 31));
             Array.Copy(BitConverter.GetBytes(flag_length), 0, buff, 40, 4);
 
             Array.Copy(this.flag, 0, buff, 44, 3000);
