@@ -1320,6 +1320,8 @@ namespace SmartRss
                 return;
             }
 
+            // The hidden browser is created only once, by the first pre-fetch. It is kept off
+            // screen and is used only to pull article images into the cache.
             if (this._preFetchBrowser == null)
             {
                 this._preFetchBrowser = new OpenNETCF.Windows.Forms.WebBrowser();
@@ -2373,20 +2375,6 @@ namespace SmartRss
                     _getNewsTimer.Change((long)dueTime.TotalMilliseconds, period);
                 }
 
-                // The hidden browser is created only once and only when pre-fetch is on. It is
-                // kept off screen and is used only to pull article images into the cache.
-                if (this._theConfig.PreFetchImages)
-                {
-                    if (this._preFetchBrowser == null)
-                    {
-                        this._preFetchBrowser = new OpenNETCF.Windows.Forms.WebBrowser();
-                        this._preFetchBrowser.Parent = this;
-                        this._preFetchBrowser.Bounds = this.ClientRectangle;
-                        this._preFetchBrowser.Visible = false;
-                        this._preFetchBrowser.DocumentCompleted += new OpenNETCF.Windows.Forms.WebBrowserDocumentCompletedEventHandler(this._preFetchBrowser_DocumentCompleted);
-                    }
-                }
-
                 // The daily re-arm timer fires five minutes after the start time. That is after
                 // the app would have been launched at that time. If that moment has passed today,
                 // it fires tomorrow instead.
@@ -2460,7 +2448,7 @@ namespace SmartRss
             else
             {
                 // The schedule is off, so the timers are stopped and the pre-fetch browser
-                // reference is dropped. A later SetupTimers call will create a new one.
+                // reference is dropped. The next pre-fetch creates a new one.
                 StopTimers();
                 this._preFetchBrowser = null;
                 if (this._theConfig.StartAppTriggerHandle > 0)
