@@ -584,9 +584,9 @@ namespace StopWatch
 
 					gg.DrawImage(colon, x + 40, y);
 					gg.DrawImage(colon, x + 100, y);
-					// Cleared after one drawing, so later paints while stopped show only the
-					// background.
-					firstTime = false;
+					// Cleared only while running, so later paints while stopped still show the last
+					// remaining time.
+					firstTime = !timer.Enabled;
 				}
 			}
 			finally

@@ -323,8 +323,7 @@ namespace StopWatch
 			{
 				g.Clear(System.Drawing.Color.White);
 				g.DrawImage(background,0,0);
-				// When paused the buffer is drawn again with only the background, so the digits
-				// show only while running or after a flagged repaint.
+				// While paused firstTime stays set, so every repaint draws the digits again.
 				if (timer.Enabled==true || firstTime==true)
 				{
 					
@@ -491,9 +490,8 @@ namespace StopWatch
 					// The colons sit in the gaps between the digit pairs, at x+40 and x+100.
 					g.DrawImage(colon,x+40,y);
 					g.DrawImage(colon,x+100,y);
-					// Cleared after one full draw so that only running ticks keep redrawing the
-					// digits.
-					firstTime=false;
+					// Cleared only while running, so later paints while paused keep the time.
+					firstTime=!timer.Enabled;
 				}
 			}
 			
