@@ -76,7 +76,7 @@ namespace StopWatch
         private int dist = 17;
         /// <summary>
         /// Lets the very first paint draw zeros before the timer has ever run. doPaint clears it
-        /// once it has drawn.
+        /// once it has drawn while the timer is running.
         /// </summary>
         private bool firstTime = true;
         /// <summary>
@@ -263,8 +263,8 @@ namespace StopWatch
             }
             else
             {
-                // Turning the timer off also makes doPaint stop drawing digits, because firstTime
-                // is set back only afterwards.
+                // Turning the timer off keeps doPaint drawing the last digits, because firstTime
+                // is set back afterwards.
                 timer.Enabled = false;
                 pausedElapsedTime = 0;
                 elapsedTime = 0;
@@ -362,8 +362,8 @@ namespace StopWatch
             {
                 gBackBuffer.Clear(Color.White);
                 gBackBuffer.DrawImage(background, 0, 0);
-                // When the timer is stopped after the first paint, only the background is drawn
-                // and the digits disappear.
+                // While the timer is stopped, firstTime stays set, so the digits are drawn on
+                // every paint.
                 if (timer.Enabled || firstTime)
                 {
                     // Digits are matched one character at a time. Anything other than 0 to 9 is
@@ -519,7 +519,7 @@ namespace StopWatch
                     }
                     gBackBuffer.DrawImage(colon, x + 40, y);
                     gBackBuffer.DrawImage(colon, x + 100, y);
-                    firstTime = false;
+                    firstTime = !timer.Enabled;
                 }
             }
             // Runs even when nothing new was drawn, so the last frame is always copied to the
