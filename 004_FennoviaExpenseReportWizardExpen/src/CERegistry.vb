@@ -174,6 +174,7 @@ Public Class CERegistry
             End If
         Catch e As Exception
             MsgBox("Exception setting value: " & e.Message, MsgBoxStyle.Critical, "SmartPhone ExpenseReportWizard")
+            Return False
         End Try
         Return True
     End Function
@@ -195,6 +196,7 @@ Public Class CERegistry
             End If
         Catch e As Exception
             MsgBox("Exception setting value: " & e.Message, MsgBoxStyle.Critical, "SmartPhone ExpenseReportWizard")
+            Return False
         End Try
         Return True
     End Function
@@ -211,6 +213,7 @@ Public Class CERegistry
             End If
         Catch e As Exception
             MsgBox("Exception setting value: " & e.Message, MsgBoxStyle.Critical, "SmartPhone ExpenseReportWizard")
+            Return False
         End Try
         Return True
     End Function
