@@ -86,7 +86,7 @@ Module CustomLabel
                 ' given size; this keeps the right and bottom lines visible.
                 grph.DrawRectangle(pen, 0, 0, Me.Width - 1, Me.Height - 1)
             ElseIf Me.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D Then
-                grph.DrawRectangle(pen, Me.ClientRectangle)
+                grph.DrawRectangle(pen, 0, 0, Me.ClientRectangle.Width - 1, Me.ClientRectangle.Height - 1)
             End If
 
             Dim textSize As SizeF = grph.MeasureString(Me.Text, font)
