@@ -448,6 +448,11 @@ Public Class Main
                 ' MenuFile_Save_Click shows its own errors and does not rethrow them, so those
                 ' errors never reach the Catch below.
                 Me.MenuFile_Save_Click(Me, New EventArgs)
+                If Not Me.MyEditItemSaved Then
+                    ' The failed save disabled Back; it stays usable so the entry can be corrected.
+                    Me.MenuItem_Back.Enabled = Not Me.pnlExpenseItem.Visible
+                    Return False
+                End If
             End If
             HandledItem = True
         Catch ex As Exception
@@ -881,6 +886,15 @@ Public Class Main
         'create a new item to hold new data
         Try
 
+            ' Amount, date and reading texts are converted strictly before any field changes.
+            ' Empty or non-numeric text throws, the Catch shows the message, and MyEditItemSaved
+            ' stays False.
+            Dim NewAmount As Decimal = CType(Me.txtAmount.Text, Decimal)
+            Dim NewTransactionDate As Date = CType(Me.txtDate.Text, Date)
+            Dim NewCalcUnits As Decimal = CType(Me.txtUnits.Text, Decimal)
+            Dim NewCalcStart As Decimal = CType(Me.txtStart.Text, Decimal)
+            Dim NewCalcEnd As Decimal = CType(Me.txtStop.Text, Decimal)
+
             'load new record
             With Me.MyEditItem
                 ' Every save resets the report IDs and approval fields to these fixed values,
@@ -888,9 +902,7 @@ Public Class Main
                 .ExpenseReportID = -1
                 .ExpenseReportItemID = -1
                 .ExpenseCategoryID = CType(Me.cboCategory.SelectedValue, Integer)
-                ' Amount, date and reading texts are converted strictly. Empty or non-numeric text
-                ' throws, the Catch shows the message, and MyEditItemSaved stays False.
-                .Amount = CType(Me.txtAmount.Text, Decimal)
+                .Amount = NewAmount
                 .Description = Me.txtDescription.Text
                 .ReceiptProvidedInd = Me.chkReceipt.Checked
                 .RecieptSerialNumber = Me.LabelReceiptSerialNumber.Text
@@ -900,7 +912,7 @@ Public Class Main
                 .ProjectID = CType(Me.cboProject.SelectedValue, Integer)
                 .LastModifiedDate = Now
                 .LastModifiedByID = MyMasterEmployee.EmployeeID
-                .TransactionDate = CType(Me.txtDate.Text, Date)
+                .TransactionDate = NewTransactionDate
                 .CurrencyTypeID = CType(Me.cboCurrencyType.SelectedValue, Integer)
                 .PaymentMethodID = CType(Me.cboPaymentMethod.SelectedValue, Integer)
                 .BusinessReason = Me.txtBusinessReason.Text
@@ -908,9 +920,9 @@ Public Class Main
                 .ApprovalDate = Now
                 .ApprovalStatusID = 1
                 .ApprovedByID = -1
-                .CalcUnits = CType(Me.txtUnits.Text, Decimal)
-                .CalcStart = CType(Me.txtStart.Text, Decimal)
-                .CalcEnd = CType(Me.txtStop.Text, Decimal)
+                .CalcUnits = NewCalcUnits
+                .CalcStart = NewCalcStart
+                .CalcEnd = NewCalcEnd
 
             End With
 
@@ -1002,7 +1014,7 @@ Public Class Main
         Dim HasClearedDemoUserData As Boolean = False
 
         'save any open item
-        SaveItem()
+        If Not SaveItem() Then Exit Sub
 
         'if item does not exist:
         If MyMasterExpenseItems.Count = 0 Then
@@ -1081,15 +1093,22 @@ Public Class Main
             Application.DoEvents()
             ' Settings are fetched and reloaded after any send attempt, even a failed one, once a
             ' connection exists.
-            Project.GetSettings(settingsFile.FullName, 0)
+            If Project.GetSettings(settingsFile.FullName, 0) Then
 
-            'load system settings - output status information to screen
-            Me.lblStatusMessage.Text = "Loading Settings..."
-            Application.DoEvents()
-            Me.prgStatus.Value = 66
-            LoadSystemSettings()
-            Me.lblStatusMessage.Text = "Settings Updated"
-            Application.DoEvents()
+                'load system settings - output status information to screen
+                Me.lblStatusMessage.Text = "Loading Settings..."
+                Application.DoEvents()
+                Me.prgStatus.Value = 66
+                If LoadSystemSettings() Then
+                    Me.lblStatusMessage.Text = "Settings Updated"
+                Else
+                    Me.lblStatusMessage.Text = "Error Loading Settings"
+                End If
+                Application.DoEvents()
+            Else
+                Me.lblStatusMessage.Text = "Could not connect"
+                Application.DoEvents()
+            End If
 
             'exit process
             Me.prgStatus.Value = 99
@@ -1181,6 +1200,8 @@ Public Class Main
         ' The help page opens in the device browser with the file path as its argument.
         If (CreateProcess(ProccessName, FileInfo.FullName, HelpProcess, False)) Then
             Cursor.Current = Cursors.Default
+            CloseHandle(HelpProcess.hThread)
+            CloseHandle(HelpProcess.hProcess)
         Else
             Cursor.Current = Cursors.Default
             ' The same error code is shown twice, in hex and in decimal.
