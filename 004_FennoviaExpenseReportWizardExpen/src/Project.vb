@@ -108,7 +108,7 @@ NextWord:  'Takes The Next Word Off The Original String
                     MyCRLFPos = InStr(OriginalString, vbCrLf)
                     MySpacePos = InStr(OriginalString, " ")
                     If Not MySpacePos = 0 Or Not MyCRLFPos = 0 Then
-                        If Not MyCRLFPos = 0 And MyCRLFPos < MySpacePos Then
+                        If Not MyCRLFPos = 0 And (MySpacePos = 0 Or MyCRLFPos < MySpacePos) Then
                             MyText &= Left(OriginalString, MyCRLFPos - 1)
                             OriginalString = Right(OriginalString, Len(OriginalString) - MyCRLFPos - 1)
                             WordPartTwo = Left(OriginalString, InStr(OriginalString, " "))
@@ -225,10 +225,17 @@ SkipPart2: 'Writes Line If Word Will Not Fit
 
         myParent = myControl.Parent
 
+        ' Check box and radio button text is drawn on the parent to the right of the narrowed control
+        If TypeOf myControl Is CheckBox Or TypeOf myControl Is RadioButton Then
+            TextBounds.Width = myControl.Parent.ClientSize.Width - myControl.Location.X
+        End If
+
         If TypeOf myParent Is System.Windows.Forms.Form Then
             CType(myParent, Windows.Forms.Form).Invalidate(TextBounds)
         ElseIf TypeOf myParent Is System.Windows.Forms.Panel Then
             CType(myParent, Windows.Forms.Panel).Invalidate(TextBounds)
+        ElseIf TypeOf myParent Is System.Windows.Forms.PictureBox Then
+            CType(myParent, Windows.Forms.PictureBox).Invalidate(TextBounds)
         Else
             Throw New Exception("INTERNAL ERROR: Invalid Label Control Type")
         End If
@@ -258,13 +265,14 @@ SkipPart2: 'Writes Line If Word Will Not Fit
 
         Dim xNode As System.Xml.XmlNode
 
-        For Each xNode In xmlDoc("configuration")("appSettings")
+        For Each xNode In xmlDoc("Configuration")("appSettings")
             ' // If it's an "add" node 
             If xNode.Name = "add" Then
                 ' // And if the key's what we're looking for 
-                If xNode.Attributes.GetNamedItem("key").Value = Key Then
+                If xNode.Attributes.GetNamedItem("Key").Value = Key Then
                     ' // Set it
-                    xNode.Attributes.GetNamedItem("value").Value = Value
+                    xNode.Attributes.GetNamedItem("Value").Value = Value
+                    ReturnValue = True
                     Exit For
                 End If
             End If
@@ -300,6 +308,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
         If Not System.IO.File.Exists(GetConfigFileName) Then
             Dim strm As System.IO.Stream = LoadResourceStream("app.config")
             ConfigFile.Load(strm)
+            strm.Close()
         Else
             ConfigFile.Load(GetConfigFileName)
         End If
@@ -342,6 +351,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
             If NeedReplacement Then
                 Dim strm As System.IO.Stream = LoadResourceStream("app.config")
                 ConfigFile.Load(strm)
+                strm.Close()
                 NeedSave = False
             End If
         Else
@@ -360,7 +370,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
         With tw
             .Indentation = 4
             .IndentChar = " "
-            .Formatting = .Indentation
+            .Formatting = System.Xml.Formatting.Indented
             .WriteStartDocument()
 
             .WriteComment("SmartPhone ExpenseReportWizard Bill")
@@ -469,7 +479,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
         Dim MyRegistry As New CERegistry
         key = CERegistry.OpenKey(CERegistry.RootKey.HKEY_CURRENT_USER, "ControlPanel")
 
-        Dim ReturnValue As String = CERegistry.QueryValueString(key, "Owner")
+        Dim ReturnValue As String = CERegistry.QueryValueString(key, "Owner").TrimEnd(ChrW(0))
         CERegistry.CloseKey(key)
         If Not ReturnValue = "" Then
             Return ReturnValue
@@ -526,6 +536,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
         Dim createProcessResult As Integer
 
         Dim WAIT_OBJECT_0 As Integer = &H0
+        Dim OwnsHandles As Boolean = pi Is Nothing
         If pi Is Nothing Then pi = New ProcessInfo
 
         ' We don't support the other parameters to create process
@@ -545,6 +556,9 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                 ' The process handle was invalid or the wait did not end with the process being signalled
                 Return False
             End If
+        ElseIf OwnsHandles Then
+            CloseHandle(pi.hThread)
+            CloseHandle(pi.hProcess)
         End If
         Return True
     End Function
@@ -882,6 +896,8 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                             .VendorName = node("VendorName").InnerText
                             .Location = node("Location").InnerText
                             .Attendees = node("Attendees").InnerText
+                            .Billable = node("Billable").InnerText
+                            .LocationID = CType(node("LocationID").InnerText, Integer)
                         Catch ex As Exception
                             ' We expect anything from nodes not being there to version item mismatches
                         End Try
