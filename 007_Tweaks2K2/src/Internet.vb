@@ -168,8 +168,8 @@ Public Class Internet
         Dim strCK, strCachePath, strHistory As String
 
         If CheckBox1.Checked Then
-            ' Only OS types containing "2003" get a registry write. On others nothing is
-            ' stored, yet RegChd is still set.
+            ' OS types containing "2003" keep the paths under Shell Folders. Others keep the
+            ' cache path under Internet Settings, where CheckStatus reads it.
             If InStr(General.OSType, "2003") Then
                 ' For the combo text "SD Card" the cache path is "\SD Card\Temporary Internet
                 ' Files\". Only the cache path ends with a backslash.
@@ -183,6 +183,10 @@ Public Class Internet
                     "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Cookies", strCK)
                 Registry.SetString(Registry.RootKey.CurrentUser,
                     "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "History", strHistory)
+            Else
+                strCachePath = "\" + ComboBox1.Text + "\Temporary Internet Files\"
+                Registry.SetString(Registry.RootKey.CurrentUser, _
+                    "SOFTWARE\Microsoft\Windows\CurrentVersion\Internet Settings\Cache\Content", "CachePath", strCachePath)
             End If
 
         Else
@@ -295,12 +299,11 @@ Public Class Internet
                 CheckBox5.Checked = False
                 Exit Sub
             Else
-                ' The leading space is part of the stored value. The read check only looks for
-                ' CARD\, so it still matches.
+                ' The paths are built from the card chosen in the combo.
                 Registry.SetString(Registry.RootKey.CurrentUser, "Software\Microsoft\MAPI", _
-                            "PropertyPath", " Card\Mail")
+                            "PropertyPath", "\" + ComboBox1.Text + "\Mail")
                 Registry.SetString(Registry.RootKey.CurrentUser, "Software\Microsoft\MAPI", _
-                            "AttachPath", " Card\Mail\Attachments")
+                            "AttachPath", "\" + ComboBox1.Text + "\Mail\Attachments")
             End If
 
         Else
