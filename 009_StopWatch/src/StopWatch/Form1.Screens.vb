@@ -373,8 +373,9 @@ Partial Public Class Form1
 
         ' Only the selected timer gets the new interval. The labels do not follow timer numbers:
         ' "9 - no suspend" sets Timer2, "2 - clock 1" sets Timer6 and "3 - clock 2" sets Timer4.
-        ' With nothing selected, no interval changes.
-        If ComboBox5.SelectedItem = "1 - stopwatch 1" Then
+        ' With nothing selected, or no number of 1 or more typed, no interval changes.
+        If Not IsNumeric(TextBox4.Text) OrElse CDbl(TextBox4.Text) < 1 Then
+        ElseIf ComboBox5.SelectedItem = "1 - stopwatch 1" Then
             Timer1.Interval = TextBox4.Text
         ElseIf ComboBox5.SelectedItem = "9 - no suspend" Then
             Timer2.Interval = TextBox4.Text
