@@ -27,7 +27,7 @@ Partial Public Class Form1
         lblTIMER1.Text = Suur & ":" & Smin & ":" & Tsec
         ' Takes the fraction as whole microseconds, then divides by frac to keep 'decimals'
         ' digits. Example: 0.456789 s with frac 1000 gives 456789 / 1000, truncated to 456.
-        lblFRAC1.Text = Int(Int((Ssec - Int(Ssec)) * 1000000) / frac)
+        lblFRAC1.Text = Format(Int(Int((Ssec - Int(Ssec)) * 1000000) / frac), New String("0"c, CInt(decimals)))
         Refresh()
     End Sub
     Private Sub ClockTimer()
@@ -79,6 +79,16 @@ Partial Public Class Form1
             If PlayLoop = True Then
                 ' Moves the alarm 5 minutes on, so the media file plays again at the next match.
                 Amin = Amin + 5
+                If Amin >= 60 Then
+                    Amin = Amin - 60
+                    Auur = (Auur + 1) Mod 24
+                    If Auur < 10 Then
+                        Auur = "0" & Auur
+                    End If
+                End If
+                If Amin < 10 Then
+                    Amin = "0" & Amin
+                End If
                 alarm = Auur & Amin
             End If
         ElseIf InStr(path, ".wav") <> 0 Or InStr(path, ".WAV") <> 0 Then
