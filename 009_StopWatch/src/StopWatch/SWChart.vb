@@ -130,8 +130,10 @@ Public Class SWChart
         ' 600,000,000 ticks (60 s) gives about 2.9e-7. This expects SerieMaxValue to be positive.
         dblVerticalUnit = tPaintHeight / SerieMaxValue
         g.Clear(ChartBackgroundColor)
-        g.DrawLine(New Pen(AxisColor), tLeft, tHeight, tRight, tHeight)
-        g.DrawLine(New Pen(AxisColor), tLeft, tTop, tLeft, tHeight)
+        Using tAxisPen As New Pen(AxisColor)
+            g.DrawLine(tAxisPen, tLeft, tHeight, tRight, tHeight)
+            g.DrawLine(tAxisPen, tLeft, tTop, tLeft, tHeight)
+        End Using
         If SerieCount > 0 Then
             ' This overwrites BarWidth on every paint, so a width set from outside is not kept.
             ' For example, 124 px and 5 series with a 2 px margin give Fix(122 / 5) - 2 = 22 px
@@ -139,7 +141,7 @@ Public Class SWChart
             BarWidth = Fix((tPaintWidth - BarMargin) / SerieCount)
             BarWidth -= BarMargin
             Dim tCount As Integer = SerieCount
-            If (BarWidth + BarMargin) * SerieCount > tPaintWidth Then
+            If BarWidth < 1 Then
                 BarWidth = 2
                 BarMargin = 1
                 tCount = Fix((tPaintWidth - BarMargin) / (BarWidth + BarMargin))
@@ -168,26 +170,32 @@ Public Class SWChart
 
                     ' Top and height both come from the same truncated pixel values, so each
                     ' segment ends exactly where the previous one began, with no gap or overlap.
-                    g.FillRectangle(New SolidBrush(tColor), tX, CInt(tY - Fix(arrSerie(Index) * VerticalUnit)), BarWidth, CInt(Fix(arrSerie(Index) * VerticalUnit) - Fix(tPreviousValue * VerticalUnit)))
+                    Using tBrush As New SolidBrush(tColor)
+                        g.FillRectangle(tBrush, tX, CInt(tY - Fix(arrSerie(Index) * VerticalUnit)), BarWidth, CInt(Fix(arrSerie(Index) * VerticalUnit) - Fix(tPreviousValue * VerticalUnit)))
+                    End Using
                 Next
             Next
 
             ' The min, max and average lines use the bar scale. Their labels are right-aligned
             ' against the plot edge inside the left margin and centred on the line.
-            g.DrawLine(New Pen(FixedLinesColor), tLeft, CInt(Fix((tTop + tPaintHeight) - (SerieMinValue * VerticalUnit))), tLeft + tPaintWidth, CInt(Fix((tTop + tPaintHeight) - (SerieMinValue * VerticalUnit))))
+            Dim tFixedPen As New Pen(FixedLinesColor)
+            Dim tFixedBrush As New SolidBrush(FixedLinesLabelColor)
+            g.DrawLine(tFixedPen, tLeft, CInt(Fix((tTop + tPaintHeight) - (SerieMinValue * VerticalUnit))), tLeft + tPaintWidth, CInt(Fix((tTop + tPaintHeight) - (SerieMinValue * VerticalUnit))))
             Dim tTimeString As String = GetTimeString(SerieMinValue)
             Dim tStringSize As SizeF = g.MeasureString(tTimeString, LabelFont)
-            g.DrawString(tTimeString, LabelFont, New SolidBrush(FixedLinesLabelColor), tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - (SerieMinValue * VerticalUnit)) - (tStringSize.Height / 2) + 1)
+            g.DrawString(tTimeString, LabelFont, tFixedBrush, tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - (SerieMinValue * VerticalUnit)) - (tStringSize.Height / 2) + 1)
 
-            g.DrawLine(New Pen(FixedLinesColor), tLeft, CInt(Fix((tTop + tPaintHeight) - (SerieMaxValue * VerticalUnit))), tLeft + tPaintWidth, CInt(Fix((tTop + tPaintHeight) - (SerieMaxValue * VerticalUnit))))
+            g.DrawLine(tFixedPen, tLeft, CInt(Fix((tTop + tPaintHeight) - (SerieMaxValue * VerticalUnit))), tLeft + tPaintWidth, CInt(Fix((tTop + tPaintHeight) - (SerieMaxValue * VerticalUnit))))
             tTimeString = GetTimeString(SerieMaxValue)
             tStringSize = g.MeasureString(tTimeString, LabelFont)
-            g.DrawString(tTimeString, LabelFont, New SolidBrush(FixedLinesLabelColor), tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - (SerieMaxValue * VerticalUnit)) - (tStringSize.Height / 2) + 1)
+            g.DrawString(tTimeString, LabelFont, tFixedBrush, tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - (SerieMaxValue * VerticalUnit)) - (tStringSize.Height / 2) + 1)
 
-            g.DrawLine(New Pen(FixedLinesColor), tLeft, CInt(Fix((tTop + tPaintHeight) - (SerieAvgValue * VerticalUnit))), tLeft + tPaintWidth, CInt(Fix((tTop + tPaintHeight) - (SerieAvgValue * VerticalUnit))))
+            g.DrawLine(tFixedPen, tLeft, CInt(Fix((tTop + tPaintHeight) - (SerieAvgValue * VerticalUnit))), tLeft + tPaintWidth, CInt(Fix((tTop + tPaintHeight) - (SerieAvgValue * VerticalUnit))))
             tTimeString = GetTimeString(SerieAvgValue)
             tStringSize = g.MeasureString(tTimeString, LabelFont)
-            g.DrawString(tTimeString, LabelFont, New SolidBrush(FixedLinesLabelColor), tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - (SerieAvgValue * VerticalUnit)) - (tStringSize.Height / 2) + 1)
+            g.DrawString(tTimeString, LabelFont, tFixedBrush, tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - (SerieAvgValue * VerticalUnit)) - (tStringSize.Height / 2) + 1)
+            tFixedPen.Dispose()
+            tFixedBrush.Dispose()
 
             If MeasureLine1At >= 0 Then
                 ' Dividing the pixel offset by VerticalUnit turns the line's height back into
@@ -196,16 +204,20 @@ Public Class SWChart
                 tStringSize = g.MeasureString(tTimeString, LabelFont)
                 ' The background spans the whole left margin from x = 0 to tLeft. It is filled
                 ' before the line and text so it sits underneath them.
-                g.FillRectangle(New SolidBrush(MeasureLine1LabelBackgroundColor), 0, Fix((tTop + tPaintHeight) - MeasureLine1At) - (tStringSize.Height / 2) + 1, tLeft, tStringSize.Height)
-                g.DrawLine(New Pen(MeasureLine1Color), tLeft, Fix((tTop + tPaintHeight) - MeasureLine1At), tLeft + tPaintWidth, Fix((tTop + tPaintHeight) - MeasureLine1At))
-                g.DrawString(tTimeString, LabelFont, New SolidBrush(MeasureLine1LabelColor), tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - MeasureLine1At) - (tStringSize.Height / 2) + 1)
+                Using tBackBrush As New SolidBrush(MeasureLine1LabelBackgroundColor), tLinePen As New Pen(MeasureLine1Color), tTextBrush As New SolidBrush(MeasureLine1LabelColor)
+                    g.FillRectangle(tBackBrush, 0, Fix((tTop + tPaintHeight) - MeasureLine1At) - (tStringSize.Height / 2) + 1, tLeft, tStringSize.Height)
+                    g.DrawLine(tLinePen, tLeft, Fix((tTop + tPaintHeight) - MeasureLine1At), tLeft + tPaintWidth, Fix((tTop + tPaintHeight) - MeasureLine1At))
+                    g.DrawString(tTimeString, LabelFont, tTextBrush, tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - MeasureLine1At) - (tStringSize.Height / 2) + 1)
+                End Using
             End If
             If MeasureLine2At >= 0 Then
                 tTimeString = GetTimeString(Math.Abs(MeasureLine2At - MeasureLine1At) / VerticalUnit)
                 tStringSize = g.MeasureString(tTimeString, LabelFont)
-                g.FillRectangle(New SolidBrush(MeasureLine2LabelBackgroundColor), 0, Fix((tTop + tPaintHeight) - MeasureLine2At) - (tStringSize.Height / 2) + 1, tLeft, tStringSize.Height)
-                g.DrawLine(New Pen(MeasureLine2Color), tLeft, Fix((tTop + tPaintHeight) - MeasureLine2At), tLeft + tPaintWidth, Fix((tTop + tPaintHeight) - MeasureLine2At))
-                g.DrawString(tTimeString, LabelFont, New SolidBrush(MeasureLine2LabelColor), tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - MeasureLine2At) - (tStringSize.Height / 2) + 1)
+                Using tBackBrush As New SolidBrush(MeasureLine2LabelBackgroundColor), tLinePen As New Pen(MeasureLine2Color), tTextBrush As New SolidBrush(MeasureLine2LabelColor)
+                    g.FillRectangle(tBackBrush, 0, Fix((tTop + tPaintHeight) - MeasureLine2At) - (tStringSize.Height / 2) + 1, tLeft, tStringSize.Height)
+                    g.DrawLine(tLinePen, tLeft, Fix((tTop + tPaintHeight) - MeasureLine2At), tLeft + tPaintWidth, Fix((tTop + tPaintHeight) - MeasureLine2At))
+                    g.DrawString(tTimeString, LabelFont, tTextBrush, tLeft - tStringSize.Width, Fix((tTop + tPaintHeight) - MeasureLine2At) - (tStringSize.Height / 2) + 1)
+                End Using
             End If
         End If
     End Sub
