@@ -65,9 +65,12 @@ Public Class Splits
     ''' Detaches the split's node before the list drops the item, keeping the document in step.
     ''' </summary>
     Protected Overrides Sub OnRemove(ByVal index As Integer, ByVal value As Object)
-        With DirectCast(value, Split)
-            .XMLNode.ParentNode.RemoveChild(.XMLNode)
-        End With
+        Dim tSplit As Split = TryCast(value, Split)
+        If tSplit IsNot Nothing AndAlso tSplit.XMLNode IsNot Nothing Then
+            With tSplit
+                .XMLNode.ParentNode.RemoveChild(.XMLNode)
+            End With
+        End If
     End Sub
     Public Property Time() As Time
         Get
