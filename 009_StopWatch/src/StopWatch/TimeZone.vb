@@ -66,6 +66,7 @@ Public Class TimeZone
             ' This is the mean of the elapsed ticks, e.g. runs of 10 s and 20 s give a DateTime 15
             ' s past zero ticks. The sum is kept as a Double, so it cannot overflow Long but may
             ' lose precision.
+            If Times.Count = 0 Then Return New DateTime(0)
             Return New DateTime(CLng(dblTotalTime / Times.Count))
 
         End Get
