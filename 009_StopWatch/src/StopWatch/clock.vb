@@ -119,9 +119,11 @@ Public Class Clock
 
 	Public ReadOnly Property CurrentTickCount() As Long
 		Get
-			' TickCount is in milliseconds, and times 10000 gives 100 ns DateTime ticks, so 1500
-			' ms becomes 15,000,000 ticks.
-			Return Long.Parse(System.Environment.TickCount) * 10000
+			' The timestamp is in Stopwatch.Frequency units per second and is converted to 100 ns
+			' DateTime ticks, so 1.5 s becomes 15,000,000 ticks.
+			Dim lngStamp As Long = System.Diagnostics.Stopwatch.GetTimestamp()
+			Dim lngFreq As Long = System.Diagnostics.Stopwatch.Frequency
+			Return (lngStamp \ lngFreq) * TimeSpan.TicksPerSecond + (lngStamp Mod lngFreq) * TimeSpan.TicksPerSecond \ lngFreq
 		End Get
 	End Property
 
