@@ -170,7 +170,9 @@ Namespace StopWatch
 		End Sub
 
 		Private Sub txtName_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtName.LostFocus
+			Dim bolModified As Boolean = txtName.Modified
 			txtName.Text = txtName.Text.Trim()
+			txtName.Modified = bolModified
 		End Sub
 
 #End Region
