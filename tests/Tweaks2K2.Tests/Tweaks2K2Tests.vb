@@ -142,7 +142,7 @@ Public Class Tweaks2K2Tests
     End Sub
 
     <Fact>
-    Public Sub InternetOffersTheCardsAndMovesIETempsToOne()
+    Public Sub InternetOffersTheCardsAndMovesIETempsAndInboxToOne()
         Dim vols As String = Path.Combine(Path.GetTempPath(), "t2k-vol-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(vols, "Storage"))
         Directory.CreateDirectory(Path.Combine(vols, "SD Card"))
@@ -154,11 +154,14 @@ Public Class Tweaks2K2Tests
         f.ComboBox1.Text = "SD Card"
         Tap(f.CheckBox1)
         Assert.Equal("\SD Card\Temporary Internet Files\", Reg.GetValue(HKCU & "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Cache", ""))
+        WhileModal(Sub() Tap(f.CheckBox5), Sub(box) box.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick())
+        Assert.Equal("\SD Card\Mail", Reg.GetValue(HKCU & "Software\Microsoft\MAPI", "PropertyPath", ""))
         f.MenuItem1.PerformClick()
         Application.OpenForms.OfType(Of Main)().Last().MenuItem4.PerformClick()
         f = Application.OpenForms.OfType(Of Internet)().Last()
         Assert.True(f.CheckBox1.Checked)
         Assert.Equal("SD Card", f.ComboBox1.Text)
+        Assert.True(f.CheckBox5.Checked)
         f.Close()
         Directory.Delete(vols, True)
     End Sub
