@@ -60,6 +60,7 @@ Public Class SplitTimerTests
         Dim Run As Time = pTimeZones(0).Times(0)
         Assert.Equal(2, Run.Splits.Count)
         Assert.Equal(f.lblTime.Text, Run.Splits(0).TimeElapsedString)
+        Assert.Equal(Run.Splits(1).TimeElapsedString, Run.Splits(1).TimeElapsedSinceLastSplitString)
         Click(f, "mnuReset_Click")
         Assert.Equal("0:00:00:000", f.lblTime.Text)
         f.Dispose()
@@ -119,6 +120,12 @@ Public Class SplitTimerTests
         Assert.Equal(AtAverage - 5, Chart.MeasureLine1At)
         Click(pTimeZoneChartForm, "mnuReset_Click")
         Assert.Equal(-1, Chart.MeasureLine1At)
+        For i As Integer = 1 To 39
+            Chart.AddSerie(New Long() {80000000L})
+        Next
+        Using bmp As Drawing.Bitmap = Chart.GetChart()
+            Assert.Equal(Chart.Bar1Color.ToArgb(), bmp.GetPixel(53, 150).ToArgb())
+        End Using
         pTimeZoneChartForm.Dispose()
     End Sub
 
