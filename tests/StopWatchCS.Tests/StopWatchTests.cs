@@ -52,6 +52,7 @@ public class StopWatchTests
 			PaintShowsDigits(f);                              // a running paint
 			Call(f, "menuItem1_Click");                       // Pause banks the run
 			Assert.True(PaintShowsDigits(f));                 // and the paint after it keeps the time
+			Assert.True(PaintShowsDigits(f));                 // so does every later one
 			long banked = (long)Field(f, "pausedElapsedTime");
 			Assert.InRange(banked, 100, 2000);
 			Assert.Equal("Start", ((MenuItem)Field(f, "menuItem1")).Text);
@@ -87,6 +88,7 @@ public class StopWatchTests
 			PaintShowsDigits(c);
 			Call(c, "menuItem1_Click");                       // Pause
 			Assert.True(PaintShowsDigits(c));
+			Assert.True(PaintShowsDigits(c));
 			Call(c, "menuItem1_Click");                       // Start again
 			Thread.Sleep(1100);
 			Call(c, "doTick");                                // reaches zero: alarm, timer off
@@ -114,6 +116,8 @@ public class StopWatchTests
 			Assert.Equal("00:00:00:000", ((Label)Field(m, "lbStop1")).Text);
 			Call(m, "menuItem1_Click");                       // Stop frees the slots
 			Assert.True((bool)Field(m, "unusedKey2"));
+			PaintShowsDigits(m);
+			Assert.True(PaintShowsDigits(m));                 // a later paint still shows the time
 		}
 	}
 
