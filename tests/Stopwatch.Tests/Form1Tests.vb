@@ -92,6 +92,10 @@ Public Class Form1Tests
         Run(f, "aTimer")
         Assert.Equal("00:00:01", f.lblTIMER1.Text)
         Assert.InRange(CInt(f.lblFRAC1.Text), 150, 999)
+        Do ' on to a fraction under 0.1 s: it keeps its leading zero
+            Run(f, "aTimer")
+        Loop Until f.Ssec - Int(f.Ssec) < 0.1
+        Assert.Matches("^0\d\d$", f.lblFRAC1.Text)
         Press(f, Keys.D1)
         Run(f, "aTimer")
         Assert.InRange(CInt(f.lblFRAC1.Text), 0, 9)
@@ -137,6 +141,12 @@ Public Class Form1Tests
         Assert.True(f.Timer7.Enabled)
         Assert.Equal("07", f.Auur)
         Assert.Equal("30", f.Amin)
+        f.path = "ring.mp3"
+        f.PlayLoop = True
+        f.Auur = "23"
+        f.Amin = "58"
+        Run(f, "DetermineWave") ' a looping media alarm moves on 5 minutes, past midnight
+        Assert.Equal("0003", f.alarm)
     End Sub
 
     <Fact>
@@ -246,6 +256,11 @@ Public Class Form1Tests
         Assert.True(f.Timer11.Enabled)
         Assert.Equal(1000, f.Timer11.Interval)
         Assert.True(f.lblTIMER2.Visible)
+        Assert.False(f.Panel8.Visible)
+        f.MenuItem17.PerformClick()
+        f.ComboBox5.SelectedItem = "1 - stopwatch 1"
+        f.TextBox4.Text = ""
+        f.MenuItem27.PerformClick() ' an empty interval keeps the old one
         Assert.False(f.Panel8.Visible)
     End Sub
 
