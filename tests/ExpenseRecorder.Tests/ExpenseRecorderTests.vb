@@ -79,6 +79,18 @@ Public Class ExpenseRecorderTests
     End Sub
 
     <Fact>
+    Public Sub NewExpense_EmptyAmount_StaysOnItemPage()
+        SignIn("demo", "")
+        Using m As Main = Start()
+            Dim d As New Dialogs(Dialogs.Answer(DialogResult.OK))
+            EnterItem(m, "Meals", "")
+            Assert.Equal(1, d.Shown)
+            Assert.True(m.pnlExpenseItem2.Visible)
+            Assert.True(m.MenuItem_Back.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NewExpense_Calculated_AmountIsUnitsTimesRate()
         SignIn("demo", "")
         Using m As Main = Start()
@@ -248,14 +260,14 @@ Public Class ExpenseRecorderTests
         Reset()
         Project.MyUserName = "demo"
         Dim item As New ExpenseItemsInfo With {.ExpenseCategoryID = 3, .Amount = 22.5D, .Description = "Trip", .ReceiptProvidedInd = True,
-            .RecieptSerialNumber = "DU1", .TransactionDate = New Date(2024, 5, 6), .CalcStart = 100, .CalcEnd = 145, .CalcUnits = 45, .PaymentMethodID = 6}
+            .RecieptSerialNumber = "DU1", .TransactionDate = New Date(2024, 5, 6), .CalcStart = 100, .CalcEnd = 145, .CalcUnits = 45, .PaymentMethodID = 6, .Billable = True, .LocationID = 4}
         Project.MyMasterExpenseItems.Add(item)
         Assert.True(Project.SaveExpenseItemsFile())
         Assert.True(Project.LoadExpenseItemsFile())
         Dim back As ExpenseItemsInfo = Project.MyMasterExpenseItems(0)
         Assert.NotSame(item, back)
-        Assert.Equal(New Object() {3, 22.5D, "Trip", True, "DU1", New Date(2024, 5, 6), 100D, 145D, 45D, 6},
+        Assert.Equal(New Object() {3, 22.5D, "Trip", True, "DU1", New Date(2024, 5, 6), 100D, 145D, 45D, 6, True, 4},
                      New Object() {back.ExpenseCategoryID, back.Amount, back.Description, back.ReceiptProvidedInd, back.RecieptSerialNumber,
-                                   back.TransactionDate, CDec(back.CalcStart), CDec(back.CalcEnd), CDec(back.CalcUnits), back.PaymentMethodID})
+                                   back.TransactionDate, CDec(back.CalcStart), CDec(back.CalcEnd), CDec(back.CalcUnits), back.PaymentMethodID, back.Billable, back.LocationID})
     End Sub
 End Class
