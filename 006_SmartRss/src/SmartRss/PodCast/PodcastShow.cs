@@ -46,13 +46,13 @@ namespace SmartRss.PodCast
 		{
 			get
 			{
-				int sqlTwo=this._url.LastIndexOf("/");
-				if(sqlTwo>0)
+				int lastSlash=this._url.LastIndexOf("/");
+				if(lastSlash>0)
 				{
-					string name=this._url.Substring(sqlTwo+1);
+					string name=this._url.Substring(lastSlash+1);
 					if(name!="")
 					{
-						return this._url.Substring(sqlTwo+1);
+						return this._url.Substring(lastSlash+1);
 					}
 					else
 					{
