@@ -356,7 +356,7 @@ namespace MelvoVio.ShopEdge.UI
 
 				// Rows are added in the same order as ResultItems, so a list index is also an
 				// index into ResultItems for price and details.
-				this.listViewSearchResults.Items.Add(new ListViewItem(((Item)item).Title.Trim()));
+				this.listViewSearchResults.Items.Add(new ListViewItem(item.Title.Trim()));
 			}
 
 			//Update the search results label with page information
@@ -369,7 +369,7 @@ namespace MelvoVio.ShopEdge.UI
             // If there is one item found, then take users to Item Details display
             if (searchResult.TotalResults ==  1)
             {
-                GotoItemDetailsPage(((Item)searchResult.ResultItems[0]).AmazonProductId, ((Item)searchResult.ResultItems[0]).ProductGroup);
+                GotoItemDetailsPage(searchResult.ResultItems[0].AmazonProductId, searchResult.ResultItems[0].ProductGroup);
             }
 
 			//Removing the progress bar message
@@ -450,7 +450,7 @@ namespace MelvoVio.ShopEdge.UI
 		private void UpdateSearchResultItemInfo()
 		{
 			// Uses the first selected row. The caller makes sure at least one row is selected.
-			this.labelPriceValue.Text = ((Item)searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]]).Price; 
+			this.labelPriceValue.Text = searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]].Price; 
 		}
 
 		/// <summary>
@@ -673,7 +673,7 @@ namespace MelvoVio.ShopEdge.UI
                 }
 
 				//Check if this is called on back key stroke and if so, dont set the backpage
-				if (!((WhereFrom)backPage).ToString().Equals("Search"))
+				if (!backPage.ToString().Equals("Search"))
 				{
                     search.BackPage = WhereFrom.SearchResults;
 				}
@@ -877,7 +877,7 @@ namespace MelvoVio.ShopEdge.UI
                     // Guards against an empty result page, where no row can be selected.
                     if (this.searchResult.ResultItems.Count != 0)
                     {
-                        GotoItemDetailsPage(((Item)searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]]).AmazonProductId, ((Item)searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]]).ProductGroup);
+                        GotoItemDetailsPage(searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]].AmazonProductId, searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]].ProductGroup);
                     }
                 }
             }
@@ -978,7 +978,7 @@ namespace MelvoVio.ShopEdge.UI
             {
                 // Double-tap opens details only when no load is running.
                 if (menuItemLeft.Enabled && !menuItemLeft.Text.Equals("Cancel"))
-                    GotoItemDetailsPage(((Item)this.searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]]).AmazonProductId, ((Item)this.searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]]).ProductGroup);
+                    GotoItemDetailsPage(this.searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]].AmazonProductId, this.searchResult.ResultItems[this.listViewSearchResults.SelectedIndices[0]].ProductGroup);
             }
             catch (Exception ex)
             {

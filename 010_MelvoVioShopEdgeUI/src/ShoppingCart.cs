@@ -351,7 +351,7 @@ namespace MelvoVio.ShopEdge.UI
 			listViewShoppingCartItems.Items.Clear();
 			for (int index = startCartItemIndex; (index >= 0) && (index > (startCartItemIndex- maxCartItemsPerPage)); index--)
 			{
-				listViewShoppingCartItems.Items.Add(new ListViewItem(((Item)shoppingCart.CartItems[index]).Title));
+				listViewShoppingCartItems.Items.Add(new ListViewItem(shoppingCart.CartItems[index].Title));
 			}
 			this.listViewShoppingCartItems.SelectedIndexChanged += new System.EventHandler(this.ListViewShoppingCartItems_SelectedIndexChanged);
 			if (listViewShoppingCartItems.Items.Count != 0)
@@ -465,7 +465,7 @@ namespace MelvoVio.ShopEdge.UI
 			// items, page 2 and row 4 selected: 23-1 - 1*10 - 4 = 8. This value is what Clear Item
 			// and Get Details act on.
 			cartItemIndex = shoppingCart.CartItems.Count-1 - (currentPage-1) * maxCartItemsPerPage - this.listViewShoppingCartItems.SelectedIndices[0];			
-			this.labelPriceValue.Text = ((Item)shoppingCart.CartItems[cartItemIndex]).Price;
+			this.labelPriceValue.Text = shoppingCart.CartItems[cartItemIndex].Price;
 		}
 		
 		
@@ -532,7 +532,7 @@ namespace MelvoVio.ShopEdge.UI
 		{
 			if(WindowManager.Windows.DoesWindowExist("ItemDetails"))
 			{
-				((ItemDetails)WindowManager.Windows.GetWindow("ItemDetails")).AmazonProductId = ((Item)shoppingCart.CartItems[cartItemIndex]).AmazonProductId;
+				((ItemDetails)WindowManager.Windows.GetWindow("ItemDetails")).AmazonProductId = shoppingCart.CartItems[cartItemIndex].AmazonProductId;
 				// When search results exist, ItemDetails is told to go back to them rather than to
 				// this cart.
 				if (WindowManager.Windows.DoesWindowExist("SearchResults"))
@@ -544,7 +544,7 @@ namespace MelvoVio.ShopEdge.UI
 			}
 			else
 			{
-				WindowManager.Windows.NewWindow(new ItemDetails(((Item)shoppingCart.CartItems[cartItemIndex]).AmazonProductId, ((Item)shoppingCart.CartItems[cartItemIndex]).ProductGroup, WhereFrom.ShoppingCart));
+				WindowManager.Windows.NewWindow(new ItemDetails(shoppingCart.CartItems[cartItemIndex].AmazonProductId, shoppingCart.CartItems[cartItemIndex].ProductGroup, WhereFrom.ShoppingCart));
 			}
 		}
 
