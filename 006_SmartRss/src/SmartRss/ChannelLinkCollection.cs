@@ -51,7 +51,7 @@ namespace SmartRss
 		public void Sort()
 		{
 			ChannelLinkComparer comparer = new ChannelLinkComparer();  
-			List.Sort((System.Collections.IComparer )comparer);
+			List.Sort(comparer);
 		}
 
 		public void Clear()

@@ -83,7 +83,7 @@ namespace SmartRss
 					}
 					else
 					{
-						Category cat = categories[j] as Category;
+						Category cat = categories[j];
 						cat.ChannelCount = cat.ChannelCount + 1;
 						cat.NewItemCount = cat.NewItemCount + Items[i].NewItemCount;
 						cat.TotalItemCount = cat.TotalItemCount + Items[i].TotalItemCount;

@@ -2327,7 +2327,7 @@ namespace SmartRss
             {
                 string streamPath;
                 streamPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetModules()[0].FullyQualifiedName) + "\\SmartRss.exe";
-                this._theConfig.StartAppTriggerHandle = (int)UserNotifications.RunApplication(streamPath, "", reboot);
+                this._theConfig.StartAppTriggerHandle = UserNotifications.RunApplication(streamPath, "", reboot);
             }
             catch
             {
@@ -2422,7 +2422,7 @@ namespace SmartRss
                     {
                         string streamPath;
                         streamPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetModules()[0].FullyQualifiedName) + "\\SmartRss.exe";
-                        this._theConfig.StartAppTriggerHandle = (int)UserNotifications.RunApplication(streamPath, "", reboot);
+                        this._theConfig.StartAppTriggerHandle = UserNotifications.RunApplication(streamPath, "", reboot);
                     }
                     catch
                     {
