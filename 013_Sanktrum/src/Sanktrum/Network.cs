@@ -762,7 +762,7 @@ namespace Sanktrum
 									else
 									{
 										if (unit_dst.id_tbl_player == Shared.SH.UID)
-											Shared.SH.SetFog(unit_dst.x, unit_dst.y, (ushort)unit_dst.rov, -1);
+											Shared.SH.SetFog(unit_dst.x, unit_dst.y, unit_dst.rov, -1);
 										Shared.SH.Units.Remove(unit_dst);
 
 										unit_src.kills = cmd.GetPB(5, 2);
@@ -775,7 +775,7 @@ namespace Sanktrum
 									else
 									{
 										if (unit_src.id_tbl_player == Shared.SH.UID)
-											Shared.SH.SetFog(unit_src.x, unit_src.y, (ushort)unit_src.rov, -1);
+											Shared.SH.SetFog(unit_src.x, unit_src.y, unit_src.rov, -1);
 										Shared.SH.Units.Remove(unit_src);
 										unit_dst.kills = cmd.GetPB(5, 1);
 									}
@@ -825,7 +825,7 @@ namespace Sanktrum
 										unit_src.CopyFrom(tmp_unit_src);
 										if (cmd.GetPB(1, 1) == 0)
 										{
-											Shared.SH.SetFog(unit_dst.x, unit_dst.y, (ushort)unit_dst.rov, 1);
+											Shared.SH.SetFog(unit_dst.x, unit_dst.y, unit_dst.rov, 1);
 											Shared.SH.Units.Add(unit_dst);
 										}
 										if (cmd.GetPB(1, 2) == 0 && src_known)
@@ -1061,7 +1061,7 @@ namespace Sanktrum
 								break;
 
 							case TCP.TCP_CMD.SVR_POINTED_NOTICE:
-								Shared.MessageType	mt = (Shared.MessageType)(cmd.GetPB(3, 1)>0 ? Shared.MessageType.MSG_NOTICE : Shared.MessageType.MSG_MESSAGE);
+								Shared.MessageType	mt = cmd.GetPB(3, 1)>0 ? Shared.MessageType.MSG_NOTICE : Shared.MessageType.MSG_MESSAGE;
 								Shared.SH.Output(mt, Encoding.Default.GetString(cmd.GetData(), 0, cmd.DataLength).Trim('\0'), System.DateTime.Now, cmd.GetPW(2, 1), cmd.GetPW(2, 2), 0, true, true);
 
 								if (!first_after_msgs_end)

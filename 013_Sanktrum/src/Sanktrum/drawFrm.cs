@@ -1577,8 +1577,8 @@ namespace Sanktrum
 		{
 			TransmitTypes.Unit u_		= null;
 			TransmitTypes.Unit target	= null;
-			ushort new_sel_x			= (ushort)((int)SH.LT.X + (int)e.X/24);
-			ushort new_sel_y			= (ushort)((int)SH.LT.Y + (int)e.Y/24);
+			ushort new_sel_x			= (ushort)(SH.LT.X + e.X/24);
+			ushort new_sel_y			= (ushort)(SH.LT.Y + e.Y/24);
 			mouse_x					= e.X;
 			mouse_y					= e.Y;
 
@@ -1911,7 +1911,7 @@ namespace Sanktrum
 		private void btnlog1_Click(object sender, System.EventArgs e)
 		{
 			BitmapButton btn	= (BitmapButton)sender;
-			ShGui.PageItemIndex = (int)btn.Tag;
+			ShGui.PageItemIndex = btn.Tag;
 			if (log_lines[ShGui.PageItemIndex] != null)
 			{
 				if (log_lines[ShGui.PageItemIndex].x > 0 && log_lines[ShGui.PageItemIndex].y > 0)
