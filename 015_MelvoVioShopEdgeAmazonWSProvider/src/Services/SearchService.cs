@@ -319,10 +319,10 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
                     try
                     {   
                         AWSECommerceService aSyncCommerceService    = ((AWSECommerceService) asyncResult.AsyncState);
-                        SimilarityLookupResponse itemLookupResponse = aSyncCommerceService.EndSimilarityLookup(asyncResult);
+                        SimilarityLookupResponse similarityLookupResponse = aSyncCommerceService.EndSimilarityLookup(asyncResult);
                         itemResponse                                = new ItemResponse();
-                        itemResponse.Items                          =itemLookupResponse.Items;
-                        itemResponse.OperationRequest               =itemLookupResponse.OperationRequest;
+                        itemResponse.Items                          =similarityLookupResponse.Items;
+                        itemResponse.OperationRequest               =similarityLookupResponse.OperationRequest;
                         DataAvailable(itemResponse);
                     }//try
                     catch (WebException webException) {
