@@ -414,13 +414,13 @@ namespace SmartRss
                 {
                     if (hwr.StatusCode == HttpStatusCode.Unauthorized)
                     {
-                        string x = "Cannot login, incorrect Username and Password combination.";
-                        Helper.ShowInfoMsg(x, "msgCannotLogin", _config, _resManager);
+                        string msg = "Cannot login, incorrect Username and Password combination.";
+                        Helper.ShowInfoMsg(msg, "msgCannotLogin", _config, _resManager);
                         return;
                     }
 
-                    string y = hwr.StatusCode + " - " + hwr.StatusDescription + ".";
-                    Helper.ShowInfoMsg(y,
+                    string msg2 = hwr.StatusCode + " - " + hwr.StatusDescription + ".";
+                    Helper.ShowInfoMsg(msg2,
                         "httpCode"+hwr.StatusCode, _config, _resManager);
                     return;
                 }
