@@ -807,7 +807,7 @@ Public Class Main
                 Me.txtStart.SelectionStart = Me.txtStart.Text.Length
             End If
             e.Handled = True
-        ElseIf e.KeyChar = Chr(35) Then
+        ElseIf e.KeyChar = "#" Then
             e.Handled = True
         ElseIf e.KeyChar = Chr(8) Then
             'allow backspace
