@@ -700,7 +700,7 @@ Public Class Main
             e.Handled = True
         ElseIf e.KeyChar = "#" Then
             e.Handled = True
-        ElseIf e.KeyChar = Chr(8) Then
+        ElseIf e.KeyChar = ControlChars.Back Then
             'allow backspace
             Exit Sub
         ElseIf Not Char.IsDigit(e.KeyChar) Then
@@ -809,7 +809,7 @@ Public Class Main
             e.Handled = True
         ElseIf e.KeyChar = "#" Then
             e.Handled = True
-        ElseIf e.KeyChar = Chr(8) Then
+        ElseIf e.KeyChar = ControlChars.Back Then
             'allow backspace
             Exit Sub
         ElseIf Not Char.IsDigit(e.KeyChar) Then
@@ -826,7 +826,7 @@ Public Class Main
             e.Handled = True
         ElseIf e.KeyChar = "#" Then
             e.Handled = True
-        ElseIf e.KeyChar = Chr(8) Then
+        ElseIf e.KeyChar = ControlChars.Back Then
             'allow backspace
             Exit Sub
         ElseIf Not Char.IsDigit(e.KeyChar) Then
@@ -843,7 +843,7 @@ Public Class Main
             e.Handled = True
         ElseIf e.KeyChar = "#" Then
             e.Handled = True
-        ElseIf e.KeyChar = Chr(8) Then
+        ElseIf e.KeyChar = ControlChars.Back Then
             'allow backspace
             Exit Sub
         ElseIf Not Char.IsDigit(e.KeyChar) Then
