@@ -615,7 +615,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
             HttpWReq.Abort()
 
             ' // If OK, we have network connectivity 
-            If HttpWResp.StatusCode = 200 Then    ' OK 
+            If HttpWResp.StatusCode = HttpStatusCode.OK Then
                 Return True
             End If
         Catch wex As WebException
