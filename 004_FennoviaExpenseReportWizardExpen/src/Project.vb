@@ -620,11 +620,9 @@ SkipPart2: 'Writes Line If Word Will Not Fit
             End If
         Catch wex As WebException
             ' // Likely no connectivity 
-            Dim wexMessage As WebException = wex
             Return False
         Catch ex As Exception
             ' // Unknown error 
-            Dim exMessage As Exception = ex
             Return False
         End Try
     End Function
