@@ -543,7 +543,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
         ' We make sure that all values passed to the other parameter are Zero
         Dim si2(128) As [Byte]
 
-        createProcessResult = CreateProcess(ExeName, CmdLine, CType(Nothing, System.IntPtr), CType(Nothing, System.IntPtr), 0, 0, CType(Nothing, System.IntPtr), CType(Nothing, System.IntPtr), si2, pi)
+        createProcessResult = CreateProcess(ExeName, CmdLine, IntPtr.Zero, IntPtr.Zero, 0, 0, IntPtr.Zero, IntPtr.Zero, si2, pi)
         If (0 = createProcessResult) Then
             Return False
         End If
