@@ -89,8 +89,6 @@ Module Project
             Dim MyPen As New Pen(System.Drawing.Color.Black)
 
 
-            Dim myBrushValue As System.Drawing.Brush = MyBrush
-            Dim myFontValue As System.Drawing.Font = MyFont
             Try
 
                 ' NOTE: While the VB compile will not add a backslash to CRLF, the runtime will once it actually gets the string
@@ -137,7 +135,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                         Case Drawing.ContentAlignment.TopCenter
                             MyGraphics.DrawString(MyText, _
                                                     MyFont, _
-                                                    myBrushValue, _
+                                                    MyBrush, _
                                                     (MyControl.Left + (MyControl.Width - SizeCharecter.Width) / 2), _
                                                     (MyControl.Top + (LineCount * SizeCharecter.Height)))
 
@@ -145,7 +143,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                             'Aligns text to the left.
                             MyGraphics.DrawString(MyText, _
                                                     MyFont, _
-                                                    myBrushValue, _
+                                                    MyBrush, _
                                                     (MyControl.Left), _
                                                     (MyControl.Top + (LineCount * SizeCharecter.Height)))
 
@@ -153,7 +151,7 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                             'Aligns text to the right (rather tricky)
                             MyGraphics.DrawString(MyText, _
                                                     MyFont, _
-                                                    myBrushValue, _
+                                                    MyBrush, _
                                                     (MyControl.Left + MyControl.Width) - SizeCharecter.Width - 2, _
                                                     (MyControl.Top + (LineCount * SizeCharecter.Height)))
                     End Select
@@ -172,7 +170,6 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                 ' The font belongs to the control and the graphics to the paint event, so neither is disposed here
                 MyBrush.Dispose()
                 MyPen.Dispose()
-                myBrushValue.Dispose()
             End Try
         End If
     End Sub
@@ -190,14 +187,12 @@ SkipPart2: 'Writes Line If Word Will Not Fit
             Dim MyPen As New Pen(System.Drawing.Color.Black)
 
 
-            Dim myBrushValue As System.Drawing.Brush = MyBrush
-            Dim myFontValue As System.Drawing.Font = MyFont
             Try
                 Dim MyText As String = MyControl.Text
                 Dim SizeCharecterSize As System.Drawing.SizeF = MyGraphics.MeasureString(MyText, MyFont)
                 MyGraphics.DrawString(MyText, _
                                         MyFont, _
-                                        myBrushValue, _
+                                        MyBrush, _
                                         (MyControl.Left + 18), _
                                         (MyControl.Top + 2))
 
@@ -210,7 +205,6 @@ SkipPart2: 'Writes Line If Word Will Not Fit
                 ' The font belongs to the control and the graphics to the paint event, so neither is disposed here
                 MyBrush.Dispose()
                 MyPen.Dispose()
-                myBrushValue.Dispose()
             End Try
         End If
     End Sub
