@@ -212,7 +212,6 @@ SkipPart2: 'Writes Line If Word Will Not Fit
     Public Sub InvalidateLabelArea(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim myControl As Windows.Forms.Control
         Dim myParent As Object
-        Dim myGraphics As Graphics = Nothing
 
         myControl = CType(sender, Windows.Forms.Control)
         Dim TextBounds As New Rectangle(myControl.Location.X, myControl.Location.Y, myControl.Size.Width, myControl.Height)
@@ -236,10 +235,6 @@ SkipPart2: 'Writes Line If Word Will Not Fit
     End Sub
 
     Private Function GetConfigFileName() As String
-        ' // Get the assembly that started the application
-        Dim assem As [Assembly]
-        assem = [Assembly].GetExecutingAssembly()
-
         Dim configFilePath As String
 
         ' // Get the logical path to the config file
