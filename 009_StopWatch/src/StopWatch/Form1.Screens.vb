@@ -487,11 +487,11 @@ Partial Public Class Form1
 
         ' Opens help.htm from the application folder in the browser without waiting for it to
         ' close.
-        Const Analyzer = "\Windows\iexplore.exe"
+        Const Browser = "\Windows\iexplore.exe"
         Dim Target As String = AppDir() & "help.htm"
         Dim procInfo As PROCESS_INFORMATION
         Dim nResult As Integer
-        nResult = CreateProcess(Analyzer, Target, 0, 0, 0, 0, 0, 0, 0, procInfo)
+        nResult = CreateProcess(Browser, Target, 0, 0, 0, 0, 0, 0, 0, procInfo)
 
         ' Both handles returned by CreateProcess are closed on success so they are not held for
         ' the life of the app.
