@@ -33,7 +33,6 @@ Partial Public Class Form1
             WriteFile()
         End If
 
-        Set_Encoding = System.Text.Encoding.Default
         sr = New StreamReader(New FileStream(s, FileMode.Open), Set_Encoding)
 
         With sr
@@ -88,7 +87,6 @@ Partial Public Class Form1
             File.Create(s).Close()
         End If
 
-        Set_Encoding = System.Text.Encoding.Default
         ' Same encoding as ReadFile, so text round-trips.
         sw = New StreamWriter(New FileStream(s, FileMode.Truncate), Set_Encoding)
 
