@@ -75,7 +75,8 @@ namespace SPExcel
 		{
 			// Order matters: TODAY and NOW run first on the raw input, the range functions follow,
 			// and ParseCells runs last because ParseSum leaves "[j:k]" references that only
-			// ParseCells turns into values.
+			// ParseCells turns into values. The flags start cleared, as each run is a new formula.
+			_withDates = _withTimes = false;
 			_output = ParseToday(_input);
 			_output = ParseNow(_output);
 			_output = ParseSum(_theDg, _output);
@@ -84,8 +85,7 @@ namespace SPExcel
 			_output = ParseMax(_theDg, _output);
 			_output = ParseMin(_theDg, _output);
 			// ParseCells reads any piece holding ':' after its first character as a cell pair, so
-			// it is skipped once NOW has put a time into the text. The flag is only ever set,
-			// never cleared, so on a reused instance it stays on.
+			// it is skipped once NOW has put a time into the text.
 			if (!_withTimes)
 			{
 				_output = ParseCells(_theDg, _output);
@@ -258,6 +258,7 @@ namespace SPExcel
 					string[] tabCoord = replace.Split(':');
 					string replaceStr = "";
 					StringBuilder sb = new StringBuilder();
+					int cellCount = 0;
 					int[] tabSorted = SortCellArray(tabCoord);
 					for(int j = tabSorted[0]; j <= tabSorted[2]; j++)
 					{
@@ -269,15 +270,15 @@ namespace SPExcel
 								// references.
 								sb = sb.Append(theDg[j-1, k-1].ToString());
 								sb = sb.Append("+");
+								cellCount++;
 							}
 						}
 					}
 					replaceStr = sb.ToString();
 					replaceStr = replaceStr.TrimEnd('+');
-					// The divisor counts every cell of the rectangle, empty ones included. For
-					// example, 3 and 5 in a 2x2 range with two empty cells give "((3+5)/4)".
-					int cellCount = (1 + tabSorted[2] - tabSorted[0]) * (1 + tabSorted[3] - tabSorted[1]);
-					replaceStr = "((" + replaceStr + ")/" + cellCount + ")";
+					// The divisor counts only the filled cells. For example, 3 and 5 in a 2x2 range with
+					// two empty cells give "((3+5)/2)". With no filled cell the average is 0, as for SUM.
+					replaceStr = cellCount == 0 ? "(0)" : "((" + replaceStr + ")/" + cellCount + ")";
 					resultat = resultat.Replace(s, replaceStr);
 				}
 			}
@@ -364,14 +365,14 @@ namespace SPExcel
 					int[] tabSorted = SortCellArray(tabCoord);
 					try
 					{
-						// The seed is the first corner cell, or 0 when it is not an int. With a 0
-						// seed, a range holding only negative values returns 0. Non-int cells are
-						// skipped.
+						// The seed is the first corner cell, or the lowest int when it is not an int,
+						// so any int cell replaces it. Non-int cells are skipped, and a range with no
+						// int cell gives 0.
 						maxValue = int.Parse(theDg[tabSorted[0]-1, tabSorted[1]-1].ToString());
 					}
 					catch
 					{
-						maxValue = 0;
+						maxValue = int.MinValue;
 					}
 					for(int j = tabSorted[0]; j <= tabSorted[2]; j++)
 					{
@@ -390,7 +391,7 @@ namespace SPExcel
 							}
 						}
 					}
-					replaceStr = maxValue.ToString();
+					replaceStr = (maxValue == int.MinValue ? 0 : maxValue).ToString();
 					resultat = resultat.Replace(s, replaceStr);
 				}
 			}
@@ -424,13 +425,12 @@ namespace SPExcel
 					int[] tabSorted = SortCellArray(tabCoord);
 					try
 					{
-						// The seeding works as in MAX. With a 0 seed, a range holding only
-						// positive values returns 0.
+						// The seeding works as in MAX, with the highest int in place of the lowest.
 						minValue = int.Parse(theDg[tabSorted[0]-1, tabSorted[1]-1].ToString());
 					}
 					catch
 					{
-						minValue = 0;
+						minValue = int.MaxValue;
 					}
 					for(int j = tabSorted[0]; j <= tabSorted[2]; j++)
 					{
@@ -449,7 +449,7 @@ namespace SPExcel
 							}
 						}
 					}
-					replaceStr = minValue.ToString();
+					replaceStr = (minValue == int.MaxValue ? 0 : minValue).ToString();
 					resultat = resultat.Replace(s, replaceStr);
 				}
 			}
@@ -498,8 +498,7 @@ namespace SPExcel
 				if(s != null)
 				{
 					resultat = resultat.Replace(s, DateTime.Now.ToShortTimeString());
-					// Setting _withTimes makes ParseAllFunctions skip ParseCells for this run and
-					// every later run.
+					// Setting _withTimes makes ParseAllFunctions skip ParseCells for this run.
 					_withDates = true;
 					_withTimes = true;
 				}

@@ -80,22 +80,16 @@ namespace SPExcel
 			InitializeObjects();
 			Config.Load();
 
-			System.Threading.Thread ChangeRecentMenus = new System.Threading.Thread( new ThreadStart(this.initializeRecentMenus));
-			ChangeRecentMenus.Priority = System.Threading.ThreadPriority.BelowNormal;
-			ChangeRecentMenus.Start();
+			this.initializeRecentMenus();
 			
 			// Menu texts are created in French in InitializeMenus, so translation runs only when
 			// another language is saved.
 			if(Config.CurrentLanguage != "fr")
 			{
-				System.Threading.Thread ChangeLanguage=new System.Threading.Thread (new ThreadStart(this.TranslateForm));
-				ChangeLanguage.Priority = System.Threading.ThreadPriority.BelowNormal;
-				ChangeLanguage.Start();
+				this.TranslateForm();
 			}
 
-			System.Threading.Thread CheckMenus=new System.Threading.Thread (new ThreadStart(this.CheckMenus));
-			CheckMenus.Priority = System.Threading.ThreadPriority.BelowNormal;
-			CheckMenus.Start();
+			this.CheckMenus();
 
 			if(args.Length!=0)
 			{
@@ -487,6 +481,9 @@ namespace SPExcel
 				catch
 				{
 					System.Windows.Forms.MessageBox.Show(Tools.GetText("MainForm.ErrorOpen"));
+					// ds is already replaced, so the window goes back to its no-file state, as after Close.
+					myFile.Path = "";
+					DisplayCsv();
 					return;
 				}
 

@@ -151,6 +151,32 @@ namespace SPExcel.Tests
 		}
 
 		[Fact]
+		public void SavedSettingsAreOnTheMenusWhenTheFormIsBuilt()
+		{
+			Config.CurrentLanguage = "en"; Config.Headers = true; Config.Recent1 = Csv("ss.csv", "1\n");
+			Config.Save();
+			Config.CurrentLanguage = "fr"; Config.Headers = false; Config.Recent1 = "";
+			using(MainForm f = new MainForm(new string[0]))
+			{
+				Assert.Equal("Exit", Get<MenuItem>(f, "menuLeft").Text);
+				Assert.True(Get<MenuItem>(f, "menuRecent1").Enabled);
+				Assert.True(Get<MenuItem>(f, "menuWithHeaders").Checked);
+			}
+		}
+
+		[Fact]
+		public void ARecentFileThatCannotBeReadLeavesNoSheetToEdit()
+		{
+			using(MainForm f = Start(Csv("ok.csv", "1\n")))
+			{
+				Config.Recent1 = Path.Combine(dir, "deleted.csv");
+				Drive(() => Click(f, "menuRecent1_Click"), box => PressButton(box, "OK"));
+				Assert.False(Get<MenuItem>(f, "menuSave").Enabled);
+				Assert.False(Get<MenuItem>(f, "menuEdit").Enabled);
+			}
+		}
+
+		[Fact]
 		public void CloseShowsTheSplashAndACancelledOpenAfterItIsHarmless()
 		{
 			using(MainForm f = Start(Csv("c.csv", "1\n")))
@@ -410,8 +436,18 @@ namespace SPExcel.Tests
 		[Fact]
 		public void RangeFunctionsSkipEmptyCells()
 		{
-			using(MainForm f = Start(Csv("rg.csv", "1;;3\n;;\n=SUM([2:1],[2:3]);=SUM([1:1],[1:3])*2;=NB([1:1],[2:3])\n")))
+			using(MainForm f = Start(Csv("rg.csv", "1;;3\n;;\n=SUM([2:1],[2:3]);=SUM([1:1],[1:3])*2;=NB([1:1],[2:3])\n=AVG([1:1],[2:3]);=AVG([2:1],[2:3]);=MIN([1:2],[1:3])+MAX([2:1],[2:3])\n")))
+			{
 				Assert.Equal(new object[] { "0", "8", "2" }, Table(f, "Values").Rows[2].ItemArray);
+				Assert.Equal(new object[] { "2", "0", "3" }, Table(f, "Values").Rows[3].ItemArray);
+				// One parser used for a NOW() formula and then for a reference.
+				FunctionParsing p = new FunctionParsing(Get<DataGrid>(f, "MyDg"), "NOW()");
+				p.ParseAllFunctions();
+				p.InputString = "[1:3]+1";
+				p.ParseAllFunctions();
+				Assert.Equal("3+1", p.OutputString);
+				Assert.False(p.WithDates);
+			}
 		}
 	}
 }
