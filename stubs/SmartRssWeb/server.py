@@ -3,7 +3,8 @@
 www.ipodder.org, rpc.bloglines.com and the feeds and podcasts they name). The program reaches it
 through http_proxy, so requests arrive in proxy form (GET http://host/path?query) and are answered
 from www/<host>/<path>. Files ending in .mp3 that are not in www/ are made up (deterministic bytes
-of the length in the name, e.g. ep1-120000.mp3). Range: bytes=N- is honoured (206). rpc.bloglines.com
+of the length in the name, e.g. ep1-120000.mp3). Range: bytes=N- is honoured (206), except under a
+/whole/ folder, which stands for a server that always sends the whole file (200). rpc.bloglines.com
 answers 401 with a Basic challenge until the user "smartrss" with password "demo" is given.
 Usage: python3 server.py [PORT [ROOT]]  (PORT 0 picks a free one); prints the port on its first line.
 With --until-stdin-closes (as the tests start it) it ends when its standard input closes."""
@@ -40,7 +41,7 @@ class Handler(BaseHTTPRequestHandler):
             data = bytes((i * 7) & 0xFF for i in range(int(m.group(1))))
         start = 0
         r = re.match(r"bytes=(\d+)-$", self.headers.get("Range", ""))
-        if r and int(r.group(1)) < len(data):
+        if r and int(r.group(1)) < len(data) and "/whole/" not in path:
             start = int(r.group(1))
             self.send_response(206)
             self.send_header("Content-Range", "bytes %d-%d/%d" % (start, len(data) - 1, len(data)))

@@ -379,6 +379,93 @@ namespace SmartRss.Tests
 		}
 
 		[Fact]
+		public void Web_PodcastResume_ShortFeedLengthAndServerSendingWholeFile()
+		{
+			StartServer();
+			SmartRssConfig c = Config();
+			Directory.CreateDirectory(c.PodcastDataPath);
+			ShowManager m = new ShowManager(c, Helper.GetResManager());
+			System.Threading.Thread.Sleep(300); // lets its watch loop go idle
+			// The feed says 30000 bytes of 120000; the other server ignores Range.
+			foreach (string url in new string[] { "media/ep2-120000.mp3", "whole/ep3-120000.mp3" })
+			{
+				File.WriteAllBytes(Path.Combine(c.PodcastDataPath, Path.GetFileName(url)), new byte[50000]);
+				PodcastShow show = new PodcastShow();
+				show.Title = url;
+				show.Url = "http://www.feeds.example/" + url;
+				show.Length = url.StartsWith("media") ? 30000 : 120000;
+				m.AddShowToDownloadList(show);
+				for (int t = 0; t < 100 && show.State != PodcastShowState.Completed; t++) System.Threading.Thread.Sleep(100);
+				System.Threading.Thread.Sleep(300); // the fetcher closes the file just after
+				byte[] all = File.ReadAllBytes(Path.Combine(c.PodcastDataPath, show.FileName));
+				Assert.Equal(120000, all.Length);
+				Assert.Equal(unchecked((byte)(119999 * 7)), all[119999]);
+			}
+			m.PauseAllJobs(true);
+		}
+
+		[Fact]
+		public void UndatedItemFetchedAgainUnchanged_IsNotNew()
+		{
+			Directory.CreateDirectory(Path.Combine(Dir, "Data"));
+			string feed = Path.Combine(Dir, "Data", "undated.xml");
+			File.WriteAllText(feed, "<rss version=\"2.0\"><channel><title>U</title><item><title>a</title><guid>g1</guid><description>same</description></item></channel></rss>");
+			SmartRssConfig c = Config();
+			Rss20Channel stored = SmartRssFile.FileToChannel(SmartRssFile.ChannelToFile(new Rss20Reader(feed).Read(), null, c), c);
+			Rss20Item again = new Rss20Reader(feed).Read().Items[0];
+			Assert.Equal(0, stored.Items.Insert(again, c));
+			Assert.False(again.NewlyAdded);
+		}
+
+		[Fact]
+		public void DeleteChannel_WhileScheduledFetchReadsIt_StaysDeleted()
+		{
+			// A channel whose server answers only when the test lets it.
+			System.Net.Sockets.TcpListener slow = new System.Net.Sockets.TcpListener(IPAddress.Loopback, 0);
+			slow.Start();
+			WebRequest.DefaultWebProxy = null;
+			Rss20Channel news = new Rss20Reader(Feed("world.xml")).Read();
+			news.ChannelUrl = "http://127.0.0.1:" + ((IPEndPoint)slow.LocalEndpoint).Port + "/world.xml";
+			Feeds2 feeds = new Feeds2(Config(), null);
+			feeds.AddChannel(news, null);
+			feeds.AddChannel(new Rss20Reader(Feed("tech.rdf")).Read(), null);
+			feeds.Items.Sort();
+			feeds.ToFile();
+			mainFrm f = new mainFrm();
+			f.Show();
+			Application.DoEvents();
+			Call(f, "catView_KeyDown", Get<CategoryView>(f, "catView"), new KeyEventArgs(Keys.Return));
+			System.Threading.Thread timer = new System.Threading.Thread(delegate () { Call(f, "GetNewsTimerProc", (object)null); });
+			timer.IsBackground = true;
+			timer.Start();
+			for (int t = 0; t < 500 && !slow.Pending(); t++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+			// The user answers the delete question; after that the server answers.
+			bool answered = false;
+			Timer user = new Timer();
+			user.Interval = 100;
+			user.Tick += delegate
+			{
+				foreach (Form open in Application.OpenForms)
+					if (open.GetType().Name == "MessageBoxForm") { open.Close(); answered = true; return; }
+				if (answered && slow.Pending())
+					using (System.Net.Sockets.TcpClient client = slow.AcceptTcpClient())
+					{
+						client.GetStream().Read(new byte[4096], 0, 4096);
+						byte[] reply = System.Text.Encoding.UTF8.GetBytes("HTTP/1.0 200 OK\r\nContent-Type: text/xml\r\n\r\n" + File.ReadAllText(Feed("world.xml")));
+						client.GetStream().Write(reply, 0, reply.Length);
+					}
+			};
+			user.Start();
+			Call(f, "deleteChannel");
+			for (int t = 0; t < 500 && timer.IsAlive; t++) { Application.DoEvents(); System.Threading.Thread.Sleep(20); }
+			user.Stop();
+			slow.Stop();
+			Assert.Equal(1, Get<Feeds2>(f, "feeds2").Count);
+			Assert.Equal(Feed("tech.rdf"), Get<Feeds2>(f, "feeds2")[0].ChannelUrl);
+			Close(f);
+		}
+
+		[Fact]
 		public void OtherSettings_DoneIsNotTakenAsCancel()
 		{
 			FrmSettings s = new FrmSettings(Config(), Helper.GetResManager());

@@ -90,6 +90,7 @@ namespace SmartRss
 					{
 						// Unchanged content keeps the user's read state from the stored copy.
 						newItem.IsRead = compareItem.IsRead;
+						newItem.NewlyAdded = false;
 						return 0;
 					}
 				}

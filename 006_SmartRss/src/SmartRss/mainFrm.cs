@@ -1440,6 +1440,7 @@ namespace SmartRss
             }
 
             this._manualRetrieving = true;
+            this.LockFeeds();
 
             ChannelLink fCL = (ChannelLink)fView.Items[i].Tag;
             ChannelLinkCollection fCol = new ChannelLinkCollection();
@@ -1451,6 +1452,7 @@ namespace SmartRss
             this.currentChannelIndex = i;
             this.ShowFeeds();
             fRssForm = null;
+            Monitor.Exit(this.feeds2);
             this._manualRetrieving = false;
         }
         
@@ -1472,6 +1474,7 @@ namespace SmartRss
             }
 
             this._manualRetrieving = true;
+            this.LockFeeds();
 
             
             int j;
@@ -1492,6 +1495,7 @@ namespace SmartRss
 
             this.ShowCategories();
             fRssForm = null;
+            Monitor.Exit(this.feeds2);
             this._manualRetrieving = false;
         }
         
@@ -1506,6 +1510,7 @@ namespace SmartRss
             }
 
             this._manualRetrieving = true;
+            this.LockFeeds();
 
             RetrieveFeeds fRssForm = new RetrieveFeeds(this._theConfig, this._theResManager, this.feeds2.Items, this.feeds2, pAutoClose);
             fRssForm.ShowDialog();
@@ -1515,6 +1520,7 @@ namespace SmartRss
             this.catViewDirty = true;
             this.ShowFeedsOrCategories();
             fRssForm = null;
+            Monitor.Exit(this.feeds2);
             this._manualRetrieving = false;
         }
 
@@ -1541,8 +1547,10 @@ namespace SmartRss
                     return;
                 }
                 
+                this.LockFeeds();
                 feeds2.RemoveChannelLink(fLink);
                 feeds2.ToFile();   
+                Monitor.Exit(this.feeds2);
                 if (this.currentChannelIndex > (this.feeds2.Count - 1))
                 {
                     this.currentChannelIndex = this.feeds2.Count - 1;
@@ -1643,11 +1651,13 @@ namespace SmartRss
             {
                 this.currentChannelIndex = i;
                 ChannelLink fLink = (ChannelLink)fView.Items[i].Tag;
+                this.LockFeeds();
                 int fi;
                 fi = this.feeds2.FindIndex(fLink);
 
                 FrmAddFeed fFAF = new FrmAddFeed("edit", this.feeds2, fi, this._theConfig, this._theResManager);
                 fFAF.ShowDialog();
+                Monitor.Exit(this.feeds2);
                 this.fViewDirty = true;
                 this.catViewDirty = true;
                 this.ShowFeedsOrCategories();
@@ -1892,6 +1902,7 @@ namespace SmartRss
         private void AddChannel()
         {
             this._manualRetrieving = true;
+            this.LockFeeds();
             FormAddWizard formAdd = new FormAddWizard(feeds2, this._theConfig, this._theResManager);
             formAdd.ShowDialog();
 
@@ -1899,6 +1910,7 @@ namespace SmartRss
             this.catViewDirty = formAdd.Dirty;
             this.ShowFeedsOrCategories();
             formAdd = null;
+            Monitor.Exit(this.feeds2);
             this._manualRetrieving = false;
         }
 
@@ -2244,9 +2256,22 @@ namespace SmartRss
             }
         }
         /// <summary>
+        /// Takes feeds2 for a job on the UI thread that changes the feed list. A scheduled fetch
+        /// holds it until its run ends; the UI keeps running meanwhile, as that run invokes on it.
+        /// </summary>
+        private void LockFeeds()
+        {
+            while (!Monitor.TryEnter(this.feeds2, 50))
+            {
+                ApplicationEx.DoEvents();
+            }
+        }
+
+        /// <summary>
         /// Timer callback for scheduled news. It runs on a thread-pool thread, so every UI change
         /// goes through Invoke. It skips the whole run while a manual retrieval dialog has
-        /// _manualRetrieving set, so the two never fetch at the same time.
+        /// _manualRetrieving set or a UI job holds feeds2, and holds feeds2 itself until the run
+        /// ends, so the two never change or save the list at the same time.
         /// </summary>
         private void GetNewsTimerProc(object pObj)
         {
@@ -2254,7 +2279,7 @@ namespace SmartRss
             {
                 return;
             }
-            if (this.feeds2.Count == 0)
+            if (this.feeds2.Count == 0 || !Monitor.TryEnter(this.feeds2))
             {
                 return;
             }
@@ -2301,6 +2326,7 @@ namespace SmartRss
             // The views are redrawn on the UI thread. The dirty flags above make
             // ShowFeedsOrCategories rebuild the lists from feeds2.
             this.Invoke(new EventHandler(this.InvokerShowFeedsOrCategories));
+            Monitor.Exit(this.feeds2);
         }
 
         /// <summary>

@@ -662,11 +662,6 @@ namespace SmartRss.PodCast {
                         // 该文件已经下载的长度
                         startPos = writeStream.Length;
                         _show.DownloadedLength = startPos;
-                        // 如果已经被下载过了，则退出
-                        if (startPos >= _show.Length) {
-                            _show.State = PodcastShowState.Completed;
-                            return;
-                        }
                         // 设定状态
                         _show.State = PodcastShowState.Downloading;
                         _show.ErrMsg = "";
@@ -681,6 +676,13 @@ namespace SmartRss.PodCast {
                         }
                         // 获取http应答
                         rsp = (HttpWebResponse)req.GetResponse();
+                        // A server that ignores the range sends the whole file, which then
+                        // replaces the part already on disk.
+                        if (startPos > 0 && rsp.StatusCode != HttpStatusCode.PartialContent) {
+                            writeStream.Close();
+                            writeStream = new FileStream(_showManager.Config.PodcastDataPath + "\\" + _show.FileName, FileMode.Create, FileAccess.Write);
+                            _show.DownloadedLength = 0;
+                        }
                         // 获取http应答的响应流
                         readStream = rsp.GetResponseStream();
                         flushCnt = 0;
@@ -722,6 +724,13 @@ namespace SmartRss.PodCast {
                         } // end while 读下载的数据文件，并存储
                     }
                     catch (WebException we) {
+                        // The server has no bytes past the file's end, so the file is whole
+                        // already; only the server can tell, since the feed's length can be wrong.
+                        if (we.Response != null && ((HttpWebResponse)we.Response).StatusCode == HttpStatusCode.RequestedRangeNotSatisfiable) {
+                            _show.State = PodcastShowState.Completed;
+                            _show.Length = _show.DownloadedLength;
+                            return;
+                        }
                         _show.FailedTime = DateTime.Now;
                         _show.ReTryCount++;
                         // Retries continue until ReTryCount is exceeded; then the count resets and
