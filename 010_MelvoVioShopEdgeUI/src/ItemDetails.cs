@@ -767,8 +767,9 @@ namespace MelvoVio.ShopEdge.UI
 		}
 
 		/// <summary>
-		/// Runs on its own thread, started from HandleEmptyItems. Any failure is swallowed, which
-		/// leaves the placeholder or the previous geometry in place.
+		/// Runs on its own thread, started from HandleEmptyItems; the picture is shown through
+		/// Invoke. Any failure is swallowed, which leaves the placeholder or the previous geometry
+		/// in place.
 		/// </summary>
 		private void DisplayImage()
 		{
@@ -786,6 +787,9 @@ namespace MelvoVio.ShopEdge.UI
                     int windowHeight = 68;
 
                     Bitmap image = new System.Drawing.Bitmap(httpWebResponse.GetResponseStream());
+                    // The picture box and the layout belong to the UI thread, so they are changed there.
+                    Invoke(new EventHandler(delegate(object sender, EventArgs e)
+                    {
                     pictureBoxSmallImage.Image = image;
 
                     // Get the scale factor
@@ -815,6 +819,9 @@ namespace MelvoVio.ShopEdge.UI
                     // Stretch is safe here because the box size already matches the image's aspect
                     // ratio.
                     pictureBoxSmallImage.SizeMode = PictureBoxSizeMode.StretchImage;
+                    // The middle panel is laid out again around the new picture box size.
+                    ResizeControls();
+                    }));
                 }
 
                 if (httpWebResponse != null)
@@ -827,8 +834,8 @@ namespace MelvoVio.ShopEdge.UI
 		}
 
         /// <summary>
-        /// Runs on its own thread from BuildUI, since the review count is not needed for the first
-        /// display. A missing Review or result raises NullReferenceException, which shows "(0)" and
+        /// Runs on the UI thread through Invoke from BuildUI, before the fields are filled. A
+        /// missing Review or result raises NullReferenceException, which shows "(0)" and
         /// disables the menu entry.
         /// </summary>
         private void BuildMenu()
@@ -874,10 +881,8 @@ namespace MelvoVio.ShopEdge.UI
 
 			this.searchResult = searchResult;
 
-            // Fill in the review count on a separate thread.
-            // This is not time critical information
-            Thread thread = new Thread(new ThreadStart(BuildMenu));
-            thread.Start();
+            // Fill in the review count on the UI thread, which owns the menu.
+            Invoke(new ThreadStart(BuildMenu));
            
             Invoke(new EventHandler(PopulateDisplayFields));
 		}
@@ -1033,6 +1038,7 @@ namespace MelvoVio.ShopEdge.UI
 			{
 				ItemViewLargeImage itemViewLargeImage = new ItemViewLargeImage(new Uri(largeImageUrl));
 				itemViewLargeImage.ShowDialog();
+				itemViewLargeImage.Dispose();
 			}
 			catch (Exception)
 			{

@@ -164,8 +164,14 @@ namespace MelvoVio.ShopEdge.UI
 		{
 			DisplayImage(largeImageUri);
 			// The panel and menu belong to the UI thread, so hiding must be marshalled through
-			// Invoke after the download ends.
-			this.Invoke(new EventHandler(this.HideProgressBar));
+			// Invoke after the download ends; a form closed meanwhile has nothing left to hide.
+			try
+			{
+				this.Invoke(new EventHandler(this.HideProgressBar));
+			}
+			catch (InvalidOperationException)
+			{
+			}
 		}
 
 		/// <summary>
@@ -184,7 +190,9 @@ namespace MelvoVio.ShopEdge.UI
 					Bitmap image = new Bitmap(httpRes.GetResponseStream());
 
 					// This runs on the worker thread started in the Load handler, so the picture
-					// box is touched off the UI thread here.
+					// box is changed through Invoke on the UI thread.
+					this.Invoke(new EventHandler(delegate(object sender, EventArgs e)
+					{
 					pictureBoxLargeImage.Image = image;
 
 					// Width over height; e.g. a 300x200 image gives 1.5. The larger of this and
@@ -208,6 +216,7 @@ namespace MelvoVio.ShopEdge.UI
 						pictureBoxLargeImage.Width = (int)(this.Height*imageRatio);
 						pictureBoxLargeImage.Location = new Point(this.Width/2 - pictureBoxLargeImage.Width/2, 0);
 					}
+					}));
 				}
 				
 				if ( httpRes != null )

@@ -604,6 +604,7 @@ namespace MelvoVio.ShopEdge.UI
 
                 MovieShowTime movies = new MovieShowTime();
                 movies.ShowDialog();
+                movies.Dispose();
             }
             catch (Exception)
             {
@@ -675,6 +676,7 @@ namespace MelvoVio.ShopEdge.UI
 			{
 				About aboutPage = new About();
 				aboutPage.ShowDialog();
+				aboutPage.Dispose();
 			}
 			catch(Exception)
 			{
@@ -1124,6 +1126,8 @@ namespace MelvoVio.ShopEdge.UI
             {
                 Help help= new Help();
                 help.ShowDialog();
+                // A closed dialog is not disposed by itself, and Dispose removes its message handler.
+                help.Dispose();
             }
             catch (Exception)
             {

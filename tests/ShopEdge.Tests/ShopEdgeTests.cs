@@ -1,6 +1,9 @@
 // ShopEdge's jobs through its object model and provider, joined as the UI joins them, on the stand-in's catalogue.
 using System;
+using System.Collections;
+using System.Drawing;
 using System.IO;
+using System.Net;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
@@ -39,6 +42,32 @@ namespace ShopEdge.Tests
 		{
 			Products.SaveState(type, fields);
 			return Products.GetQuery(type);
+		}
+
+		static object Field(object o, string name)
+		{
+			return o.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Static).GetValue(o);
+		}
+
+		static void Pump(Func<bool> done)
+		{
+			for (int i = 0; i < 200 && !done(); i++) { Application.DoEvents(); Thread.Sleep(25); }
+		}
+
+		// A 60x90 picture from a local web server, as the shop's image host sends it.
+		static string ServeImage()
+		{
+			System.Net.Sockets.TcpListener probe = new System.Net.Sockets.TcpListener(IPAddress.Loopback, 0);
+			probe.Start();
+			string url = "http://127.0.0.1:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
+			probe.Stop();
+			HttpListener server = new HttpListener();
+			server.Prefixes.Add(url);
+			server.Start();
+			MemoryStream png = new MemoryStream();
+			new Bitmap(60, 90).Save(png, System.Drawing.Imaging.ImageFormat.Png);
+			new Thread(delegate() { while (true) { HttpListenerResponse r = server.GetContext().Response; r.OutputStream.Write(png.ToArray(), 0, (int)png.Length); r.Close(); } }) { IsBackground = true }.Start();
+			return url + "i.png";
 		}
 
 		[Fact]
@@ -253,6 +282,90 @@ namespace ShopEdge.Tests
 			{
 				File.Copy(Path.Combine(dir, "Preferences.xml.bak"), Path.Combine(dir, "Preferences.xml"), true);
 				File.Delete(Path.Combine(dir, "Preferences.xml.bak"));
+			}
+		}
+
+		[Fact]
+		public void ASearchAfterALookupUsesTheNewFields()
+		{
+			Query query = Search("Books", "", "", "0000000101");
+			Run(query);
+			Products.SaveState("Books", new[] { "garden", "", "" });
+			Assert.Equal(11, Run(query).TotalResults);
+		}
+
+		// Controls and menus refuse calls from other threads, as on the phone.
+		[Fact]
+		public void DetailsShowTheReviewCountAndThePicture()
+		{
+			Control.CheckForIllegalCrossThreadCalls = true;
+			ItemDetails details = new ItemDetails("0000000101", "Book", WhereFrom.SearchResults);
+			try
+			{
+				details.Show();
+				MenuItem reviews = (MenuItem)Field(details, "menuItemReadReviews");
+				Pump(() => reviews.Text == "Read Reviews (7)");
+				Assert.Equal("Read Reviews (7)", reviews.Text);
+				typeof(ItemDetails).GetField("smallImageUrl", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(details, ServeImage());
+				new Thread(delegate() { typeof(ItemDetails).GetMethod("DisplayImage", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(details, null); }).Start();
+				PictureBox picture = (PictureBox)Field(details, "pictureBoxSmallImage");
+				Pump(() => picture.Width == 45);
+				Assert.Equal(new Size(45, 68), picture.Size);
+			}
+			finally
+			{
+				Control.CheckForIllegalCrossThreadCalls = false;
+				details.Close();
+			}
+		}
+
+		[Fact]
+		public void LargeImageIsShown()
+		{
+			Control.CheckForIllegalCrossThreadCalls = true;
+			ItemViewLargeImage view = new ItemViewLargeImage(new Uri(ServeImage()));
+			try
+			{
+				view.Show();
+				PictureBox picture = (PictureBox)Field(view, "pictureBoxLargeImage");
+				Pump(() => picture.Height == view.Height);
+				Assert.Equal(new Size(view.Height * 60 / 90, view.Height), picture.Size);
+			}
+			finally
+			{
+				Control.CheckForIllegalCrossThreadCalls = false;
+				view.Close();
+			}
+		}
+
+		[Fact]
+		public void LargeImageClosedBeforeItsDownloadEnds()
+		{
+			ItemViewLargeImage view = new ItemViewLargeImage(new Uri("http://127.0.0.1:1/none.png"));
+			view.Dispose();
+			typeof(ItemViewLargeImage).GetMethod("DisplayImage", BindingFlags.Instance | BindingFlags.NonPublic, null, Type.EmptyTypes, null).Invoke(view, null);
+		}
+
+		[Fact]
+		public void HelpLeavesNoMessageHandlerBehind()
+		{
+			MelvoVio.ShopEdge.UI.Search search = new MelvoVio.ShopEdge.UI.Search(WhereFrom.None);
+			WindowManager.Windows.NewWindow(search);
+			ArrayList handlers = (ArrayList)typeof(ApplicationEx).GetField("handlers", BindingFlags.Static | BindingFlags.NonPublic).GetValue(null);
+			int count = handlers.Count;
+			System.Windows.Forms.Timer done = new System.Windows.Forms.Timer();
+			done.Interval = 300;
+			done.Tick += delegate { foreach (Form form in new ArrayList(Application.OpenForms)) if (form is MelvoVio.ShopEdge.UI.Help) form.Close(); };
+			done.Start();
+			try
+			{
+				typeof(MelvoVio.ShopEdge.UI.Search).GetMethod("MenuItemHelp_Click", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(search, new object[] { null, EventArgs.Empty });
+				Assert.Equal(count, handlers.Count);
+			}
+			finally
+			{
+				done.Stop();
+				search.Close();
 			}
 		}
 	}

@@ -38,7 +38,7 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
 
         /// <summary>
         /// Values set through the properties persist across searches, unlike the search fields,
-        /// which are cleared after each keyword search.
+        /// which are cleared after each keyword search or lookup.
         /// </summary>
         private string              searchIndex			= string.Empty;         //the search index e.g. books, music, dvd etc.
         private string              itemPage			= "1";                  //the item page variable used for paging results (1 means the first page).
@@ -134,6 +134,7 @@ namespace MelvoVio.ShopEdge.AmazonWSProvider.Services
                         LookupSimilarItem();
                     else
                         LookupItem();
+                    searchFieldList = null; directSearchList = null; //ready for next search
                 }//if
                 else
                 {
