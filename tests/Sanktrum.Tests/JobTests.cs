@@ -91,6 +91,16 @@ namespace Sanktrum.Tests
 			WaitFor(() => !Running);
 		}
 
+		[Fact]
+		public void CloseWhileConnectedEndsTheProgram()
+		{
+			Connect(Srv.Host, "1001", "alpha");
+			WaitUi(() => SH.Parties.Count == 2);
+			System.Threading.Thread th = (System.Threading.Thread)Field(ShGui.pLoginFrm, "th");
+			Click(ShGui.pLoginFrm, "closeBtn_Click");
+			WaitFor(() => !Running && !th.IsAlive);
+		}
+
 		// ---- network jobs
 
 		[Fact]
@@ -327,6 +337,10 @@ namespace Sanktrum.Tests
 			Click(Map, "mu_vote_Click");
 			WaitUi(() => Map.mu_vote.Checked != voted);
 			Assert.Contains("vote of 1001 = " + (voted ? 0 : 1), Srv.Log);
+			Click(Map, "menuItem1_Click");
+			WaitUi(() => SH.Party == null && ShGui.pLoginFrm.Visible);
+			// Leaving the party keeps the vote for it in the settings.
+			Assert.Contains("vote7=\"" + (voted ? "no" : "yes") + "\"", File.ReadAllText(Path.Combine(SH.Path, "settings.xml")));
 		}
 
 		[Fact]
@@ -416,32 +430,37 @@ namespace Sanktrum.Tests
 			Offline();
 		}
 
+		static void FakeJoin(FakeServer f)
+		{
+			Connect(f.Host, "1001", "alpha");
+			f.Accept();
+			f.Expect(TCP_CMD.CMD_VERSION);
+			f.Send(new CTCPCmd(TCP_CMD.SVR_AUTHORIZE_SUCCESSFULL));
+			PartyDescription pd = new PartyDescription();
+			pd.id = 3; pd.sz_game_name = "Fake party"; pd.size_x = 20; pd.size_y = 20; pd.castles_left = 1; pd.player_exists = 1;
+			CTCPCmd games = new CTCPCmd(TCP_CMD.SVR_GAME_DESC);
+			games.SetP(1, 1);
+			games.SetPB(2, 1, 1);
+			games.Attach(pd.ToData());
+			f.Send(games);
+			WaitUi(() => ShGui.pLoginFrm.btnJoin.Enabled);
+			Click(ShGui.pLoginFrm, "btnJoin_Click");
+			f.Expect(TCP_CMD.CMD_LOGIN);
+			CTCPCmd yes = new CTCPCmd(TCP_CMD.SVR_LOGIN_YES_NEW);
+			yes.SetP(1, 77);
+			yes.SetPW(3, 1, 5);
+			yes.SetPW(3, 2, 5);
+			yes.Attach(System.Text.Encoding.Default.GetBytes("Tester\0"));
+			f.Send(yes);
+			WaitUi(() => SH.RState == SH.RunState.Ready);
+		}
+
 		[Fact]
 		public void MoveReplyForAnUnknownUnitDisconnects()
 		{
 			using (FakeServer f = new FakeServer())
 			{
-				Connect(f.Host, "1001", "alpha");
-				f.Accept();
-				f.Expect(TCP_CMD.CMD_VERSION);
-				f.Send(new CTCPCmd(TCP_CMD.SVR_AUTHORIZE_SUCCESSFULL));
-				PartyDescription pd = new PartyDescription();
-				pd.id = 3; pd.sz_game_name = "Fake party"; pd.size_x = 20; pd.size_y = 20; pd.castles_left = 1; pd.player_exists = 1;
-				CTCPCmd games = new CTCPCmd(TCP_CMD.SVR_GAME_DESC);
-				games.SetP(1, 1);
-				games.SetPB(2, 1, 1);
-				games.Attach(pd.ToData());
-				f.Send(games);
-				WaitUi(() => ShGui.pLoginFrm.btnJoin.Enabled);
-				Click(ShGui.pLoginFrm, "btnJoin_Click");
-				f.Expect(TCP_CMD.CMD_LOGIN);
-				CTCPCmd yes = new CTCPCmd(TCP_CMD.SVR_LOGIN_YES_NEW);
-				yes.SetP(1, 77);
-				yes.SetPW(3, 1, 5);
-				yes.SetPW(3, 2, 5);
-				yes.Attach(System.Text.Encoding.Default.GetBytes("Tester\0"));
-				f.Send(yes);
-				WaitUi(() => SH.RState == SH.RunState.Ready);
+				FakeJoin(f);
 				f.Send(new CTCPCmd(TCP_CMD.SVR_PONG));     // the client sends what it queued when a packet arrives
 				f.Expect(TCP_CMD.CMD_ARMY_SYNC);
 				CTCPCmd move = new CTCPCmd(TCP_CMD.SVR_MOVE_UNIT);
@@ -450,6 +469,33 @@ namespace Sanktrum.Tests
 				WaitFor(() => BoxText.Contains("Error: TCP_CMD.SVR_MOVE_UNIT"));
 				WaitUi(() => SH.Party == null && SH.Flag == SH.Flags.NetworkStopped);
 			}
+		}
+
+		[Fact]
+		public void OwnAttackNamesTheDefendersOwner()
+		{
+			using (FakeServer f = new FakeServer())
+			{
+				FakeJoin(f);
+				foreach (TCP_CMD c in new TCP_CMD[] { TCP_CMD.SVR_UNIT_SYNC_OWN, TCP_CMD.SVR_UNIT_SYNC_ENEMY })
+				{
+					Unit u = new Unit();
+					u.id = (uint)c; u.x = (ushort)(c == TCP_CMD.SVR_UNIT_SYNC_OWN ? 5 : 6); u.y = 5; u.hp_full = u.hp_real = 10;
+					u.id_tbl_player = c == TCP_CMD.SVR_UNIT_SYNC_OWN ? 77u : 0u;     // 0 is a rebel
+					CTCPCmd sync = new CTCPCmd(c);
+					sync.Attach(u.ToData());
+					f.Send(sync);
+				}
+				WaitUi(() => SH.Units[6, 5] != null);
+				// Our unit at 5,5 attacks the rebel at 6,5; no data means we attacked.
+				CTCPCmd fight = new CTCPCmd(TCP_CMD.SVR_COMBAT_RESULT);
+				fight.SetPW(2, 1, 6); fight.SetPW(2, 2, 5); fight.SetPW(3, 1, 5); fight.SetPW(3, 2, 5); fight.SetPB(1, 1, 5); fight.SetPB(1, 2, 5);
+				int lines = Ui(() => SH.LogNode.ChildNodes.Count);
+				f.Send(fight);
+				WaitUi(() => SH.LogNode.ChildNodes.Count > lines);
+				Assert.Contains("Your Peasant  attacks Rebel's ", Ui(() => SH.LogNode.LastChild.Attributes["msg"].Value));
+			}
+			Offline();
 		}
 	}
 }

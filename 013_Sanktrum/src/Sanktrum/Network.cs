@@ -52,7 +52,9 @@ namespace Sanktrum
 					// made there, in order.
 					Shared.ShGui.pLoginFrm.BeginInvoke(new System.Windows.Forms.MethodInvoker(delegate { Shared.ShGui.pLoginFrm.badTimer.Enabled = true; }));
 					cmd = Shared.SH.tcp.Recv();
-					Shared.ShGui.pLoginFrm.BeginInvoke(new System.Windows.Forms.MethodInvoker(delegate { Shared.ShGui.pLoginFrm.badTimer.Enabled = false; }));
+					// After QuitNetwork the login form may already be closed, and QuitNetwork stops the timer itself.
+					if (Shared.SH.Flags.NetworkRunning == Shared.SH.Flag)
+						Shared.ShGui.pLoginFrm.BeginInvoke(new System.Windows.Forms.MethodInvoker(delegate { Shared.ShGui.pLoginFrm.badTimer.Enabled = false; }));
 
 					// Checked before the switch so a shutdown requested during Recv does not
 					// process a stale command.
@@ -739,7 +741,7 @@ namespace Sanktrum
 									else
 									{
 										msg_1 = "Your ";
-										msg_2 = unit_src.owner + "'s ";
+										msg_2 = unit_dst.owner + "'s ";
 									}
 
 									if (unit_dst.id_tbl_player == Shared.SH.UID)

@@ -713,10 +713,10 @@ namespace Sanktrum.Shared
 				SH.Units = null;
 				SH.Castles = null;
 				SH.Players = null;
-				SH.Party = null;
 				SH.GA.Clear();
 				SH.PD.Save();
 				SH.SaveSettings();
+				SH.Party = null;
 
 				ShGui.TextHolder.Stop();
 				ShGui.pDrawFrm.panelLog.Visible = false;
