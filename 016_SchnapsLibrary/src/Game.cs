@@ -745,7 +745,7 @@ namespace SchnapsLibrary
         {
             if (!handOver)
                 if (!stock.Closed && !stock.Exhausted)
-                    if (table.FirstCard.Path == "")
+                    if (p == playerOnTurn && table.FirstCard.Path == "")
                     {
                         if (GameMode == Mode.HvsHBT && p == p1)
                             if (!blue.Send(Bluetooth.BTCommands.Clos, ""))

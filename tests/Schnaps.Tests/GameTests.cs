@@ -150,6 +150,8 @@ namespace Schnaps.Tests
 		public void ClosedStock_ReplyMustFollowSuitAndBeat()
 		{
 			Game g = Position(new[] { "GPik4", "GTref2", "GTref3", "GTref4", "GTref10" }, new[] { "GPik2", "GPik11", "GHerc11", "GKara2", "GKara3" });
+			g.CloseStock(g.Player2); // not on turn
+			Assert.False(g.StockG.Closed);
 			g.CloseStock(g.Player1);
 			Assert.True(g.StockG.Closed);
 			Play(g, g.Player1, "GPik4");
