@@ -5,7 +5,6 @@ namespace SPExcel
 	using System.Windows.Forms;
 	using System.Data;
 	using System.IO;
-	using System.Threading;
 	using System.Resources;
 
 	public class MainForm : System.Windows.Forms.Form
