@@ -773,10 +773,10 @@ namespace MelvoVio.ShopEdge.UI
 		/// </summary>
 		private void DisplayImage()
 		{
+            // Display the image on the picture box
+            HttpWebResponse httpWebResponse = null;
 			try
 			{
-                // Display the image on the picture box
-                HttpWebResponse httpWebResponse = null;
                 HttpWebRequest httpWebRequest = (HttpWebRequest)WebRequest.Create(smallImageUrl);
                 httpWebResponse = (HttpWebResponse)httpWebRequest.GetResponse();
 
@@ -823,14 +823,17 @@ namespace MelvoVio.ShopEdge.UI
                     ResizeControls();
                     }));
                 }
-
+			}
+			catch(Exception)
+			{}
+			finally
+			{
+                // Closed on every path, a picture that fails included, so the connection is freed.
                 if (httpWebResponse != null)
                 {
                     httpWebResponse.Close();
                 }
 			}
-			catch(Exception)
-			{}
 		}
 
         /// <summary>

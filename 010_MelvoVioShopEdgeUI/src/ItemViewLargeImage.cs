@@ -180,10 +180,11 @@ namespace MelvoVio.ShopEdge.UI
 		/// <param name="uri">The image uri to be displayed</param>
 		private void DisplayImage(Uri uri)
 		{
+			HttpWebResponse httpRes = null;
 			try
 			{
 				HttpWebRequest httpReq = (HttpWebRequest) HttpWebRequest.Create(uri.ToString());
-				HttpWebResponse httpRes=(HttpWebResponse) httpReq.GetResponse();
+				httpRes=(HttpWebResponse) httpReq.GetResponse();
 			
 				if ( httpRes.StatusCode == HttpStatusCode.OK )
 				{
@@ -218,14 +219,18 @@ namespace MelvoVio.ShopEdge.UI
 					}
 					}));
 				}
-				
+			}
+			catch
+			{
+			}
+			finally
+			{
+				// Closed on every path, a picture that fails or a closed form included, so the
+				// connection is freed.
 				if ( httpRes != null )
 				{
 					httpRes.Close();
 				}
-			}
-			catch
-			{
 			}
 		}
 
